@@ -85,7 +85,7 @@ Partial Public Class General
                     ' Table names are lowercased so every merged copy lands in the same table of
                     ' AllAASettings.
                     as_settings_dataset.Tables(0).TableName = as_settings_dataset.Tables(0).TableName.ToLower
-                    AllAASettings.Merge(copySelectionToNewDataset(as_settings_dataset.Tables(0)))
+                    AllAASettings.Merge(copySelectionToNewDataset(as_settings_dataset.Tables(0), ""))
                 Next
             End If
 
@@ -134,7 +134,7 @@ Partial Public Class General
                     ' Lowercased for the same reason, so global rows merge into one table.
                     aa_settings_dataset.Tables(0).TableName = aa_settings_dataset.Tables(0).TableName.ToLower
 
-                    AllAASettings.Merge(copySelectionToNewDataset(aa_settings_dataset.Tables(0)))
+                    AllAASettings.Merge(copySelectionToNewDataset(aa_settings_dataset.Tables(0), ""))
                 Next
 
 
@@ -170,7 +170,7 @@ Partial Public Class General
                             aarow("asset_UUID") = dr("asset_UUID").ToString()
                         Next
 
-                        AllAASettings.Merge(copySelectionToNewDataset(as_settings_dataset.Tables(0)))
+                        AllAASettings.Merge(copySelectionToNewDataset(as_settings_dataset.Tables(0), ""))
                     Next
                 End If
             End If

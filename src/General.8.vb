@@ -392,21 +392,21 @@ Partial Public Class General
                             Case 1 'Workstation
                                 output = "Windows 2000 Pro"
                             Case 3 'Server
-                                If ((osviex.wSuiteMask And VER_SUITE_DATACENTER) = VER_SUITE_DATACENTER) Then
+                                If ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_DATACENTER) = WinSuiteMask.VER_SUITE_DATACENTER) Then
                                     output = "Windows 2000 Datacenter Server"
-                                ElseIf ((osviex.wSuiteMask And VER_SUITE_ENTERPRISE) = VER_SUITE_ENTERPRISE) Then
+                                ElseIf ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_ENTERPRISE) = WinSuiteMask.VER_SUITE_ENTERPRISE) Then
                                     output = "Windows 2000 Advanced Server"
-                                ElseIf ((osviex.wSuiteMask And VER_SUITE_SMALLBUSINESS) = VER_SUITE_SMALLBUSINESS) Then
+                                ElseIf ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_SMALLBUSINESS) = WinSuiteMask.VER_SUITE_SMALLBUSINESS) Then
                                     output = "Windows 2000 Small Business Server"
                                 Else
                                     output = "Windows 2000 Server"
                                 End If
                             Case 2 'Domain Controller
-                                If ((osviex.wSuiteMask And VER_SUITE_DATACENTER) = VER_SUITE_DATACENTER) Then
+                                If ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_DATACENTER) = WinSuiteMask.VER_SUITE_DATACENTER) Then
                                     output = "Windows 2000 Datacenter Server Domain Controller"
-                                ElseIf ((osviex.wSuiteMask And VER_SUITE_ENTERPRISE) = VER_SUITE_ENTERPRISE) Then
+                                ElseIf ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_ENTERPRISE) = WinSuiteMask.VER_SUITE_ENTERPRISE) Then
                                     output = "Windows 2000 Advanced Server Domain Controller"
-                                ElseIf ((osviex.wSuiteMask And VER_SUITE_SMALLBUSINESS) = VER_SUITE_SMALLBUSINESS) Then
+                                ElseIf ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_SMALLBUSINESS) = WinSuiteMask.VER_SUITE_SMALLBUSINESS) Then
                                     output = "Windows 2000 Small Business Server Domain Controller"
                                 Else
                                     output = "Windows 2000 Server Domain Controller"
@@ -414,7 +414,7 @@ Partial Public Class General
                         End Select
                     ElseIf (osviex.dwMinorVersion = 1) Then
                         'Windows XP
-                        If ((osviex.wSuiteMask And VER_SUITE_PERSONAL) = VER_SUITE_PERSONAL) Then
+                        If ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_PERSONAL) = WinSuiteMask.VER_SUITE_PERSONAL) Then
                             'Windows XP home edition
                             output = "Windows XP Home Edition " & strAbout
                         Else
@@ -447,7 +447,7 @@ Partial Public Class General
                     If (osviex.dwMinorVersion = 0) Then
                         'Windows Vista / Windows Longhorn
                         If (osviex.wProductType = 1) Then
-                            If ((osviex.wSuiteMask And VER_SUITE_PERSONAL) = VER_SUITE_PERSONAL) Then
+                            If ((osviex.wSuiteMask And WinSuiteMask.VER_SUITE_PERSONAL) = WinSuiteMask.VER_SUITE_PERSONAL) Then
                                 output = "Windows Vista (Home Premium, Home Basic, or Home Ultimate) Edition"
                             Else
                                 output = "Windows Vista (Enterprise or Business)"
@@ -607,7 +607,7 @@ Partial Public Class General
     ''' <param name="electric_type"></param>
     ''' <param name="single_channel_capture"></param>
     ''' <remarks></remarks>
-    Public Shared Sub migrateData(ByRef table_add_channel_to As DataTable, ByVal channel_items As DataTable, ByVal test_section As Integer, ByVal electric_type As belmemex.Enums.ElectricType, Optional ByVal single_channel_capture As Boolean = False)
+    Public Shared Sub migrateData(ByRef table_add_channel_to As DataTable, ByVal channel_items As DataTable, ByVal test_section As Integer, ByVal electric_type As ElectricType, Optional ByVal single_channel_capture As Boolean = False)
         ' Adds one row per matching channel, in the order Select returns them. The target table
         ' must have the columns channels, application_type and test_section.
         Dim r() As DataRow = channel_items.Select("application_type = '" & CInt(electric_type).ToString.Trim & "' AND belmemex_as_sect_id = '" & test_section.ToString.Trim & "'")

@@ -64,6 +64,28 @@ Public Partial Class AgentRights
         End Try
     End Sub
 
+    '   this function updates the rights dataset for the site: it reads the agent's group rows through the pdo,
+    '   keeps those of this agent for the site, merges each group's rights definition, then sets the special rights.
+    '   A group's definition is the user_right_def XML held by its user_group row.
+    Public Sub updateRights(ByVal site_code As String)
+        Try
+            _dsAgentOnGroup = CType(_pdo.getTableDataList("agent_on_group"), DataSet)
+            Dim groups_ds As DataSet = CType(_pdo.getTableDataList("user_group"), DataSet)
+            For Each group_row As DataRow In _dsAgentOnGroup.Tables(0).Select("site_code='" & site_code & "'")
+                If IsCorrectAgent(group_row("agent_org_site").ToString, group_row("agent_uuid").ToString) Then
+                    For Each def_row As DataRow In groups_ds.Tables(0).Select("group_id='" & group_row("group_id").ToString & "'")
+                        Dim def_ds As New DataSet
+                        def_ds.ReadXml(New IO.StringReader(def_row("user_right_def").ToString))
+                        SetupAndVerifyRights(def_ds, site_code)
+                    Next
+                End If
+            Next
+            setSpecialRights(site_code)
+        Catch ex As Exception
+            Debug.DisplayError(ex, "")
+        End Try
+    End Sub
+
     ''' <summary>
     ''' Matching is by uuid alone; an org site code can differ for the same agent.
     ''' </summary>
