@@ -178,6 +178,7 @@ Public Class Debug
 				message += items(x).ToString() + ", "
 			End If
 		Next
+		WriteLine(message)
 	End Sub
 
 	Public Shared Sub Write(message As String)

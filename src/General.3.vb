@@ -159,7 +159,7 @@ Partial Public Class General
 
         Try
             If filter_last_updated Then
-                last_updated = getLastUpdated(src_datatable)
+                last_updated = getLastUpdated(target_datatable)
                 where_clause = LAST_UPDATED_COLUMN & " > '" & last_updated & "'"
             End If
 

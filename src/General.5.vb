@@ -384,9 +384,9 @@ Partial Public Class General
             ' Runs over all entries but the last, so the path stops at the parent. For example,
             ' three entries use indexes 0 and 1.
             For row_index = 0 To count_of_interest - 2
-                If current_segements_dataset.Tables("segment_children").Rows(row_index)("is_virtual") <> 1 Then
+                If current_segements_dataset.Tables("segment").Rows(row_index)("is_virtual") <> 1 Then
 
-                    path = IO.Path.Combine(path, current_segements_dataset.Tables("segment_children").Rows(row_index)("user_tag_ident"))
+                    path = IO.Path.Combine(path, current_segements_dataset.Tables("segment").Rows(row_index)("user_tag_ident"))
                 End If
             Next
             ' The parent name is the second-to-last entry, or the site tag when there are one or

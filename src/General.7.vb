@@ -90,7 +90,7 @@ Partial Public Class General
             End Select
         Catch ex As Exception
             ' Any failure in the lookup or in building the path ends here.
-            Return return_val = "Nothing"
+            Return "Nothing"
         End Try
 
         ' Type names other than string and dataset fall through to here.
@@ -337,7 +337,7 @@ Partial Public Class General
 
             dsInnerAA = alarm_dataset.Copy
             If (dsInnerAA.Tables("user_aa_mlocs") Is Nothing) Then
-                dsInnerAA = BelmemexDataset.GetAssetInnerAADataset()
+                dsInnerAA = BelmemexDataset.GetUserInnerAADataset()
             End If
 
             For Each rowConstraintAsset As DataRow In rowAssetType

@@ -426,7 +426,7 @@ Public Class MultiLang
     End If
 
     If asString.Contains(invariant_num_fi.PercentSymbol) Then
-      asString = asString.Replace(current_num_fi.PercentSymbol, "").Trim
+      asString = asString.Replace(invariant_num_fi.PercentSymbol, "").Trim
     End If
 
     ' "$" is always removed, whatever the thread culture's currency symbol.

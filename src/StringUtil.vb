@@ -31,19 +31,19 @@ Public Class StringUtil
     End Property
     Public Shared ReadOnly Property RegEx_TelephoneNumber As String
         Get
-            Const _TelephoneNumber As String = "^(\+\d{1,3} ?)?(\(\d{1,5}\)|((x|xtn|ext|extn|extension)? \.? ?\d{1,5})?$"
+            Const _TelephoneNumber As String = "^(\+\d{1,3} ?)?(\(\d{1,5}\)|\d{1,5}) ?\d{3,4} ?\d{0,7} ?((x|xtn|ext|extn|extension)? ?\.? ?\d{1,5})?$"
             Return _TelephoneNumber
         End Get
     End Property
     Public Shared ReadOnly Property RegEx_ZipCode As String
         Get
-            Const _ZipCode As String = "^(\d{5}(-\d{4})?$"
+            Const _ZipCode As String = "^(\d{5}(-\d{4})?)$"
             Return _ZipCode
         End Get
     End Property
     Public Shared ReadOnly Property RegEx_UKPostCode As String
         Get
-            Const _UKPostCode As String = "^([a-z][a-z]\d\d?|[a-z]{2}\d[a-z]) ?\d[a-z][a-z])$"
+            Const _UKPostCode As String = "^([a-z][a-z]\d\d?|[a-z]{2}\d[a-z]) ?\d[a-z][a-z]$"
             Return _UKPostCode
         End Get
     End Property
@@ -145,7 +145,7 @@ Public Class StringUtil
             End If
         End If
         If minLength < 0 Then
-            maxLength = 1
+            minLength = 1
         End If
         ' With only word characters left, this matches exactly when the length is at least
         ' minLength.

@@ -39,6 +39,7 @@ Public Class intetgratedHash
             return_salt_index = intVal Mod 100
             return_key_byte_gen = CInt((intVal Mod 10000) / 100)
             return_iterations = intVal Mod 3000
+            Return True
         Catch ex As Exception
             return_key_byte_gen = -1
             return_iterations = -1
