@@ -49,7 +49,7 @@ Public Class LastEmaxTestControl
         ' The change event is shared by all instances, so only events for this control's asset
         ' update the text.
         If last_emax_test_args.AssetUUID = SelectedAsset.asset_UUID Then
-            Me.lastEmaxBT.Text = GetLastEmaxTestTakenText(SelectedAsset.asset_UUID)
+            Me.lastEmaxBT.Text = GetLastEmaxTestTakenText(SelectedAsset.asset_UUID, AssetDS)
         End If
     End Sub
 
@@ -63,6 +63,14 @@ Public Class LastEmaxTestControl
         Me.lastEmaxBT.Text = GetLastEmaxTestTakenText(date_string)
     End Sub
 
+
+    ''' <summary>
+    ''' Refreshes AssetDS with a fresh copy of the selected asset's dataset from the caller's pdo.
+    ''' </summary>
+    Private Function GetAssetDS() As DataSet
+        AssetDS = References.Pdo.getAssetsList("", SelectedAsset.asset_UUID)
+        Return AssetDS
+    End Function
 
     Public Function GetLastEmaxTestTakenText(date_string As String) As String
         Dim date_text As String = date_string

@@ -36,7 +36,7 @@ Public Class LastMceTestControl
             If SelectedAsset.asset_UUID IsNot Nothing Then
                 Call GetAssetDS()
                 If AssetDS IsNot Nothing Then
-                    lastMceTestBT.Text = GetLastMceTestTakenText(SelectedAsset.asset_UUID)
+                    lastMceTestBT.Text = GetLastMceTestTakenText(SelectedAsset.asset_UUID, AssetDS)
                 End If
             End If
         End If
@@ -55,7 +55,7 @@ Public Class LastMceTestControl
 
     Private Sub UpdateLastMceTestDateHandler(args As lastMceTestDateArgs)
         If args.AssetUUID = SelectedAsset.asset_UUID Then
-            lastMceTestBT.Text = GetLastMceTestTakenText(SelectedAsset.asset_UUID)
+            lastMceTestBT.Text = GetLastMceTestTakenText(SelectedAsset.asset_UUID, AssetDS)
         End If
     End Sub
     Private Sub UpdateLastMceTestPreviewPane(args As lastMceTestDateArgs)
@@ -67,9 +67,9 @@ Public Class LastMceTestControl
     End Sub
 
     ''' <summary>
-    ''' A call passing only one string binds to this overload rather than the one below, because VB
-    ''' prefers a candidate that leaves no optional parameters omitted. Here tInfo is read as a raw
-    ''' date string, not as an asset id. Nothing yields the "No MCE" text and disables the button.
+    ''' A call passing only one string binds to this overload, so tInfo is read as a raw date
+    ''' string; a call for an asset id passes the asset dataset too. Nothing yields the "No MCE"
+    ''' text and disables the button.
     ''' </summary>
     Public Function GetLastMceTestTakenText(ByVal tInfo As String) As String
         Dim rv As String = tInfo
@@ -82,6 +82,14 @@ Public Class LastMceTestControl
         End If
         Dim SummaryText As String = String.Format(MultiLang.Translate("Last MCE Test: {0}{1}"), Environment.NewLine, rv)
         Return SummaryText
+    End Function
+
+    ''' <summary>
+    ''' Refreshes AssetDS with a fresh copy of the selected asset's dataset from the caller's pdo.
+    ''' </summary>
+    Private Function GetAssetDS() As DataSet
+        AssetDS = References.Pdo.getAssetsList("", SelectedAsset.asset_UUID)
+        Return AssetDS
     End Function
 
     Public Function FormatWebAPIRawDateString(rawDate As String) As String

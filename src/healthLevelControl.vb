@@ -107,6 +107,13 @@ Public Class healthLevelControl
         End If
     End Sub
 
+    ''' <summary>
+    ''' A fresh copy of the selected asset's dataset from the caller's pdo.
+    ''' </summary>
+    Private Function GetAssetDS() As DataSet
+        Return References.Pdo.getAssetsList("", SelectedAsset.asset_UUID)
+    End Function
+
     Private Function AssetIsValid() As Boolean
         ' SelectedAsset must not be Nothing here. Both the UUID and the site must be non-empty.
         If String.IsNullOrEmpty(SelectedAsset.asset_UUID) Then
@@ -244,7 +251,7 @@ Public Class healthLevelControl
     End Sub
 
     Private Function HasRightsToChangeConditionCode() As Boolean
-        If References.ActiveSelection.agentrights.checkRights(Agent_right.e_rights.change_health_level, "") Then
+        If References.ActiveSelection.agentrights.checkRights(agentRightsEnum.Set_Health_Level, "") Then
             Return True
         End If
 
