@@ -12,6 +12,9 @@ Module Program
         Console.WriteLine("Agent preferences: default save location " & prefs.System(0).DefaultSaveLocation)
 
         Console.WriteLine("Hardware key found: " & General.checkHardwareKey("1234", ""))
+
+        Dim refs As New ReferenceObjects With {.UI = New CallerUI, .Pdo = New CallerPdo}
+        Console.WriteLine("Last EMAX control on a form shows: " & CallerUI.ShowOnForm(refs, New LastEmaxTestControl))
     End Sub
 
 End Module
