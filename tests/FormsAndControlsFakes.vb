@@ -1,14 +1,14 @@
 ' The calling program's objects as the library's forms and controls call them (late-bound): its UI
 ' object, its pdo and its AssetManager component.
 
-Public Class CallerUI
+Public Class FormsCallerUI
     Public activeSelection As New selection.ActiveSelection
     Public RunningInSimplified As Boolean = False
-    Public openformdata As New CallerOpenForms
+    Public openformdata As New FormsCallerOpenForms
     Public Components As New Dictionary(Of String, Object)
     Public WorkspaceSize As New Drawing.Size(1200, 800)
     Public TimeZone As New selection.TimeZone With {.tzName = "UTC", .UseLocal = "False"}
-    Public DateTimeFormat As New CallerDateTimeFormat
+    Public DateTimeFormat As New FormsCallerDateTimeFormat
 
     Public Function GetWorkspaceSize() As Drawing.Size
         Return WorkspaceSize
@@ -23,7 +23,7 @@ Public Class CallerUI
     End Function
 End Class
 
-Public Class CallerOpenForms
+Public Class FormsCallerOpenForms
     Public Forms As New Dictionary(Of Integer, Windows.Forms.Form)
 
     Public Sub addForm(ByVal key As Integer, ByVal caption As String, ByVal form As Windows.Forms.Form)
@@ -35,7 +35,7 @@ Public Class CallerOpenForms
     End Sub
 End Class
 
-Public Class CallerDateTimeFormat
+Public Class FormsCallerDateTimeFormat
     Public UseLocal As Boolean = False
     Public DatePattern() As String = {"yyyy-MM-dd"}
     Public TimePattern() As String = {"HH:mm"}
@@ -44,7 +44,7 @@ End Class
 ''' <summary>
 ''' Holds the caller's tables in memory and answers the pdo calls with copies of their rows.
 ''' </summary>
-Public Class CallerPdo
+Public Class FormsCallerPdo
     Public Assets As New DataTable("asset")
     Public HealthLevels As New DataTable("q_belmemex_health_level_type")
     Public LastTests As New DataTable("q_belmemex_last_test_date_by_asset_health")
@@ -110,8 +110,8 @@ End Class
 ''' <summary>
 ''' The caller's AssetManager: records a health level change on the asset in its pdo.
 ''' </summary>
-Public Class CallerAssetManager
-    Public Pdo As CallerPdo
+Public Class FormsCallerAssetManager
+    Public Pdo As FormsCallerPdo
     Public Messages As New List(Of Object)
 
     Public Sub methodInterface(ByVal method_name As String, ByVal args As Object)

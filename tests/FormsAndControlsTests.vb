@@ -3,11 +3,11 @@
 ' is closed from a timer.
 Public Class FormsAndControlsTests
 
-    Private Shared Function NewCaller(ByRef ui As CallerUI, ByRef pdo As CallerPdo, Optional ByVal asset_uuid As String = Nothing) As ReferenceObjects
-        ui = New CallerUI
-        pdo = New CallerPdo
+    Private Shared Function NewCaller(ByRef ui As FormsCallerUI, ByRef pdo As FormsCallerPdo, Optional ByVal asset_uuid As String = Nothing) As ReferenceObjects
+        ui = New FormsCallerUI
+        pdo = New FormsCallerPdo
         Dim refs As New ReferenceObjects With {.UI = ui, .Pdo = pdo}
-        ui.Components(ComponentNames.AssetManager) = New CallerAssetManager With {.Pdo = pdo}
+        ui.Components(ComponentNames.AssetManager) = New FormsCallerAssetManager With {.Pdo = pdo}
         With ui.activeSelection
             .appMode = AppMode.NetworkDesktop
             .NodeType = "asset"
@@ -26,7 +26,7 @@ Public Class FormsAndControlsTests
     ''' <summary>
     ''' Gives the agent's one group the health level right (allowed or not) and builds the rights.
     ''' </summary>
-    Private Shared Sub SetHealthLevelRight(ByVal ui As CallerUI, ByVal pdo As CallerPdo, ByVal allowed As Boolean)
+    Private Shared Sub SetHealthLevelRight(ByVal ui As FormsCallerUI, ByVal pdo As FormsCallerPdo, ByVal allowed As Boolean)
         Dim on_group As New DataTable("agent_on_group")
         on_group.Columns.Add("site_code") : on_group.Columns.Add("agent_org_site") : on_group.Columns.Add("agent_uuid") : on_group.Columns.Add("group_id")
         on_group.Rows.Add("SITE1", "SITE1", "agent-1", "g1")
@@ -98,7 +98,7 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub ResizeFormTakesThePercentOrPixelRowOfItsName()
-        Dim ui As CallerUI = Nothing, pdo As CallerPdo = Nothing
+        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim refs = NewCaller(ui, pdo)
         Dim sizing As New DataTable("form_sizes")
         For Each col As String In {"name", "is_percent", "width", "height", "xlocation", "ylocation"}
@@ -128,7 +128,7 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub ShownFormIsRegisteredWithTheCallerUntilClosed()
-        Dim ui As CallerUI = Nothing, pdo As CallerPdo = Nothing
+        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim refs = NewCaller(ui, pdo)
         Dim form As New BelmemexForm(refs, False)
         Try
@@ -147,7 +147,7 @@ Public Class FormsAndControlsTests
     Public Sub ControllerRefusesNothingAndSharesTheCallersReferences()
         Assert.Throws(Of NullReferenceException)(Function() New BelmemexController(Nothing))
 
-        Dim ui As CallerUI = Nothing, pdo As CallerPdo = Nothing
+        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim refs = NewCaller(ui, pdo, "asset-ctl")
         Dim controller As New BelmemexController(refs)
         Assert.Same(pdo, controller.PdO)
@@ -157,9 +157,9 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub HealthLevelControlShowsTheAssetHealthAndChangesItThroughTheDialog()
-        Dim ui As CallerUI = Nothing, pdo As CallerPdo = Nothing
+        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim refs = NewCaller(ui, pdo, Guid.NewGuid.ToString)
-        Dim manager As CallerAssetManager = ui.Components(ComponentNames.AssetManager)
+        Dim manager As FormsCallerAssetManager = ui.Components(ComponentNames.AssetManager)
         Dim saved_context = Threading.SynchronizationContext.Current
         Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext)
         Try
@@ -215,7 +215,7 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub LastTestControlsShowTheCallersLastTestDateAndFollowItsChanges()
-        Dim ui As CallerUI = Nothing, pdo As CallerPdo = Nothing
+        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim uuid As String = Guid.NewGuid.ToString
         Dim refs = NewCaller(ui, pdo, uuid)
         BelmemexTimeZoneInformation.Init(ui)
@@ -240,7 +240,7 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub ResolutionFormatterRoundsToTheResolutionOfTheValuesRange()
-        Dim ui As CallerUI = Nothing, pdo As CallerPdo = Nothing
+        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim refs = NewCaller(ui, pdo)
         pdo.Resolutions.Rows.Add(7, DBNull.Value, DBNull.Value, 0.0F, 100.0F, 0.5F)
         pdo.Resolutions.Rows.Add(7, DBNull.Value, DBNull.Value, 100.001F, DBNull.Value, 0.01F)
