@@ -354,8 +354,8 @@ Public Class Spreads
             Try
                 If asset_testsetup_summary_dataset.TS.oTestSetupAttribute.Count = 0 Then
                     row_index = ts_spread_sheet.Rows.Count
-                    ts_spread_sheet.Rows.Add(row_index, 0)
-                    ts_spread_sheet.Cells(1, 0).Text = MultiLang.Translate("No test setup found")
+                    ts_spread_sheet.Rows.Add(row_index, 1)
+                    ts_spread_sheet.Cells(row_index, 0).Text = MultiLang.Translate("No test setup found")
 
                 Else
                     row_index = ts_spread_sheet.Rows.Count
