@@ -12,6 +12,9 @@ Module Program
         Console.WriteLine("Agent preferences: default save location " & prefs.System(0).DefaultSaveLocation)
 
         Console.WriteLine("Hardware key found: " & General.checkHardwareKey("1234", ""))
+
+        Dim grid As New FarPoint.Win.Spread.FpSpread : grid.Sheets.Add(New FarPoint.Win.Spread.SheetView With {.RowCount = 3, .ColumnCount = 3}) : grid.ActiveSheet.Cells(1, 1).Text = "230.5 V"
+        Console.WriteLine("Grid image of its used cells: " & Spreads.getImage(grid).Size.ToString)
     End Sub
 
 End Module

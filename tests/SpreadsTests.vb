@@ -95,12 +95,14 @@ Public Class SpreadsTests
         grid.ActiveSheet.Cells(1, 1).CellType = number
         grid.ActiveSheet.Cells(1, 1).Text = "2.25"
         Dim file As String = Path.Combine(Path.GetTempPath, "spreads_" & Guid.NewGuid.ToString("N") & ".xls")
-        ' Accept the save dialog with the name handed in, then the message that follows.
+        ' Accept the save dialog with the name handed in, then the message that follows; give up after 10 s.
         Dim answer As New Windows.Forms.Timer With {.Interval = 200}
+        Dim ticks As Integer = 0
         AddHandler answer.Tick, Sub()
+                                    ticks += 1
                                     For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList
                                         If f.Text <> "Please Select Location For Your New MCEGold Database" AndAlso f.Text <> "Save To Excel File" Then Continue For
-                                        If f.AcceptButton IsNot Nothing Then f.AcceptButton.PerformClick() Else f.Close()
+                                        If f.AcceptButton IsNot Nothing AndAlso ticks < 50 Then f.AcceptButton.PerformClick() Else f.Close()
                                     Next
                                 End Sub
         answer.Start()
