@@ -15,6 +15,11 @@ Module Program
 
         Dim refs As New ReferenceObjects With {.UI = New CallerUI, .Pdo = New CallerPdo}
         Console.WriteLine("Last EMAX control on a form shows: " & CallerUI.ShowOnForm(refs, New LastEmaxTestControl))
+
+        Dim grid As New FarPoint.Win.Spread.FpSpread
+        grid.Sheets.Add(New FarPoint.Win.Spread.SheetView With {.RowCount = 3, .ColumnCount = 3})
+        grid.ActiveSheet.Cells(1, 1).Text = "230.5 V"
+        Console.WriteLine("Grid image of its used cells: " & Spreads.getImage(grid).Size.ToString)
     End Sub
 
 End Module
