@@ -12,6 +12,8 @@ Module Program
         Console.WriteLine("Agent preferences: default save location " & prefs.System(0).DefaultSaveLocation)
 
         Console.WriteLine("Hardware key found: " & General.checkHardwareKey("1234", ""))
+        Dim progress As New frmProgressBar : progress.FormInit() : progress.Show()
+        Console.WriteLine("Progress dialog open: " & progress.Visible & ", indicator " & progress.OsProgressBar1.opt_ProgressType.ToString()) : progress.Close()
     End Sub
 
 End Module

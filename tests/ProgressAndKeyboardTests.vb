@@ -52,6 +52,7 @@ Public Class ProgressAndKeyboardTests
     ''' </summary>
     Private Shared Function TypeThroughKeyboard(box As Windows.Forms.TextBox, closeWith As String, ParamArray keys() As String) As Boolean
         Dim opened As Boolean = False
+        Dim failure As Exception = Nothing
         Dim typer As New Windows.Forms.Timer With {.Interval = 50}
         Dim guard As New Windows.Forms.Timer With {.Interval = 10000}
         AddHandler typer.Tick, Sub()
@@ -62,6 +63,8 @@ Public Class ProgressAndKeyboardTests
                                    Try
                                        Press(kb, keys)
                                        Press(kb, closeWith)
+                                   Catch ex As Exception
+                                       failure = ex
                                    Finally
                                        If kb.Visible Then kb.DialogResult = Windows.Forms.DialogResult.Abort
                                    End Try
@@ -79,6 +82,7 @@ Public Class ProgressAndKeyboardTests
         guard.Stop()
         typer.Dispose()
         guard.Dispose()
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
         Return opened
     End Function
 
