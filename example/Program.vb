@@ -20,6 +20,12 @@ Module Program
         grid.Sheets.Add(New FarPoint.Win.Spread.SheetView With {.RowCount = 3, .ColumnCount = 3})
         grid.ActiveSheet.Cells(1, 1).Text = "230.5 V"
         Console.WriteLine("Grid image of its used cells: " & Spreads.getImage(grid).Size.ToString)
+
+        Dim progress As New frmProgressBar
+        progress.FormInit()
+        progress.Show()
+        Console.WriteLine("Progress dialog open: " & progress.Visible & ", indicator " & progress.OsProgressBar1.opt_ProgressType.ToString())
+        progress.Close()
     End Sub
 
 End Module
