@@ -79,7 +79,7 @@ Public Class oAuthClass
             ' Only scheme, host and port are kept; the refresh token endpoint is built from this
             ' value. A relative or malformed client_url throws UriFormatException from the
             ' constructor.
-            _baseCLientURI = uri.GetLeftPart(UriPartial.Authority)
+            _baseCLientURI = uri.GetLeftPart(UriPartial.Authority) & "/"
 
         End If
 
@@ -282,7 +282,7 @@ Public Class oAuthClass
 
                 ' Late-bound call: a form without a SetOAuthToken member throws and is skipped, so
                 ' one failing form never stops the rest from being updated.
-                child_form.SetOAuthToken(_currentToken)
+                child_form.SetOAuthToken = _currentToken
 
             Catch ex As Exception
 

@@ -1,0 +1,150 @@
+Public Class FilesAndLogsTests
+    Implements IDisposable
+
+    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "belmemex_files_" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_dir, True)
+    End Sub
+
+    ' The caller's own calibration file class.
+    Private Class StationCalFile
+        Inherits LocalCalibrationFile
+        Public Sub New(location As String)
+            MyBase.New(location, "station.cal")
+        End Sub
+        Public Overrides Function GetLastUpdateTime(serialID As String) As Date
+            Return CDate(GetCalFile().Tables("cal").Select("serial='" & serialID & "'")(0)("updated"))
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ZipThenUnzipGivesTheFilesBack()
+        Dim source As String = Path.Combine(_dir, "src")
+        Directory.CreateDirectory(source)
+        File.WriteAllText(Path.Combine(source, "a.txt"), "first file")
+        File.WriteAllBytes(Path.Combine(source, "b.bin"), New Byte() {0, 1, 2, 255})
+        Dim archive As String = Path.Combine(_dir, "out.zip")
+
+        FilesControl.Zip(source, archive)
+        FilesControl.Unzip(archive, Path.Combine(_dir, "back"))
+
+        Assert.Equal("first file", File.ReadAllText(Path.Combine(_dir, "back", "a.txt")))
+        Assert.Equal(New Byte() {0, 1, 2, 255}, File.ReadAllBytes(Path.Combine(_dir, "back", "b.bin")))
+    End Sub
+
+    <Fact>
+    Public Sub UnzipRefusesAnEntryOutsideTheFolder()
+        Dim archive As String = Path.Combine(_dir, "slip.zip")
+        Using zip As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(archive))
+            zip.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry("../escaped.txt"))
+            Dim bytes() As Byte = Text.Encoding.ASCII.GetBytes("out")
+            zip.Write(bytes, 0, bytes.Length)
+        End Using
+
+        Assert.Throws(Of IOException)(Sub() FilesControl.Unzip(archive, Path.Combine(_dir, "dest")))
+        Assert.False(File.Exists(Path.Combine(_dir, "escaped.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub CreateNewFolderAndClearFolder()
+        Dim folder As String = Path.Combine(_dir, "new")
+        Assert.True(FilesControl.CreateNewFolder(folder))
+        Assert.True(Directory.Exists(folder))
+        Assert.False(FilesControl.CreateNewFolder(folder))
+        ' Only the last level is made.
+        Assert.False(FilesControl.CreateNewFolder(Path.Combine(_dir, "missing", "child")))
+
+        File.WriteAllText(Path.Combine(folder, "x.txt"), "x")
+        Directory.CreateDirectory(Path.Combine(folder, "sub"))
+        File.WriteAllText(Path.Combine(folder, "sub", "y.txt"), "y")
+        Assert.True(FilesControl.ClearFolder(folder))
+        Assert.True(Directory.Exists(folder))
+        Assert.Empty(Directory.GetFileSystemEntries(folder))
+
+        Assert.True(FilesControl.ClearFolder(folder, True))
+        Assert.False(Directory.Exists(folder))
+        ' A missing folder is made unless it is to be deleted.
+        Assert.True(FilesControl.ClearFolder(folder))
+        Assert.True(Directory.Exists(folder))
+    End Sub
+
+    <Fact>
+    Public Sub LimitFolderKeepsTheNewestAndVersionsCompareByParts()
+        For i As Integer = 1 To 4
+            Dim name As String = Path.Combine(_dir, "log" & i & ".txt")
+            File.WriteAllText(name, "")
+            File.SetLastWriteTime(name, New Date(2024, 1, i))
+        Next
+        FilesControl.limitFolder(_dir, 2)
+        Assert.Equal({"log3.txt", "log4.txt"}, Directory.GetFiles(_dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
+
+        Assert.Equal(1, FilesControl.compareMCEGoldVersions("1.2.10", "1.2.9"))
+        Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
+        Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
+    End Sub
+
+    <Fact>
+    Public Sub ErrorLoggingWritesItsLogFiles()
+        Dim log_folder As String = Path.Combine(Directory.GetParent(Windows.Forms.Application.StartupPath).FullName, "UI", "log")
+        Dim name As String = "iface_" & Guid.NewGuid().ToString("N")
+
+        Assert.True(errorLogging.createLogSequence(name, "10:00:00:0000", "10:00:01:5000", "10:00:02:0000"))
+        Assert.True(errorLogging.createLogSequence(name, New InvalidOperationException("disk " & name)))
+
+        Dim texts = Directory.GetFiles(log_folder, Today.ToString("yyyy_MM_dd") & "*.log").Select(Function(f) File.ReadAllText(f)).ToList()
+        Assert.Contains(texts, Function(t) t.Contains("<Interface>" & name & "</Interface>") AndAlso t.Contains("<time_difference>00:00:01.5000000</time_difference>"))
+        Assert.Contains(texts, Function(t) t.Contains("<Message>disk " & name & "</Message>"))
+    End Sub
+
+    <Fact>
+    Public Sub SyncHistoryRoundTrip()
+        Dim file_path As String = Path.Combine(_dir, "history.xml")
+        Dim up As String = "", down As String = "", clear As String = ""
+
+        synchHistory.getSyncHistory(file_path, up, down, clear)
+        Assert.Equal({"-", "-", "-"}, {up, down, clear})
+
+        Assert.True(synchHistory.setSyncHistory(file_path, "2024-01-01 10:00", "-", "2024-01-03 09:00"))
+        ' "-" leaves a field as it is.
+        Assert.True(synchHistory.setSyncHistory(file_path, "-", "2024-01-02 11:00", "-"))
+        synchHistory.getSyncHistory(file_path, up, down, clear)
+        Assert.Equal({"2024-01-01 10:00", "2024-01-02 11:00", "2024-01-03 09:00"}, {up, down, clear})
+    End Sub
+
+    <Fact>
+    Public Sub EnterpriseOverrideReadsItsList()
+        Directory.CreateDirectory(Path.Combine(_dir, "Req"))
+        Dim list As String = "<companies><company><id>E-1</id></company><company><id>O'Neil</id></company></companies>"
+        Assert.True(General.WriteEncodedXMLFile(list, Path.Combine(_dir, "Req", "companies.ovr")))
+
+        enterpriseOverride.initialize(_dir)
+        Assert.True(enterpriseOverride.isIDAEnterpriseOverride("E-1"))
+        Assert.True(enterpriseOverride.isIDAEnterpriseOverride("O'Neil"))
+        Assert.False(enterpriseOverride.isIDAEnterpriseOverride("E-2"))
+
+        enterpriseOverride.initialize(Path.Combine(_dir, "none"))
+        Assert.False(enterpriseOverride.isIDAEnterpriseOverride("E-1"))
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationFileSavesAndReads()
+        Dim cal As New StationCalFile(_dir)
+        Assert.Null(cal.GetCalFile())
+
+        Dim ds As New DataSet("calibration")
+        Dim table As DataTable = ds.Tables.Add("cal")
+        table.Columns.Add("serial")
+        table.Columns.Add("updated")
+        table.Rows.Add("S-7", "2024-05-06T07:08:09")
+        cal.SaveCalFile(ds)
+
+        Assert.Equal("S-7", cal.GetCalFile().Tables("cal").Rows(0)("serial"))
+        Assert.Equal(New Date(2024, 5, 6, 7, 8, 9), cal.GetLastUpdateTime("S-7"))
+    End Sub
+
+End Class
