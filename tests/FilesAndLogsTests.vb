@@ -88,18 +88,50 @@ Public Class FilesAndLogsTests
         Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
     End Sub
 
+    ' errorLogging writes in UI/log beside the folder of the running program. The test host sits in
+    ' the SDK, so a small program made here in a temp folder makes the calls as a caller would.
     <Fact>
     Public Sub ErrorLoggingWritesItsLogFiles()
-        Dim log_folder As String = Path.Combine(Directory.GetParent(Windows.Forms.Application.StartupPath).FullName, "UI", "log")
-        Dim name As String = "iface_" & Guid.NewGuid().ToString("N")
+        Dim app_dir As String = Path.Combine(_dir, "app")
+        Dim start As New ProcessStartInfo("mono", """" & WriteLogCaller(app_dir) & """ iface_1") With {.UseShellExecute = False}
+        start.EnvironmentVariables("MONO_PATH") = AppDomain.CurrentDomain.BaseDirectory
+        Using caller As Process = Process.Start(start)
+            Assert.True(caller.WaitForExit(60000))
+            Assert.Equal(1, caller.ExitCode)
+        End Using
 
-        Assert.True(errorLogging.createLogSequence(name, "10:00:00:0000", "10:00:01:5000", "10:00:02:0000"))
-        Assert.True(errorLogging.createLogSequence(name, New InvalidOperationException("disk " & name)))
-
-        Dim texts = Directory.GetFiles(log_folder, Today.ToString("yyyy_MM_dd") & "*.log").Select(Function(f) File.ReadAllText(f)).ToList()
-        Assert.Contains(texts, Function(t) t.Contains("<Interface>" & name & "</Interface>") AndAlso t.Contains("<time_difference>00:00:01.5000000</time_difference>"))
-        Assert.Contains(texts, Function(t) t.Contains("<Message>disk " & name & "</Message>"))
+        Dim texts = Directory.GetFiles(Path.Combine(_dir, "UI", "log")).Select(Function(f) File.ReadAllText(f)).ToList()
+        Assert.Contains(texts, Function(t) t.Contains("<Interface>iface_1</Interface>") AndAlso t.Contains("<time_difference>00:00:01.5000000</time_difference>"))
+        Assert.Contains(texts, Function(t) t.Contains("<Message>disk full</Message>"))
     End Sub
+
+    ' Emits logcaller.exe: createLogSequence(args(0), start, end, decompress) and then
+    ' createLogSequence(args(0), New InvalidOperationException("disk full")), whose answer is the exit code.
+    Private Shared Function WriteLogCaller(ByVal app_dir As String) As String
+        Directory.CreateDirectory(app_dir)
+        Dim builder = AppDomain.CurrentDomain.DefineDynamicAssembly(New Reflection.AssemblyName("logcaller"), Reflection.Emit.AssemblyBuilderAccess.Save, app_dir)
+        Dim program = builder.DefineDynamicModule("logcaller", "logcaller.exe").DefineType("LogCaller", Reflection.TypeAttributes.Public)
+        Dim main = program.DefineMethod("Main", Reflection.MethodAttributes.Public Or Reflection.MethodAttributes.Static, GetType(Integer), {GetType(String())})
+        Dim il = main.GetILGenerator()
+        Dim ex_local = il.DeclareLocal(GetType(Exception))
+        il.Emit(Reflection.Emit.OpCodes.Ldarg_0) : il.Emit(Reflection.Emit.OpCodes.Ldc_I4_0) : il.Emit(Reflection.Emit.OpCodes.Ldelem_Ref)
+        For Each time As String In {"10:00:00:0000", "10:00:01:5000", "10:00:02:0000"}
+            il.Emit(Reflection.Emit.OpCodes.Ldstr, time)
+        Next
+        il.Emit(Reflection.Emit.OpCodes.Call, GetType(errorLogging).GetMethod("createLogSequence", {GetType(String), GetType(String), GetType(String), GetType(String)}))
+        il.Emit(Reflection.Emit.OpCodes.Pop)
+        il.Emit(Reflection.Emit.OpCodes.Ldstr, "disk full")
+        il.Emit(Reflection.Emit.OpCodes.Newobj, GetType(InvalidOperationException).GetConstructor({GetType(String)}))
+        il.Emit(Reflection.Emit.OpCodes.Stloc, ex_local)
+        il.Emit(Reflection.Emit.OpCodes.Ldarg_0) : il.Emit(Reflection.Emit.OpCodes.Ldc_I4_0) : il.Emit(Reflection.Emit.OpCodes.Ldelem_Ref)
+        il.Emit(Reflection.Emit.OpCodes.Ldloca, ex_local)
+        il.Emit(Reflection.Emit.OpCodes.Call, GetType(errorLogging).GetMethod("createLogSequence", {GetType(String), GetType(Exception).MakeByRefType()}))
+        il.Emit(Reflection.Emit.OpCodes.Ret)
+        program.CreateType()
+        builder.SetEntryPoint(main)
+        builder.Save("logcaller.exe")
+        Return Path.Combine(app_dir, "logcaller.exe")
+    End Function
 
     <Fact>
     Public Sub SyncHistoryRoundTrip()
