@@ -115,12 +115,12 @@ Public MustInherit Class HttpStandIn
         Loop
 
         Dim address As Uri
-        If Uri.TryCreate(request.Target, UriKind.Absolute, address) Then
-            request.Host = address.Host
-        Else
+        If request.Target.StartsWith("/") Then
             address = New Uri("http://" & request.Header("Host") & request.Target)
-            request.Host = address.Host
+        Else
+            address = New Uri(request.Target)
         End If
+        request.Host = address.Host
         request.Path = address.AbsolutePath
         request.Query = Web.HttpUtility.ParseQueryString(address.Query)
 
