@@ -249,7 +249,7 @@ Public Class x509Encryption
             Throw New SecurityFault("Message Requirements could not be satisfied.")
         End If
         '' Create the EncryptedDataelement and add it to the Security elements collection
-        Dim data As New EncryptedData(serverToken)
+        Dim data As New Microsoft.Web.Services3.Security.EncryptedData(serverToken)
         security_token.Elements.Add(data)
     End Sub
 
