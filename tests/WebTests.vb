@@ -40,6 +40,53 @@ Public Class WebTests
         Return Base64Url(header) & "." & Base64Url(payload) & ".c2ln"
     End Function
 
+    Private Shared Function SoapClient(ByVal port As Integer, ByVal compressed As Boolean) As clsISOAP
+        Dim soap As New clsISOAP()
+        soap.setWebAddress = "http://127.0.0.1:" & port & "/service.asmx"
+        soap.setLocation = AppDomain.CurrentDomain.BaseDirectory
+        soap.setCompression = compressed
+        Return soap
+    End Function
+
+    <Theory, InlineData(False), InlineData(True)>
+    Public Sub SoapRequestRoundTripsThroughTheService(ByVal compressed As Boolean)
+        Dim port As Integer = FreePort()
+        Dim client_key() As Byte = AES_Encryption.GenerateEncryptionKey(1)
+        Dim server_key() As Byte = AES_Encryption.GenerateEncryptionKey(1)
+        Using service As New WebServices.ProductWebService(port, client_key, server_key, ConnectionToken.security_mode.x509_encryption, "s1;t1")
+            Dim soap As clsISOAP = SoapClient(port, compressed)
+            soap.setSecurityEncodingMode = clsISOAP.security_mode.x509_encryption
+            soap.setAESKey = client_key
+            soap.setServerAESKey = server_key
+            Dim request As New Xml.XmlDocument
+            request.LoadXml("<belmemex_interface><getTableDataList_req><param sTablesName='site' whereFilter=""where a&lt;&gt;'b'""/></getTableDataList_req></belmemex_interface>")
+
+            Dim answer As Xml.XmlDocument = soap.WSProcessWithX64("getTableDataList", request, "", "s1;t1")
+            Assert.Equal("site", answer.SelectSingleNode("/getTableDataList_ack/param/sTablesName").InnerText)
+            Assert.Equal("where a<>'b'", answer.SelectSingleNode("/getTableDataList_ack/param/whereFilter").InnerText)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SoapRefusalsComeBackAsErrors()
+        Dim port As Integer = FreePort()
+        Dim key() As Byte = AES_Encryption.GenerateEncryptionKey(1)
+        Using service As New WebServices.ProductWebService(port, key, key, ConnectionToken.security_mode.none, "s1;t1")
+            Dim soap As clsISOAP = SoapClient(port, False)
+            Dim error_text As String = ""
+            ' A method the service doesn't serve answers with a SOAP fault.
+            Assert.Equal("-2", soap.getSoapRequest("getFaultZones", {"xParameterXMLB64", "isCompressed", "sections"}, {"", "0", "s1;t1"}, error_text))
+            Assert.Contains("(500)", error_text)
+
+            ' So does a stale session token.
+            Dim request As New Xml.XmlDocument
+            request.LoadXml("<belmemex_interface><asset_req><param id='7'/></asset_req></belmemex_interface>")
+            Dim refused As Exception = Assert.Throws(Of Exception)(Function() soap.WSProcessWithX64("getList", request, "", "s1;old"))
+            Assert.StartsWith("SOAP Request Failed", refused.Message)
+            Assert.Equal("7", soap.WSProcessWithX64("getList", request, "", "s1;t1").SelectSingleNode("//param/id").InnerText)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub RunAPICallReturnsTheDecodedBodyAndStoresTheNewToken()
         Dim port As Integer = FreePort()
