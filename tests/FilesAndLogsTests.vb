@@ -74,7 +74,7 @@ Public Class FilesAndLogsTests
     End Sub
 
     <Fact>
-    Public Sub LimitFolderKeepsTheNewestAndVersionsCompareByParts()
+    Public Sub FolderLimitsVersionOrderAndFreeSpace()
         For i As Integer = 1 To 4
             Dim name As String = Path.Combine(_dir, "log" & i & ".txt")
             File.WriteAllText(name, "")
@@ -86,6 +86,9 @@ Public Class FilesAndLogsTests
         Assert.Equal(1, FilesControl.compareMCEGoldVersions("1.2.10", "1.2.9"))
         Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
         Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
+
+        Assert.True(FilesControl.getAvailableSpaceInDrives(Path.GetPathRoot(_dir)) > 0)
+        Assert.Equal(-1L, FilesControl.getAvailableSpaceInDrives("no such drive"))
     End Sub
 
     ' errorLogging writes in UI/log beside the folder of the running program. The test host sits in

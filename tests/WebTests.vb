@@ -1,4 +1,5 @@
-' The caller's data-access object, as webAPIInterfaces.runAPICall reads it.
+' The caller's data-access object, as webAPIInterfaces.runAPICall reads it (the tests run it
+' without x509 security, so it holds no server certificate).
 Public Class WebTestsPdl
     Public connectToken As ConnectionToken
     Public getAESKey() As Byte
