@@ -606,7 +606,7 @@ Partial Public Class clsDBUpdate
                         ' finished row no longer matches the where clause on a later run. Up to
                         ' twice the processor count of these statements run at once, e.g. 8 on
                         ' four cores.
-                        sqlstmt_3 = "update belmemex_agent set data_value = $v{data_value_old}, data_value_old=null, gmt_last_updated='" & transaction_time & "', last_upd_db_site='000003F0066FD34F', last_upd_db_id='" & agent_id_piece & "' where agent_id = '" & tmp_row("agent_id").ToString & "'"
+                        sqlstmt_3 = "update belmemex_agent set data_value = data_value_old, data_value_old=null, gmt_last_updated='" & transaction_time & "', last_upd_db_site='000003F0066FD34F', last_upd_db_id='" & agent_id_piece & "' where agent_id = '" & tmp_row("agent_id").ToString & "'"
 
                         If Not ExecuteNonQuery(sqlstmt_3, status_3) Then
                             failed_count = failed_count + 1

@@ -213,49 +213,7 @@ Partial Public Class clsDBUpdate
             ' Entries run concurrently in any order. An exception thrown inside the body reaches
             ' the outer Catch wrapped in an AggregateException.
             Dim result As ParallelLoopResult =
-                Parallel.ForEach(tableList, po,
-                    Sub(row As String, state As ParallelLoopState)
-                        Dim parts As String() = row.Split(";")
-
-                        Dim tableName As String = parts(0)
-                        Dim ColumnName As String = parts(1)
-
-                        Dim d_tag_ident As Integer? = getNextValue("agent_uuid")
-                        ' Contains is case-sensitive, so only the first list entry,
-                        ' "BelmeMex_agent", gets ident 0. "BelmeMex_logon_agent" does not contain
-                        ' that substring.
-                        If tableName.Contains("BelmeMex_agent") Then
-                            d_tag_ident = 0
-                        End If
-
-                        Dim d_site As Integer? = getNextValue("last_upd_db_site")
-
-                        ' If either counter value is missing, this table is skipped without any
-                        ' log entry.
-                        If d_tag_ident Is Nothing Then
-                            GoTo NextTable
-                        ElseIf d_site Is Nothing Then
-                            GoTo NextTable
-                        End If
-
-                        ' The legacy ID is the two-digit site, a literal "1-", then the ten-digit
-                        ' ident. For example, site 3 and ident 42 give "031-0000000042". Rows are
-                        ' matched on that exact string.
-                        Dim s_tag_ident As String = d_tag_ident.ToString.PadLeft(10, "0")
-                        Dim s_site As String = d_site.ToString.PadLeft(2, "0")
-                        Dim s_full As String = s_site & "1-" & s_tag_ident
-                        ' A fresh GUID is made for each table entry, so the same legacy ID gets a
-                        ' different GUID in each table listed.
-                        Dim new_guid As Guid = System.Guid.NewGuid()
-
-                        Dim tmp_sql As String = "UPDATE " & tableName & " SET " & ColumnName & "='" & new_guid.ToString & "' WHERE " & ColumnName & " = '" & s_full & "'"
-                        Dim tmp_err_string As String = ""
-                        ' SQL errors for one table go into tmp_err_string, which is never read, so
-                        ' they do not affect the result or the log.
-                        ExecuteNonQuery(tmp_sql, tmp_err_string)
-
-NextTable:
-                    End Sub)
+                Parallel.ForEach(tableList, po, AddressOf New AgentGuidTableUpdater(Nothing) With {.tableNames = tableList, .progress = New AgentGuidProgress(Nothing) With {.totalCount = total_count, .agentData = ds, .owner = Me}}.UpdateTable)
 
 WriteTime:
             If (log_string <> "") Then log_string &= "     - " & Me.getTimeLapse(t_delta) & System.Environment.NewLine

@@ -143,7 +143,7 @@ Partial Public Class clsDBUpdate
                                     Application.DoEvents()
                                 End If
                             Case "segment_drive_belmemex_as_type_id_catchup"
-                                If Not segmentDriveBelmemexAsTypeCatchup(status_label, log_string, "") Then
+                                If Not segmentDriveBelmemexAsTypeCatchup(status_label, "", log_string) Then
                                     Return False
                                 End If
                             Case "asset_drive_nameplate_catchup"

@@ -221,6 +221,7 @@ Partial Public Class clsDBUpdate
                 Return True
             End If
 
+            Dim message_updater As New MessageUuidUpdater(Nothing) With {.totalCount = db_bucket, .sourceName = site_status, .tableNames = msg_uudi_tables, .columnNames = msg_uudi_columns, .owner = Me}
             Do
                 If IsNetworkMode Or IsUtilityMode Then 'Check if a parent form has sent the stop process flag
                     If checkIfParentWantsToStopProcess() Then
@@ -238,9 +239,7 @@ Partial Public Class clsDBUpdate
                 Dim options As ParallelOptions = New ParallelOptions() With {
                     .MaxDegreeOfParallelism = Environment.ProcessorCount * 2
                 }
-                Dim po As ParallelLoopResult = Parallel.ForEach(tableRows, options, Sub(row As DataRow, state As ParallelLoopState)
-
-                                                                                    End Sub)
+                Dim po As ParallelLoopResult = Parallel.ForEach(tableRows, options, AddressOf message_updater.UpdateMessageRow)
                 If po.IsCompleted = True Then
                     Dim test As String = ""
                 Else

@@ -176,10 +176,8 @@ Partial Public Class clsDBUpdate
                     ' twice the processor count (16 on an 8-core machine). Parallel.For
                     ' returns only when all of them are done, so the next asset never overlaps
                     ' this one.
-                    Parallel.For(0, arrayUpdateTbl.Length, New ParallelOptions With {.MaxDegreeOfParallelism = Environment.ProcessorCount * 2},
-                          Sub(y As Integer, loop_state As ParallelLoopState)
-                              updateTable(arrayUpdateTbl(y), arrayUpdateCol(y), asset_uuid, data_row("asset_id").ToString, data_row("asset_org_site").ToString)
-                          End Sub)
+                    Dim asset_updater As New AssetUuidTableUpdater(Nothing) With {.assetUuid = asset_uuid, .context = New AssetUuidContext(Nothing) With {.tableNames = arrayUpdateTbl, .columnNames = arrayUpdateCol, .assetRow = data_row, .owner = Me}}
+                    Parallel.For(0, arrayUpdateTbl.Length, New ParallelOptions With {.MaxDegreeOfParallelism = Environment.ProcessorCount * 2}, AddressOf asset_updater.UpdateTable)
 
                     If Me.IsNetworkMode Or Me.IsUtilityMode Then
                         If checkIfParentWantsToStopProcess() Then
@@ -304,6 +302,7 @@ Partial Public Class clsDBUpdate
                 Return True
             End If
 
+            Dim meas_loc_updater As New MeasLocUuidUpdater(Nothing) With {.currentIndex = row_ctr, .totalCount = total_rows, .sourceName = site_status, .tableNames = arrayUpdateTbl, .columnNames = arrayUpdateCol, .owner = Me}
             Do
                 If Me.IsNetworkMode Or Me.IsUtilityMode Then
                     If checkIfParentWantsToStopProcess() Then
@@ -327,14 +326,7 @@ Partial Public Class clsDBUpdate
 
                 ' Rows of one page run in parallel, and the tables of a single row run one
                 ' after another. Select() hands over an array of the page's rows.
-                Parallel.ForEach(data_set.Tables(0).Select(), New ParallelOptions With {.MaxDegreeOfParallelism = Environment.ProcessorCount * 2}, Sub(row As DataRow, loop_state As ParallelLoopState)
-                                                                                                                                                       Dim meas_loc_uuid As Guid
-                                                                                                                                                       Dim loop_idx As Integer = 0
-
-                                                                                                                                                       For loop_idx = 0 To arrayUpdateTbl.Length - 1
-                                                                                                                                                           updateMeasLocTable(arrayUpdateTbl(loop_idx), arrayUpdateCol(loop_idx), row("meas_loc_id"), row("meas_loc_site"), meas_loc_uuid)
-                                                                                                                                                       Next
-                                                                                                                                                   End Sub)
+                Parallel.ForEach(data_set.Tables(0).Select(), New ParallelOptions With {.MaxDegreeOfParallelism = Environment.ProcessorCount * 2}, AddressOf meas_loc_updater.UpdateMeasLocRow)
 
                 If Me.IsNetworkMode Or Me.IsUtilityMode Then
                     If checkIfParentWantsToStopProcess() Then
@@ -435,6 +427,7 @@ Partial Public Class clsDBUpdate
                 Return True
             End If
 
+            Dim segment_updater As New SegmentUuidUpdater(Nothing) With {.currentIndex = row_ctr, .totalCount = total_rows, .sourceName = site_status, .gmtLastUpdated = cutoffDateString, .tableNames = arrayUpdateTbl, .columnNames = arrayUpdateCol, .owner = Me}
             Do
                 If Me.IsNetworkMode Or Me.IsUtilityMode Then
                     If checkIfParentWantsToStopProcess() Then
@@ -458,15 +451,7 @@ Partial Public Class clsDBUpdate
 
                 stop_index = stop_index + idx_range
 
-                Parallel.ForEach(data_set.Tables(0).Select(), New ParallelOptions With {.MaxDegreeOfParallelism = Environment.ProcessorCount * 2}, Sub(row As DataRow, loop_state As ParallelLoopState)
-                                                                                                                                                       Dim segment_uuid As Guid
-                                                                                                                                                       Dim loop_idx As Integer = 0
-
-                                                                                                                                                       For loop_idx = 0 To arrayUpdateTbl.Length - 1
-
-                                                                                                                                                           updateSegmentTable(arrayUpdateTbl(loop_idx), arrayUpdateCol(loop_idx), row("segment_id"), row("segment_site"), segment_uuid)
-                                                                                                                                                       Next
-                                                                                                                                                   End Sub)
+                Parallel.ForEach(data_set.Tables(0).Select(), New ParallelOptions With {.MaxDegreeOfParallelism = Environment.ProcessorCount * 2}, AddressOf segment_updater.UpdateSegmentRow)
 
                 If Me.IsNetworkMode Or Me.IsUtilityMode Then
                     If checkIfParentWantsToStopProcess() Then

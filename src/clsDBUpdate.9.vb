@@ -390,8 +390,7 @@ Partial Public Class clsDBUpdate
         Parallel.ForEach(
             temp_dst.Tables(0).Select(),
             New ParallelOptions() With {.MaxDegreeOfParallelism = max_concurrent_threads},
-            Sub(asset_data_row As DataRow, loop_state As ParallelLoopState)
-            End Sub)
+            AddressOf New AssetReferenceCatchup With {.assetTypes = ref_belmemex_dataset, .totalCount = asset_count, .errorLog = log_string, .testLocationInfo = gmt_last_updated, .owner = Me}.CatchupAssetRow)
 
                 If results.IsCompleted Then
                     Dim end_end As String = ""
@@ -552,8 +551,7 @@ Partial Public Class clsDBUpdate
         Parallel.ForEach(
             temp_dst.Tables(0).Select(),
             New ParallelOptions() With {.MaxDegreeOfParallelism = max_concurrent_threads},
-            Sub(asset_data_row As DataRow, loop_state As ParallelLoopState)
-            End Sub)
+            AddressOf New AssetNameplateCatchup With {.assetTypes = ref_belmemex_dataset, .totalCount = asset_count, .errorLog = log_string, .owner = Me}.CatchupAssetRow)
 
                 If results.IsCompleted Then
                     Dim end_end As String = ""
@@ -616,8 +614,7 @@ Partial Public Class clsDBUpdate
         Parallel.ForEach(
             temp_dst.Tables(0).Select(),
             New ParallelOptions() With {.MaxDegreeOfParallelism = max_concurrent_threads},
-            Sub(asset_data_row As DataRow, loop_state As ParallelLoopState)
-            End Sub)
+            AddressOf New SynchGenReferenceCatchup With {.assetTypes = ref_belmemex_dataset, .totalCount = asset_count, .errorLog = log_string, .owner = Me}.CatchupAssetRow)
 
                 If results.IsCompleted Then
                     Dim end_end As String = ""
