@@ -154,4 +154,21 @@ Public Class DBUpdateTests
         Assert.True(watch.Elapsed.TotalSeconds < 10, watch.Elapsed.ToString())
     End Sub
 
+    <Fact>
+    Public Sub TrafficRecordConnectsToTheTokensServerAndKeepsFailuresInside()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim accepted = listener.AcceptTcpClientAsync()
+        Dim token As New ConnectionToken(ConnectionToken.connectionType.sqlAuthentication, "sa", "pw", "127.0.0.1", "stock", False,
+                                         CType(listener.LocalEndpoint, IPEndPoint).Port.ToString(), timeout_in_seconds:=1)
+        Try
+            ' The listener takes the connection but never answers as SQL Server does.
+            dbCComTrafficTracking.addOutgoingEntry(token, 1, "000003F0066FD34F", 7, "tester", "2024-01-01T00:00:00", 2048)
+            Assert.True(accepted.Wait(5000))
+            accepted.Result.Close()
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
 End Class
