@@ -38,7 +38,7 @@ Partial Public Class clsDBUpdate
             result = False
 
         Finally
-            If aCmd.Connection.State = ConnectionState.Open Then aCmd.Connection.Close()
+            If aCmd.Connection IsNot Nothing AndAlso aCmd.Connection.State = ConnectionState.Open Then aCmd.Connection.Close()
         End Try
 
         Return result
@@ -76,7 +76,7 @@ Partial Public Class clsDBUpdate
             Throw ex
 
         Finally
-            If cmd.Connection.State = ConnectionState.Open Then cmd.Connection.Close()
+            If cmd.Connection IsNot Nothing AndAlso cmd.Connection.State = ConnectionState.Open Then cmd.Connection.Close()
         End Try
 
         Return ds

@@ -143,6 +143,17 @@ Public Class DBUpdateTests
     End Sub
 
     <Fact>
+    Public Sub TableAccessReportsAnUnusableConnectionInTheLog()
+        Dim updater = newUpdater()
+        Dim log As String = ""
+        Assert.False(updater.ExecuteNonQuery("delete from asset", log))
+        Assert.NotEqual("", log)
+        log = ""
+        Assert.Throws(Of ArgumentException)(Function() updater.ExecuteSelectQuery("select * from asset", "asset", log))
+        Assert.NotEqual("", log)
+    End Sub
+
+    <Fact>
     Public Sub SMOInterfaceFailsFastWithoutASqlServer()
         Dim watch = Stopwatch.StartNew()
         Dim smo As New SQLSMO_Interface
