@@ -1,0 +1,542 @@
+' Jobs 1-3, 5-9, 12, 16 and 17 of JOBS.md, called the way a calling program calls General and its kin.
+Public Class DataConversionTests
+
+    Private Shared Function TempFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "dct_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    Private Shared Function ChannelTable(ParamArray rows()() As Object) As DataTable
+        Dim t As New DataTable("q_belmemex_channel_items")
+        t.Columns.Add("physical_channel")
+        t.Columns.Add("application_type")
+        t.Columns.Add("belmemex_as_sect_id")
+        For Each r In rows
+            t.Rows.Add(r)
+        Next
+        Return t
+    End Function
+
+    Private Shared Function TestSetup(inrush As String) As DataSet
+        Dim ds As New DataSet
+        Dim t As DataTable = ds.Tables.Add("q_belmemex_ts_channel_num_data_by_channel")
+        t.Columns.Add("data_type")
+        t.Columns.Add("data_value")
+        If inrush IsNot Nothing Then t.Rows.Add("[007] SCM Inrush Input", inrush)
+        Return ds
+    End Function
+
+    ' ---- job 1: IEEE-754 bytes -------------------------------------------------------------
+
+    <Fact>
+    Public Sub Job1_NumberToieeeWritesLittleEndianSingleLayout()
+        ' 0.15625 = 0x3E200000 (the halving loop), -2.5 = 0xC0200000 (sign and doubling loop), 0 is the zero path.
+        Dim b(3) As Byte
+        General.NumberToieee(0.15625F, b)
+        Assert.Equal(New Byte() {0, 0, &H20, &H3E}, b)
+        General.NumberToieee(-2.5F, b)
+        Assert.Equal(New Byte() {0, 0, &H20, &HC0}, b)
+        General.NumberToieee(0F, b)
+        Assert.Equal(New Byte() {0, 0, 0, 0}, b)
+        Assert.Equal(CStr(-2.5), General.IEEEtoNumber(New Byte() {0, 0, &H20, &HC0}))
+        Dim ints() As Integer = Nothing
+        General.BinarytoIEEEInt32(New Byte() {0, 0, &H20, &HC0, 0, 0, &H40, &H40}, ints)
+        Assert.Equal(New Integer() {-2, 3}, ints)
+        Dim raw() As Byte = Nothing
+        General.IEEEDoubletoBinary(New Double() {0.15625}, raw)
+        Dim dbl() As Double = Nothing
+        General.BinarytoIEEEDouble(raw, dbl)
+        Assert.Equal(New Double() {0.15625}, dbl)
+    End Sub
+
+    ' ---- job 2: file and path helpers -------------------------------------------------------
+
+    <Fact>
+    Public Sub Job2_FileBytesParentFolderAndNames()
+        Dim folder As String = TempFolder()
+        Dim file As String = Path.Combine(folder, "cal.bin")
+        IO.File.WriteAllBytes(file, New Byte() {1, 2, 3, 250})
+        Assert.Equal(New Byte() {1, 2, 3, 250}, General.filetoBinary(file))
+        Assert.Equal(New Byte() {1, 2, 3, 250}, General.binaryFromFile(file))
+        Assert.Equal(folder, General.getParentFolderName(file))
+        Assert.True(General.isValidFileName("motor_01.xml"))
+        Assert.Equal("ab.txt", General.RemoveIllegalFilePaths("a/b.txt"))
+    End Sub
+
+    <Fact>
+    Public Sub Job2_EmptyAndMissingFilesAndBadNames()
+        Dim folder As String = TempFolder()
+        Dim empty As String = Path.Combine(folder, "empty.bin")
+        IO.File.WriteAllBytes(empty, New Byte() {})
+        Assert.Empty(General.filetoBinary(empty))
+        Assert.Empty(General.binaryFromFile(empty))
+        Assert.Throws(Of FileNotFoundException)(Function() General.filetoBinary(Path.Combine(folder, "none.bin")))
+        Assert.Throws(Of FileNotFoundException)(Function() General.binaryFromFile(Path.Combine(folder, "none.bin")))
+        ' The apostrophe, the 58-62 range, control characters and codes above 126 are refused; Nothing is False.
+        For Each bad As String In {"it's", "a:b", "a>b", "a" & ChrW(9), "caf" & ChrW(233)}
+            Assert.False(General.isValidFileName(bad), bad)
+        Next
+        Assert.False(General.isValidFileName(Nothing))
+    End Sub
+
+    ' ---- job 3: copying, selecting, stripping -----------------------------------------------
+
+    Private Shared Function Motors() As DataTable
+        Dim t As New DataTable("motor")
+        t.Columns.Add("id", GetType(Integer))
+        t.Columns.Add("name")
+        t.Columns.Add("site")
+        t.PrimaryKey = {t.Columns("id")}
+        t.Rows.Add(1, "pump", "north")
+        t.Rows.Add(2, "fan", DBNull.Value)
+        t.Rows.Add(3, "mill", "north")
+        t.AcceptChanges()
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub Job3_CopySelectReverseStripAndDistinct()
+        Dim t As DataTable = Motors()
+        Dim whole As DataSet = General.copyTableToNewDataset(t, "copy")
+        Assert.Equal(3, whole.Tables("motor").Rows.Count)
+        Dim sel As DataSet = General.copySelectionToNewDataset(t, "id > 1", "sel")
+        Assert.Equal(New Object() {2, 3}, sel.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("id")).ToArray())
+        Assert.Equal(DataRowState.Unchanged, sel.Tables(0).Rows(0).RowState)
+        t.PrimaryKey = Nothing
+        General.reverseTable(t)
+        Assert.Equal(New Object() {"mill", "fan", "pump"}, t.Rows.Cast(Of DataRow).Select(Function(r) r("name")).ToArray())
+        Dim ds As New DataSet
+        ds.Tables.Add(t)
+        General.stripDBNulls(ds)
+        Assert.Equal("", t.Select("id = 2")(0)("site"))
+        Dim sites As DataTable = General.SelectDistinct_fromDatatable(t, "site")
+        Assert.Equal(New Object() {"", "north"}, sites.Rows.Cast(Of DataRow).Select(Function(r) r("site")).ToArray())
+        Dim defaults As New DataSet
+        defaults.Tables.Add(Motors())
+        Dim user As New DataSet
+        user.Tables.Add(Motors().Clone())
+        DatasetDataPopulateHelper.IterateAndFill(defaults, user)
+        Assert.Equal(3, user.Tables("motor").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Job3_ChangesSelectionsAndMatchedCopiesFollowTheirRules()
+        Dim t As DataTable = Motors()
+        ' No changes: the empty dataset keeps its name; a bad filter gives the default name.
+        Dim none As DataSet = General.copyTableChangesToNewDataset(t, "chg")
+        Assert.Equal("chg", none.DataSetName)
+        Assert.Equal(0, none.Tables.Count)
+        t.Rows(0)("name") = "pump2"
+        Assert.Equal(1, General.copyTableChangesToNewDataset(t).Tables(0).Rows.Count)
+        Dim bad As DataSet = General.copySelectionToNewDataset(t, "id >>> 1", "sel")
+        Assert.Equal("NewDataSet", bad.DataSetName)
+        Assert.Equal(0, General.copySelectionToNewDataset(t, "id > 9").Tables.Count)
+        ' copySelectionToTable updates a row whose key exists and adds the others.
+        Dim target As DataTable = Motors()
+        Dim src As DataTable = Motors()
+        src.Rows(0)("name") = "pump-new"
+        src.Rows.Add(4, "kiln", "south")
+        General.copySelectionToTable("id = 1 or id = 4", src, target)
+        Assert.Equal(4, target.Rows.Count)
+        Assert.Equal("pump-new", target.Rows.Find(1)("name"))
+        ' copyToTableWhereColumnsMatch copies shared columns to rows matching on a key column.
+        Dim names As New DataTable("n")
+        names.Columns.Add("ID", GetType(Integer))
+        names.Columns.Add("name")
+        names.Rows.Add(3, "mill-renamed")
+        General.copyToTableWhereColumnsMatch(New String() {"id"}, names, target)
+        Assert.Equal("mill-renamed", target.Rows.Find(3)("name"))
+        Assert.Equal("north", target.Rows.Find(3)("site"))
+        ' copyDataRow gives a detached copy.
+        Dim copy As DataRow = General.copyDataRow(target.Rows.Find(3))
+        Assert.Equal(DataRowState.Detached, copy.RowState)
+        Assert.Equal("mill-renamed", copy("name"))
+    End Sub
+
+    <Fact>
+    Public Sub Job3_FillHelperFillsNullsByPositionAndKeepsDefaultsForAbsentValues()
+        Dim defaults As New DataSet
+        defaults.Tables.Add(Motors())
+        Dim user As New DataSet
+        Dim u As DataTable = Motors()
+        u.Rows(1)("name") = DBNull.Value
+        u.Rows(0)("site") = "east"
+        user.Tables.Add(u)
+        DatasetDataPopulateHelper.IterateAndFill(defaults, user)
+        Assert.Equal("fan", u.Rows(1)("name"))
+        Assert.Equal("east", u.Rows(0)("site"))
+        Dim kept As String = "keep"
+        Dim row As DataRow = u.Rows(1)
+        row("site") = DBNull.Value
+        DatasetDataPopulateHelper.SetValueIfExisting(row, "site", kept)
+        DatasetDataPopulateHelper.SetValueIfExisting(row, "no_such_column", kept)
+        Assert.Equal("keep", kept)
+        Dim ticks As New TimeSpan(0)
+        Dim tt As New DataTable
+        tt.Columns.Add("t")
+        tt.Rows.Add("600000000")
+        DatasetDataPopulateHelper.SetValueIfExisting(tt.Rows(0), "t", ticks)
+        Assert.Equal(TimeSpan.FromMinutes(1), ticks)
+    End Sub
+
+    ' ---- job 5: XML and DataSet --------------------------------------------------------------
+
+    <Fact>
+    Public Sub Job5_XmlViewsTransformReadFileAndInnerDataSet()
+        Dim ds As New BelmemexDataset("plant")
+        Dim t As DataTable = ds.Tables.Add("motor")
+        t.Columns.Add("id")
+        t.Columns.Add("kw")
+        t.Rows.Add("7", "55")
+        Dim nl As String = ControlChars.CrLf
+        Assert.Equal("<plant>" & nl & "  <motor>" & nl & "    <id>7</id>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl & "</plant>" & nl, ds.GetXml())
+        Assert.Equal("  <motor>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl, ds.GetXml("motor", "kw"))
+        Assert.Equal(General.getRowXML(t.Rows(0)), ds.GetXml("motor", 0))
+        Assert.Null(ds.GetXml("motor", 5))
+
+        Dim def As New DataSet
+        Dim map As DataTable = def.Tables.Add("motor")
+        map.Columns.Add("name")
+        map.Columns.Add("column")
+        map.Rows.Add("kw", "power_kw")
+        Dim outDs As DataSet = General.transformUsingDataDefinition(ds, def)
+        Assert.Equal(New String() {"id", "power_kw"}, outDs.Tables("motor").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal("55", outDs.Tables("motor").Rows(0)("power_kw"))
+
+        Dim file As String = Path.Combine(TempFolder(), "plant.xml")
+        ds.WriteXml(file)
+        Assert.Equal("55", General.ReadFileToDS(file).Tables("motor").Rows(0)("kw"))
+
+        Dim parent As New DataTable
+        parent.Columns.Add("data_value", GetType(Byte()))
+        parent.Rows.Add(New Object() {Text.Encoding.ASCII.GetBytes("<r><cfg><v>3</v></cfg></r>")})
+        Dim pds As New DataSet
+        pds.Tables.Add(parent)
+        Assert.Equal("3", General.GetInnerDataSet(pds).Tables("cfg").Rows(0)("v"))
+        Assert.Equal("3", General.GetInnerDataSet(parent.Rows(0)).Tables("cfg").Rows(0)("v"))
+    End Sub
+
+    <Fact>
+    Public Sub Job5_XmlRulesAndErrorPaths()
+        ' An empty table also gets a self-closing element, after its structure.
+        Dim t As New DataTable("empty")
+        t.Columns.Add("a")
+        Dim nl As String = ControlChars.CrLf
+        Assert.Equal("  <empty>" & nl & "    <a />" & nl & "  </empty>" & nl & " <empty />" & nl, General.getTableXML(t, True))
+        ' Unmapped columns are dropped when the tabledef says keep_extra_columns false, and the name comes from it.
+        Dim ds As New DataSet
+        Dim src As DataTable = ds.Tables.Add("motor")
+        src.Columns.Add("kw")
+        src.Columns.Add("extra")
+        src.Rows.Add("55", "x")
+        Dim def As New DataSet
+        Dim map As DataTable = def.Tables.Add("motor")
+        map.Columns.Add("name")
+        map.Columns.Add("column")
+        map.Rows.Add("kw", "power_kw")
+        Dim tdef As DataTable = def.Tables.Add("tabledef")
+        tdef.Columns.Add("datasetname")
+        tdef.Columns.Add("keep_extra_columns")
+        tdef.Rows.Add("renamed", "false")
+        Dim outDs As DataSet = General.transformUsingDataDefinition(ds, def)
+        Assert.Equal("renamed", outDs.DataSetName)
+        Assert.Equal(1, outDs.Tables("motor").Columns.Count)
+        ' A tabledef with no rows fails and the input comes back.
+        tdef.Rows.Clear()
+        Assert.Same(ds, General.transformUsingDataDefinition(ds, def))
+        ' A missing file is reported as FileNotFoundException; a blob that is not XML gives an empty dataset.
+        Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(TempFolder(), "none.xml")))
+        Dim parent As New DataTable
+        parent.Columns.Add("data_value", GetType(Byte()))
+        parent.Rows.Add(New Object() {Text.Encoding.ASCII.GetBytes("not xml")})
+        Assert.Equal(0, General.GetInnerDataSet(parent.Rows(0)).Tables.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Job5_DatasetFactoriesGiveTheirSchemas()
+        Assert.True(General.isValidDataset(BelmemexDataset.GetAlarmDataset()))
+        Assert.True(BelmemexDataset.GetUserInnerAADataset().Tables.Contains("user_aa_mlocs"))
+        Dim big As New DataSet
+        Dim t As DataTable = big.Tables.Add("a")
+        t.Columns.Add("v")
+        For i As Integer = 1 To 5
+            t.Rows.Add(i)
+        Next
+        Dim parts() As DataSet = BelmemexDataset.ConvertDatasetToArray(big, 2)
+        Assert.Equal(5, parts.Sum(Function(p) p.Tables("a").Rows.Count))
+        Assert.True(parts.All(Function(p) p.Tables("a").Rows.Count <= 2))
+    End Sub
+
+    ' ---- job 6: encoded XML files (round trip only) ------------------------------------------
+
+    <Fact>
+    Public Sub Job6_EncodedXmlRoundTrips()
+        Dim ds As New DataSet("cfg")
+        Dim t As DataTable = ds.Tables.Add("opt")
+        t.Columns.Add("k")
+        t.Rows.Add("v1")
+        Dim xml As String = ds.GetXml()
+        Dim folder As String = TempFolder()
+        Dim asciiFile As String = Path.Combine(folder, "a.enc")
+        Assert.True(General.WriteEncodedXMLFile(xml, asciiFile))
+        Dim ms As New MemoryStream
+        Assert.True(General.getEncodedXMLFile(asciiFile, ms))
+        Assert.Equal(xml, Text.Encoding.ASCII.GetString(ms.ToArray()))
+        Dim bytes() As Byte = Nothing
+        Assert.True(General.WriteEncodedXMLFile(xml, bytes))
+        Dim back As String = Nothing
+        Assert.True(General.getEncodedXMLFile(bytes, back))
+        Assert.Equal(xml, back)
+        Dim ms2 As New MemoryStream
+        Assert.True(General.getEncodedXMLFile(bytes, ms2))
+        Assert.Equal(xml, Text.Encoding.ASCII.GetString(ms2.ToArray()))
+        ' Either encoding is read back by the unknown-encoding reader.
+        Dim uniFile As String = Path.Combine(folder, "u.enc")
+        Assert.True(General.WriteUnicodeEncodedXmlFile(xml, uniFile))
+        Assert.Equal("v1", General.getEncodedXMLFileWithUnknownEncoding(uniFile).Tables("opt").Rows(0)("k"))
+        Assert.Equal("v1", General.getEncodedXMLFileWithUnknownEncoding(asciiFile).Tables("opt").Rows(0)("k"))
+    End Sub
+
+    <Fact>
+    Public Sub Job6_InputNotMadeByTheEncoderIsRefused()
+        Dim s As String = Nothing
+        Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, s))
+        Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, New MemoryStream))
+        Dim folder As String = TempFolder()
+        Dim plain As String = Path.Combine(folder, "plain.xml")
+        IO.File.WriteAllText(plain, "<a><b>1</b></a>")
+        Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain))
+        Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(Path.Combine(folder, "none.enc")))
+    End Sub
+
+    ' ---- job 7: Base64 and binary columns ----------------------------------------------------
+
+    <Fact>
+    Public Sub Job7_SinglesToBase64AndBackToRaw()
+        Dim ds As New DataSet
+        Dim t As DataTable = ds.Tables.Add("belmemex_sp_raw_data")
+        t.Columns.Add("id", GetType(Integer))
+        t.Columns.Add("raw_data", GetType(Single()))
+        t.Rows.Add(1, New Single() {1.5F, -0.25F})
+        General.convertSinglestoBase64(ds)
+        Dim expected() As Byte = Nothing
+        General.IEEEtoBinary(New Single() {1.5F, -0.25F}, expected)
+        Assert.Equal(Convert.ToBase64String(expected), t.Rows(0)("raw_data"))
+        General.Base64ToRaw(ds)
+        Dim back() As Single = Nothing
+        General.BinarytoIEEE(CType(t.Rows(0)("raw_data"), Byte()), back)
+        Assert.Equal(New Single() {1.5F, -0.25F}, back)
+        General.convertBinarytoBase64(ds)
+        Assert.Equal(Convert.ToBase64String(expected), t.Rows(0)("raw_data"))
+        Dim blobs As New DataSet
+        blobs.Tables.Add("b").Columns.Add("blob", GetType(Object))
+        blobs.Tables("b").Rows.Add(t.Rows(0)("raw_data"))
+        General.fromBase64String(blobs)
+        Assert.Equal(expected, CType(blobs.Tables("b").Rows(0)("blob"), Byte()))
+    End Sub
+
+    <Fact>
+    Public Sub Job7_NullsEmptyTablesAndBadText()
+        Dim ds As New DataSet
+        Dim t As DataTable = ds.Tables.Add("belmemex_sp_raw_data")
+        t.Columns.Add("raw_data", GetType(Byte()))
+        t.Rows.Add(DBNull.Value)
+        General.convertBinarytoBase64(ds)
+        Assert.Equal(GetType(String), t.Columns("raw_data").DataType)
+        Assert.Equal(DBNull.Value, t.Rows(0)("raw_data"))
+        ' An empty table keeps its column as it is.
+        t.Rows.Clear()
+        General.Base64ToRaw(ds)
+        Assert.Equal(GetType(String), t.Columns("raw_data").DataType)
+        t.Rows.Add("***")
+        Assert.Throws(Of FormatException)(Sub() General.fromBase64String(ds))
+    End Sub
+
+    ' ---- job 8: SQL connection strings ------------------------------------------------------
+
+    <Fact>
+    Public Sub Job8_ConnectionTextFromTokenAndConnectionToken()
+        Assert.Equal("data source=srv;initial catalog=plant;uid=ann;password=pw;", General.PDOtoSQLToken("ann:pw:srv:plant"))
+        Dim sqlTok As New ConnectionToken(ConnectionToken.connectionType.sqlAuthentication, "ann", "pw", "srv", "plant", False, "1433")
+        Assert.Equal("data source=srv,1433;initial catalog=plant;uid=ann;password=pw;Trusted_Connection=False;Connection Timeout=15", sqlTok.GetSqlAuthenticationConnectionString())
+        Dim winTok As New ConnectionToken(ConnectionToken.connectionType.windowsAuthentication, "ann", "pw", "srv", "plant")
+        Assert.Equal("data source=srv;initial catalog=plant;Trusted_Connection=TRUE;Connection Timeout=15", winTok.ToString())
+        Dim webTok As New ConnectionToken(ConnectionToken.connectionType.webServices, "s1", "t1", "http://127.0.0.1:1/")
+        Assert.Equal("s1;t1", webTok.GetSqlAuthenticationConnectionString())
+        Assert.True(webTok.isWebServices)
+        Dim pdo As New FakeConnectPdo
+        Assert.True(sqlTok.CanConnectToServer(pdo))
+        Assert.Equal(sqlTok.GetSqlAuthenticationConnectionString(), pdo.LastConnect)
+    End Sub
+
+    <Fact>
+    Public Sub Job8_ShortTokensAndUnreachableServersFail()
+        Assert.Equal("", General.PDOtoSQLToken("ann:pw"))
+        Assert.Throws(Of IndexOutOfRangeException)(Function() General.createConnection("ann:pw"))
+        ' A closed local port: opening fails and reaches the caller.
+        Dim ex As Exception = Record.Exception(Function() General.createConnection("ann:pw:127.0.0.1,1:plant"))
+        Assert.NotNull(ex)
+    End Sub
+
+    ' ---- job 9: reflection helpers -----------------------------------------------------------
+
+    <Fact>
+    Public Sub Job9_MembersByPathSetAndFind()
+        Dim caller As Object = New FakeReflectionCaller
+        Assert.Equal("north", General.getMember(caller, {"Plant", "SITENAME"}))
+        Assert.Equal(42, General.invokeString(caller, {"answer"}))
+        Assert.True(General.setMember(caller, {"plant"}, New FakePlant With {.SiteName = "south"}))
+        Assert.Equal("south", General.getMember(caller, {"Plant", "SiteName"}))
+        Assert.True(General.setMember(caller, {"counter"}, 5))
+        Assert.Equal(5, General.getMember(caller, {"Counter"}))
+        Dim mi As Reflection.MethodInfo = General.findMethod(caller, "SCALE")
+        Assert.Equal(New String() {"factor", "offset"}, General.getParamNames(mi))
+        Assert.Empty(General.getParamNames(General.findMethod(caller, "answer")))
+    End Sub
+
+    <Fact>
+    Public Sub Job9_MissingMembersWrongTypesAndOverloads()
+        Dim caller As Object = New FakeReflectionCaller
+        Assert.Null(General.getMember(caller, {"nothing_here"}))
+        Assert.Null(General.getMember(Nothing, {"Plant"}))
+        Assert.False(General.setMember(caller, {"nothing_here"}, 1))
+        Assert.False(General.setMember(caller, {"counter"}, "not a number"))
+        Assert.Null(General.findMethod(caller, "nothing_here"))
+        Assert.Throws(Of Reflection.AmbiguousMatchException)(Function() General.findMethod(caller, "Over"))
+        Assert.IsAssignableFrom(Of Reflection.FieldInfo)(General.getMember(caller, {"counter", "ignored"}, True))
+    End Sub
+
+    ' ---- job 12: drawing helpers ------------------------------------------------------------
+
+    <Fact>
+    Public Sub Job12_PngControlImageTextWidthAndRtf()
+        Dim bmp As New System.Drawing.Bitmap(7, 5)
+        Dim png() As Byte = General.imagetoPNGBinary(bmp)
+        Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, png.Take(4).ToArray())
+        Using back As New System.Drawing.Bitmap(New MemoryStream(png))
+            Assert.Equal(New System.Drawing.Size(7, 5), back.Size)
+        End Using
+        Using lbl As New System.Windows.Forms.Label With {.Text = "MMMM", .Width = 60, .Height = 20}
+            Dim img As System.Drawing.Bitmap = General.getImage(lbl)
+            Assert.Equal(New System.Drawing.Size(60, 20), img.Size)
+            ' The label's OnPaint drew its text onto the bitmap.
+            Assert.True(Enumerable.Range(0, 60).Any(Function(x) Enumerable.Range(0, 20).Any(Function(y) img.GetPixel(x, y).A > 0)))
+            ' A request below the control's size falls back to the control's size; a larger one is kept.
+            Assert.Equal(New System.Drawing.Size(60, 20), General.getImage(lbl, 10, 100).Size)
+            Assert.Equal(New System.Drawing.Size(80, 30), General.getImage(lbl, 80, 30).Size)
+        End Using
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp), f As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 10)
+            Dim shortW As System.Drawing.Size = General.MeasureDisplayStringWidth(g, "i", f)
+            Dim longW As System.Drawing.Size = General.MeasureDisplayStringWidth(g, "WWWWWWWW", f)
+            Assert.True(longW.Width > shortW.Width)
+            Assert.Equal(New System.Drawing.Size(), General.MeasureDisplayStringWidth(g, Nothing, f))
+        End Using
+        Using rtf As New System.Windows.Forms.RichTextBox
+            General.FormatWindowsRTF_AppendString(rtf, "Arial", 9, True, "Result: ", False)
+            General.FormatWindowsRTF_AppendString(rtf, StringToAdd:="OK", AddReturnToEnd:=True)
+            Assert.StartsWith("Result: OK", rtf.Text)
+            Assert.Equal(11, rtf.Text.Length)
+        End Using
+    End Sub
+
+    ' ---- job 16: SCM channel planning (General part) ----------------------------------------
+
+    <Fact>
+    Public Sub Job16_CaptureListForSectionAndType()
+        ' Section 3, type 19: voltage capped at 3 first, then current fills up to 6 in total.
+        Dim channels As DataTable = ChannelTable(
+            {"V1", "1", "3"}, {"V2", "1", "3"},
+            {"C1", "2", "3"}, {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"}, {"C5", "2", "3"},
+            {"X1", "1", "5"})
+        Dim capture As DataTable = General.hasValidApplicationType(19, 3, channels, TestSetup(Nothing))
+        Assert.Equal("capture", capture.TableName)
+        Assert.Equal(New String() {"V1", "V2", "C1", "C2", "C3", "C4"}, capture.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("channels"))).ToArray())
+        Assert.Equal(New ElectricType() {ElectricType.Voltage, ElectricType.Voltage, ElectricType.Current, ElectricType.Current, ElectricType.Current, ElectricType.Current},
+                     capture.Rows.Cast(Of DataRow).Select(Function(r) CType([Enum].Parse(GetType(ElectricType), CStr(r("application_type"))), ElectricType)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Job16_InrushTransformerCurrentOnlyAndUnknownBranches()
+        Dim channels As DataTable = ChannelTable(
+            {"V1", "1", "22"}, {"V2", "1", "22"}, {"V3", "1", "22"},
+            {"I1", "3", "22"}, {"I2", "3", "22"}, {"I3", "3", "22"}, {"C1", "2", "22"})
+        Dim names = Function(t As DataTable) t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("channels"))).ToArray()
+        ' Inrush transformer: the list is one row, inrush first.
+        Assert.Equal(New String() {"I1"}, names(General.hasValidApplicationType(12, 22, channels, TestSetup("1"))))
+        ' Not inrush: 3 voltage, inrush up to 6, no room left for current.
+        Assert.Equal(New String() {"V1", "V2", "V3", "I1", "I2", "I3"}, names(General.hasValidApplicationType(12, 22, channels, TestSetup("0"))))
+        ' Type 19 in section 3 with current only: capped at 3 current rows.
+        Dim currentOnly As DataTable = ChannelTable({"C1", "2", "3"}, {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"})
+        Assert.Equal(New String() {"C1", "C2", "C3"}, names(General.hasValidApplicationType(19, 3, currentOnly, TestSetup(Nothing))))
+        ' Type 21 (pump burning) needs both voltage and current; unknown sections give the empty three-column list.
+        Assert.Equal(0, General.hasValidApplicationType(21, 29, currentOnly, TestSetup(Nothing)).Rows.Count)
+        Dim unknown As DataTable = General.hasValidApplicationType(19, 99, channels, TestSetup(Nothing))
+        Assert.Equal(0, unknown.Rows.Count)
+        Assert.Equal(3, unknown.Columns.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Job16_MigrateSingleChannelAndTrimFromTheEnd()
+        Dim channels As DataTable = ChannelTable({"C1", "2", "8"}, {"C2", "2", "8"}, {"V1", "1", "8"})
+        Dim target As New DataTable
+        target.Columns.Add("channels")
+        target.Columns.Add("application_type")
+        target.Columns.Add("test_section")
+        General.migrateData(target, channels, 8, ElectricType.Current, True)
+        Assert.Equal(1, target.Rows.Count)
+        General.migrateData(target, channels, 8, ElectricType.Current)
+        Assert.Equal(3, target.Rows.Count)
+        Assert.Equal(ElectricType.Current, [Enum].Parse(GetType(ElectricType), CStr(target.Rows(2)("application_type"))))
+        General.removeExtraChannels(target, 5)
+        Assert.Equal(3, target.Rows.Count)
+        General.removeExtraChannels(target, 1)
+        Assert.Equal(New String() {"C1"}, target.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("channels"))).ToArray())
+    End Sub
+
+    ' ---- job 17: OS description and copy with rights (Windows parts: what they answer here) -
+
+    <Fact>
+    Public Sub Job17_OsInformationAndCopyWithRightsHere()
+        ' kernel32 is not on this machine: the OS description answers its failure value.
+        Assert.Equal("-1", General.getOSInformation())
+        Assert.Equal("-1", General.getOSInformation(False, True))
+        Dim folder As String = TempFolder()
+        Dim src As String = Path.Combine(folder, "a.cfg")
+        Dim dst As String = Path.Combine(folder, "b.cfg")
+        IO.File.WriteAllText(src, "x")
+        Dim ex As Exception = Record.Exception(Sub() General.CopyFileAndRights(src, dst))
+        ' The copy is made before the access rules are read.
+        Assert.Equal("x", IO.File.ReadAllText(dst))
+        If ex IsNot Nothing Then Assert.IsNotType(Of FileNotFoundException)(ex)
+        Assert.ThrowsAny(Of IOException)(Sub() General.CopyFileAndRights(Path.Combine(folder, "none"), dst))
+    End Sub
+
+End Class
+
+Public Class FakeConnectPdo
+    Public LastConnect As String
+    Public Function connect(connection_text As String) As Boolean
+        LastConnect = connection_text
+        Return True
+    End Function
+End Class
+
+Public Class FakePlant
+    Public Property SiteName As String = "north"
+End Class
+
+Public Class FakeReflectionCaller
+    Private counter As Integer
+    Public Property Plant As New FakePlant
+    Public Function Answer() As Integer
+        Return 42
+    End Function
+    Private Function Scale(factor As Double, offset As Double) As Double
+        Return factor + offset
+    End Function
+    Public Sub Over(a As Integer)
+    End Sub
+    Public Sub Over(a As String)
+    End Sub
+End Class
