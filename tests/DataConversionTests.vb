@@ -374,9 +374,8 @@ Public Class DataConversionTests
     Public Sub Job8_ShortTokensAndUnreachableServersFail()
         Assert.Equal("", General.PDOtoSQLToken("ann:pw"))
         Assert.Throws(Of IndexOutOfRangeException)(Function() General.createConnection("ann:pw"))
-        ' A closed local port: opening fails and reaches the caller.
-        Dim ex As Exception = Record.Exception(Function() General.createConnection("ann:pw:127.0.0.1,1:plant"))
-        Assert.NotNull(ex)
+        ' A closed local port (the catalog field carries a short timeout): opening fails and reaches the caller.
+        Assert.Throws(Of SqlClient.SqlException)(Function() General.createConnection("ann:pw:127.0.0.1,1:plant;Connect Timeout=1"))
     End Sub
 
     ' ---- job 9: reflection helpers -----------------------------------------------------------
@@ -505,10 +504,9 @@ Public Class DataConversionTests
         Dim src As String = Path.Combine(folder, "a.cfg")
         Dim dst As String = Path.Combine(folder, "b.cfg")
         IO.File.WriteAllText(src, "x")
-        Dim ex As Exception = Record.Exception(Sub() General.CopyFileAndRights(src, dst))
-        ' The copy is made before the access rules are read.
+        ' Mono has no file access rules: the copy is made, then reading the rules is refused.
+        Assert.Throws(Of PlatformNotSupportedException)(Sub() General.CopyFileAndRights(src, dst))
         Assert.Equal("x", IO.File.ReadAllText(dst))
-        If ex IsNot Nothing Then Assert.IsNotType(Of FileNotFoundException)(ex)
         Assert.ThrowsAny(Of IOException)(Sub() General.CopyFileAndRights(Path.Combine(folder, "none"), dst))
     End Sub
 

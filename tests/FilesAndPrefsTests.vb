@@ -1,0 +1,127 @@
+' Jobs 32 (zip round trip, version comparison, folder limits, free space) and 37 (system preferences).
+Public Class FilesAndPrefsTests
+
+    Private Shared Function TempFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "fpt_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ' ---- job 32 --------------------------------------------------------------------------------
+
+    <Fact>
+    Public Sub Job32_ZipUnzipRoundTripAndVersionComparison()
+        Dim src As String = TempFolder()
+        IO.File.WriteAllText(Path.Combine(src, "a.txt"), "motor A")
+        IO.File.WriteAllBytes(Path.Combine(src, "b.cal"), Enumerable.Range(0, 3000).Select(Function(i) CByte(i Mod 251)).ToArray())
+        Dim zipFile As String = Path.Combine(TempFolder(), "logs.zip")
+        FilesControl.Zip(src, zipFile)
+        Dim dest As String = TempFolder()
+        FilesControl.Unzip(zipFile, dest)
+        Assert.Equal("motor A", IO.File.ReadAllText(Path.Combine(dest, "a.txt")))
+        Assert.Equal(IO.File.ReadAllBytes(Path.Combine(src, "b.cal")), IO.File.ReadAllBytes(Path.Combine(dest, "b.cal")))
+        Assert.Equal(1, FilesControl.compareMCEGoldVersions("1.2.10", "1.2.9"))
+    End Sub
+
+    <Fact>
+    Public Sub Job32_VersionComparisonRules()
+        Assert.Equal(0, FilesControl.compareMCEGoldVersions("4.10.2", "4.10.2"))
+        Assert.Equal(-1, FilesControl.compareMCEGoldVersions("4.9.9", "4.10.0"))
+        ' Equal shared parts: the longer text is greater; a part that is no number gives 0.
+        Assert.Equal(1, FilesControl.compareMCEGoldVersions("1.2.1", "1.2"))
+        Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
+        Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
+        ' File comparison: a missing file gives -1, an older write time 1.
+        Dim folder As String = TempFolder()
+        Dim older As String = Path.Combine(folder, "old.txt")
+        Dim newer As String = Path.Combine(folder, "new.txt")
+        IO.File.WriteAllText(older, "1")
+        IO.File.WriteAllText(newer, "2")
+        IO.File.SetLastWriteTime(older, DateTime.Now.AddDays(-1))
+        Assert.Equal(-1, FilesControl.compareFileVersions(older, Path.Combine(folder, "none.txt")))
+        Assert.Equal(1, FilesControl.compareFileVersions(older, newer))
+        Assert.Equal(0, FilesControl.compareFileVersions(newer, older))
+    End Sub
+
+    <Fact>
+    Public Sub Job32_FolderLimitKeepsTheNewestAndFreeSpaceFindsTheDrive()
+        Dim folder As String = TempFolder()
+        For i As Integer = 1 To 4
+            Dim f As String = Path.Combine(folder, "log" & i & ".txt")
+            IO.File.WriteAllText(f, CStr(i))
+            IO.File.SetLastWriteTime(f, DateTime.Now.AddHours(-i))
+        Next
+        FilesControl.limitFolder(folder, 0)
+        Assert.Equal(4, Directory.GetFiles(folder).Length)
+        FilesControl.limitFolder(folder, 2)
+        Assert.Equal(New String() {"log1.txt", "log2.txt"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
+        Dim missing As String = Path.Combine(folder, "sub")
+        FilesControl.limitFolder(missing, 2)
+        Assert.True(Directory.Exists(missing))
+        Dim root As String = IO.DriveInfo.GetDrives().First(Function(d) d.IsReady).Name
+        Assert.True(FilesControl.getAvailableSpaceInDrives(root.ToUpper()) >= 0)
+        Assert.Equal(-1L, FilesControl.getAvailableSpaceInDrives("no-such-drive"))
+    End Sub
+
+    ' ---- job 37 --------------------------------------------------------------------------------
+
+    Private Shared Sub WriteUserCfg(folder As String)
+        Dim old As New DataSet("usercfg")
+        Dim t As DataTable = old.Tables.Add("station_tester_search_prefs")
+        t.Columns.Add("id_partial_search")
+        t.Columns.Add("site_code")
+        t.Columns.Add("onscreen_keyboard")
+        t.Rows.Add("false", "S-7", "true")
+        old.WriteXml(Path.Combine(folder, "usercfg.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub Job37_FirstLoadMigratesOldSettingsThenSaveAndReload()
+        Dim ui As New FakePrefsUi With {.Folder = TempFolder()}
+        WriteUserCfg(ui.Folder)
+        Dim prefs As New SystemPreferences(ui, "org-1")
+        Dim st As SystemPreferencesDS.StationTesterRow = prefs.SystemPrefsDS.StationTester(0)
+        Assert.False(st.IdPartialSearch)
+        Assert.Equal("S-7", st.DefaultSiteCode)
+        Assert.True(st.DisplayOnScreenKeyboard)
+        Assert.True(st.NamePartialSearch)
+        Assert.Equal("org-1", prefs.SystemPrefsDS.OrgSite)
+        Assert.False(IO.File.Exists(Path.Combine(ui.Folder, "SystemPreferences.spf")))
+        prefs.SystemPrefsDS.SystemPrefs(0).DetachDatabaseOnCloseOptions = 5
+        prefs.SaveSystemPreferences()
+        Dim again As New SystemPreferences(ui, "org-2")
+        Assert.Equal(5S, again.SystemPrefsDS.SystemPrefs(0).DetachDatabaseOnCloseOptions)
+        Assert.Equal("S-7", again.SystemPrefsDS.StationTester(0).DefaultSiteCode)
+        Assert.Equal("org-2", again.SystemPrefsDS.OrgSite)
+    End Sub
+
+    <Fact>
+    Public Sub Job37_SavedFileWinsMissingTablesGetDefaultsAndSaveFailureIsReported()
+        Dim ui As New FakePrefsUi With {.Folder = TempFolder()}
+        ' A saved file with only the station table: the old file is not migrated again, SystemPrefs gets its defaults.
+        Dim saved As New SystemPreferencesDS
+        saved.StationTester.Rows.Add(saved.StationTester.NewStationTesterRow())
+        saved.StationTester(0).DefaultSiteCode = "S-9"
+        saved.WriteXml(Path.Combine(ui.Folder, "SystemPreferences.spf"))
+        WriteUserCfg(ui.Folder)
+        Dim prefs As New SystemPreferences(ui, "org")
+        Assert.Equal("S-9", prefs.SystemPrefsDS.StationTester(0).DefaultSiteCode)
+        Assert.Equal(1, prefs.SystemPrefsDS.SystemPrefs.Count)
+        Assert.Equal(2S, prefs.SystemPrefsDS.SystemPrefs(0).DetachDatabaseOnCloseOptions)
+        Assert.False(prefs.SystemPrefsDS.HasChanges())
+        ' The caller's folder is gone: saving fails with the library's message.
+        Directory.Delete(ui.Folder, True)
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub() prefs.SaveSystemPreferences())
+        Assert.Equal("Unable to save the system preferences.", ex.Message)
+    End Sub
+
+End Class
+
+' The calling program's UI object as SystemPreferences reaches it, late-bound.
+Public Class FakePrefsUi
+    Public Folder As String
+    Public activeSelection As New selection.ActiveSelection
+    Public Function getComponentAssemblyLocation(component As String) As String
+        Return Folder
+    End Function
+End Class
