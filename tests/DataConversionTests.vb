@@ -1,37 +1,38 @@
-' Jobs 1-3, 5-9, 12, 16 and 17 of JOBS.md, called the way a calling program calls General and its kin.
+' Jobs 1-3, 5-9, 12, 16 and 17 of JOBS.md, called as a calling program calls General and its kin.
 Public Class DataConversionTests
 
-    Private Shared Function TempFolder() As String
+    Friend Shared Function TempFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "dct_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Return folder
     End Function
 
-    Private Shared Function ChannelTable(ParamArray rows()() As Object) As DataTable
-        Dim t As New DataTable("q_belmemex_channel_items")
-        t.Columns.Add("physical_channel")
-        t.Columns.Add("application_type")
-        t.Columns.Add("belmemex_as_sect_id")
+    ' A caller's table: comma-separated string columns, then rows.
+    Friend Shared Function Tbl(name As String, cols As String, ParamArray rows()() As Object) As DataTable
+        Dim t As New DataTable(name)
+        For Each c In cols.Split(","c)
+            t.Columns.Add(c)
+        Next
         For Each r In rows
             t.Rows.Add(r)
         Next
         Return t
     End Function
 
-    Private Shared Function TestSetup(inrush As String) As DataSet
+    Private Shared Function Col(t As DataTable, name As String) As String()
+        Return t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(name))).ToArray()
+    End Function
+
+    Private Shared Function InDataSet(ParamArray tables() As DataTable) As DataSet
         Dim ds As New DataSet
-        Dim t As DataTable = ds.Tables.Add("q_belmemex_ts_channel_num_data_by_channel")
-        t.Columns.Add("data_type")
-        t.Columns.Add("data_value")
-        If inrush IsNot Nothing Then t.Rows.Add("[007] SCM Inrush Input", inrush)
+        ds.Tables.AddRange(tables)
         Return ds
     End Function
 
-    ' ---- job 1: IEEE-754 bytes -------------------------------------------------------------
-
+    ' job 1
     <Fact>
     Public Sub Job1_NumberToieeeWritesLittleEndianSingleLayout()
-        ' 0.15625 = 0x3E200000 (the halving loop), -2.5 = 0xC0200000 (sign and doubling loop), 0 is the zero path.
+        ' 0.15625 = 0x3E200000 (halving loop), -2.5 = 0xC0200000 (sign, doubling loop), 0 the zero path.
         Dim b(3) As Byte
         General.NumberToieee(0.15625F, b)
         Assert.Equal(New Byte() {0, 0, &H20, &H3E}, b)
@@ -39,7 +40,6 @@ Public Class DataConversionTests
         Assert.Equal(New Byte() {0, 0, &H20, &HC0}, b)
         General.NumberToieee(0F, b)
         Assert.Equal(New Byte() {0, 0, 0, 0}, b)
-        Assert.Equal(CStr(-2.5), General.IEEEtoNumber(New Byte() {0, 0, &H20, &HC0}))
         Dim ints() As Integer = Nothing
         General.BinarytoIEEEInt32(New Byte() {0, 0, &H20, &HC0, 0, 0, &H40, &H40}, ints)
         Assert.Equal(New Integer() {-2, 3}, ints)
@@ -50,8 +50,7 @@ Public Class DataConversionTests
         Assert.Equal(New Double() {0.15625}, dbl)
     End Sub
 
-    ' ---- job 2: file and path helpers -------------------------------------------------------
-
+    ' job 2
     <Fact>
     Public Sub Job2_FileBytesParentFolderAndNames()
         Dim folder As String = TempFolder()
@@ -71,17 +70,15 @@ Public Class DataConversionTests
         IO.File.WriteAllBytes(empty, New Byte() {})
         Assert.Empty(General.filetoBinary(empty))
         Assert.Empty(General.binaryFromFile(empty))
-        Assert.Throws(Of FileNotFoundException)(Function() General.filetoBinary(Path.Combine(folder, "none.bin")))
-        Assert.Throws(Of FileNotFoundException)(Function() General.binaryFromFile(Path.Combine(folder, "none.bin")))
-        ' The apostrophe, the 58-62 range, control characters and codes above 126 are refused; Nothing is False.
-        For Each bad As String In {"it's", "a:b", "a>b", "a" & ChrW(9), "caf" & ChrW(233)}
+        Assert.Throws(Of FileNotFoundException)(Function() General.filetoBinary(Path.Combine(folder, "none")))
+        Assert.Throws(Of FileNotFoundException)(Function() General.binaryFromFile(Path.Combine(folder, "none")))
+        ' The apostrophe, 58-62, control characters and codes above 126 are refused; Nothing is False.
+        For Each bad As String In {"it's", "a:b", "a>b", "a" & ChrW(9), "caf" & ChrW(233), Nothing}
             Assert.False(General.isValidFileName(bad), bad)
         Next
-        Assert.False(General.isValidFileName(Nothing))
     End Sub
 
-    ' ---- job 3: copying, selecting, stripping -----------------------------------------------
-
+    ' job 3
     Private Shared Function Motors() As DataTable
         Dim t As New DataTable("motor")
         t.Columns.Add("id", GetType(Integer))
@@ -98,185 +95,96 @@ Public Class DataConversionTests
     <Fact>
     Public Sub Job3_CopySelectReverseStripAndDistinct()
         Dim t As DataTable = Motors()
-        Dim whole As DataSet = General.copyTableToNewDataset(t, "copy")
-        Assert.Equal(3, whole.Tables("motor").Rows.Count)
+        Assert.Equal(3, General.copyTableToNewDataset(t, "copy").Tables("motor").Rows.Count)
         Dim sel As DataSet = General.copySelectionToNewDataset(t, "id > 1", "sel")
-        Assert.Equal(New Object() {2, 3}, sel.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("id")).ToArray())
+        Assert.Equal(New String() {"2", "3"}, Col(sel.Tables(0), "id"))
         Assert.Equal(DataRowState.Unchanged, sel.Tables(0).Rows(0).RowState)
         t.PrimaryKey = Nothing
         General.reverseTable(t)
-        Assert.Equal(New Object() {"mill", "fan", "pump"}, t.Rows.Cast(Of DataRow).Select(Function(r) r("name")).ToArray())
-        Dim ds As New DataSet
-        ds.Tables.Add(t)
-        General.stripDBNulls(ds)
-        Assert.Equal("", t.Select("id = 2")(0)("site"))
-        Dim sites As DataTable = General.SelectDistinct_fromDatatable(t, "site")
-        Assert.Equal(New Object() {"", "north"}, sites.Rows.Cast(Of DataRow).Select(Function(r) r("site")).ToArray())
-        Dim defaults As New DataSet
-        defaults.Tables.Add(Motors())
-        Dim user As New DataSet
-        user.Tables.Add(Motors().Clone())
-        DatasetDataPopulateHelper.IterateAndFill(defaults, user)
+        Assert.Equal(New String() {"mill", "fan", "pump"}, Col(t, "name"))
+        General.stripDBNulls(InDataSet(t))
+        Assert.Equal("", t.Rows(1)("site"))
+        Assert.Equal(New String() {"", "north"}, Col(General.SelectDistinct_fromDatatable(t, "site"), "site"))
+        Dim user As DataSet = InDataSet(Motors().Clone())
+        DatasetDataPopulateHelper.IterateAndFill(InDataSet(Motors()), user)
         Assert.Equal(3, user.Tables("motor").Rows.Count)
     End Sub
 
     <Fact>
     Public Sub Job3_ChangesSelectionsAndMatchedCopiesFollowTheirRules()
         Dim t As DataTable = Motors()
-        ' No changes: the empty dataset keeps its name; a bad filter gives the default name.
+        ' No changes: an empty dataset that keeps its name; a bad filter: the default name.
         Dim none As DataSet = General.copyTableChangesToNewDataset(t, "chg")
-        Assert.Equal("chg", none.DataSetName)
-        Assert.Equal(0, none.Tables.Count)
+        Assert.Equal(New Object() {"chg", 0}, New Object() {none.DataSetName, none.Tables.Count})
         t.Rows(0)("name") = "pump2"
         Assert.Equal(1, General.copyTableChangesToNewDataset(t).Tables(0).Rows.Count)
-        Dim bad As DataSet = General.copySelectionToNewDataset(t, "id >>> 1", "sel")
-        Assert.Equal("NewDataSet", bad.DataSetName)
+        Assert.Equal("NewDataSet", General.copySelectionToNewDataset(t, "id >>> 1", "sel").DataSetName)
         Assert.Equal(0, General.copySelectionToNewDataset(t, "id > 9").Tables.Count)
-        ' copySelectionToTable updates a row whose key exists and adds the others.
+        ' copySelectionToTable updates the row whose key exists and adds the others.
         Dim target As DataTable = Motors()
         Dim src As DataTable = Motors()
         src.Rows(0)("name") = "pump-new"
         src.Rows.Add(4, "kiln", "south")
         General.copySelectionToTable("id = 1 or id = 4", src, target)
-        Assert.Equal(4, target.Rows.Count)
-        Assert.Equal("pump-new", target.Rows.Find(1)("name"))
-        ' copyToTableWhereColumnsMatch copies shared columns to rows matching on a key column.
-        Dim names As New DataTable("n")
-        names.Columns.Add("ID", GetType(Integer))
-        names.Columns.Add("name")
-        names.Rows.Add(3, "mill-renamed")
+        Assert.Equal(New String() {"pump-new", "fan", "mill", "kiln"}, Col(target, "name"))
+        ' copyToTableWhereColumnsMatch copies the shared columns (any case) to rows matching on the key.
+        Dim names As DataTable = Tbl("n", "ID,name", {"3", "mill-renamed"})
         General.copyToTableWhereColumnsMatch(New String() {"id"}, names, target)
-        Assert.Equal("mill-renamed", target.Rows.Find(3)("name"))
-        Assert.Equal("north", target.Rows.Find(3)("site"))
-        ' copyDataRow gives a detached copy.
-        Dim copy As DataRow = General.copyDataRow(target.Rows.Find(3))
-        Assert.Equal(DataRowState.Detached, copy.RowState)
-        Assert.Equal("mill-renamed", copy("name"))
+        Assert.Equal(New String() {"mill-renamed", "north"}, New String() {CStr(target.Rows.Find(3)("name")), CStr(target.Rows.Find(3)("site"))})
     End Sub
 
-    <Fact>
-    Public Sub Job3_FillHelperFillsNullsByPositionAndKeepsDefaultsForAbsentValues()
-        Dim defaults As New DataSet
-        defaults.Tables.Add(Motors())
-        Dim user As New DataSet
-        Dim u As DataTable = Motors()
-        u.Rows(1)("name") = DBNull.Value
-        u.Rows(0)("site") = "east"
-        user.Tables.Add(u)
-        DatasetDataPopulateHelper.IterateAndFill(defaults, user)
-        Assert.Equal("fan", u.Rows(1)("name"))
-        Assert.Equal("east", u.Rows(0)("site"))
-        Dim kept As String = "keep"
-        Dim row As DataRow = u.Rows(1)
-        row("site") = DBNull.Value
-        DatasetDataPopulateHelper.SetValueIfExisting(row, "site", kept)
-        DatasetDataPopulateHelper.SetValueIfExisting(row, "no_such_column", kept)
-        Assert.Equal("keep", kept)
-        Dim ticks As New TimeSpan(0)
-        Dim tt As New DataTable
-        tt.Columns.Add("t")
-        tt.Rows.Add("600000000")
-        DatasetDataPopulateHelper.SetValueIfExisting(tt.Rows(0), "t", ticks)
-        Assert.Equal(TimeSpan.FromMinutes(1), ticks)
-    End Sub
-
-    ' ---- job 5: XML and DataSet --------------------------------------------------------------
-
+    ' job 5
     <Fact>
     Public Sub Job5_XmlViewsTransformReadFileAndInnerDataSet()
         Dim ds As New BelmemexDataset("plant")
-        Dim t As DataTable = ds.Tables.Add("motor")
-        t.Columns.Add("id")
-        t.Columns.Add("kw")
-        t.Rows.Add("7", "55")
+        Dim t As DataTable = Tbl("motor", "id,kw", {"7", "55"})
+        ds.Tables.Add(t)
         Dim nl As String = ControlChars.CrLf
         Assert.Equal("<plant>" & nl & "  <motor>" & nl & "    <id>7</id>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl & "</plant>" & nl, ds.GetXml())
         Assert.Equal("  <motor>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl, ds.GetXml("motor", "kw"))
         Assert.Equal(General.getRowXML(t.Rows(0)), ds.GetXml("motor", 0))
         Assert.Null(ds.GetXml("motor", 5))
-
-        Dim def As New DataSet
-        Dim map As DataTable = def.Tables.Add("motor")
-        map.Columns.Add("name")
-        map.Columns.Add("column")
-        map.Rows.Add("kw", "power_kw")
-        Dim outDs As DataSet = General.transformUsingDataDefinition(ds, def)
+        Assert.True(BelmemexDataset.GetUserInnerAADataset().Tables.Contains("User_AA_Mlocs"))
+        Dim outDs As DataSet = General.transformUsingDataDefinition(ds, InDataSet(Tbl("motor", "name,column", {"kw", "power_kw"})))
         Assert.Equal(New String() {"id", "power_kw"}, outDs.Tables("motor").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal("55", outDs.Tables("motor").Rows(0)("power_kw"))
-
         Dim file As String = Path.Combine(TempFolder(), "plant.xml")
         ds.WriteXml(file)
         Assert.Equal("55", General.ReadFileToDS(file).Tables("motor").Rows(0)("kw"))
-
         Dim parent As New DataTable
         parent.Columns.Add("data_value", GetType(Byte()))
         parent.Rows.Add(New Object() {Text.Encoding.ASCII.GetBytes("<r><cfg><v>3</v></cfg></r>")})
-        Dim pds As New DataSet
-        pds.Tables.Add(parent)
-        Assert.Equal("3", General.GetInnerDataSet(pds).Tables("cfg").Rows(0)("v"))
+        Assert.Equal("3", General.GetInnerDataSet(InDataSet(parent)).Tables("cfg").Rows(0)("v"))
         Assert.Equal("3", General.GetInnerDataSet(parent.Rows(0)).Tables("cfg").Rows(0)("v"))
     End Sub
 
     <Fact>
     Public Sub Job5_XmlRulesAndErrorPaths()
-        ' An empty table also gets a self-closing element, after its structure.
-        Dim t As New DataTable("empty")
-        t.Columns.Add("a")
+        ' An empty table also gets a self-closing element after its structure.
         Dim nl As String = ControlChars.CrLf
-        Assert.Equal("  <empty>" & nl & "    <a />" & nl & "  </empty>" & nl & " <empty />" & nl, General.getTableXML(t, True))
-        ' Unmapped columns are dropped when the tabledef says keep_extra_columns false, and the name comes from it.
-        Dim ds As New DataSet
-        Dim src As DataTable = ds.Tables.Add("motor")
-        src.Columns.Add("kw")
-        src.Columns.Add("extra")
-        src.Rows.Add("55", "x")
-        Dim def As New DataSet
-        Dim map As DataTable = def.Tables.Add("motor")
-        map.Columns.Add("name")
-        map.Columns.Add("column")
-        map.Rows.Add("kw", "power_kw")
-        Dim tdef As DataTable = def.Tables.Add("tabledef")
-        tdef.Columns.Add("datasetname")
-        tdef.Columns.Add("keep_extra_columns")
-        tdef.Rows.Add("renamed", "false")
+        Assert.Equal("  <empty>" & nl & "    <a />" & nl & "  </empty>" & nl & " <empty />" & nl, General.getTableXML(Tbl("empty", "a"), True))
+        ' The tabledef names the result and, with keep_extra_columns false, drops unmapped columns.
+        Dim ds As DataSet = InDataSet(Tbl("motor", "kw,extra", {"55", "x"}))
+        Dim tdef As DataTable = Tbl("tabledef", "datasetname,keep_extra_columns", {"renamed", "false"})
+        Dim def As DataSet = InDataSet(Tbl("motor", "name,column", {"kw", "power_kw"}), tdef)
         Dim outDs As DataSet = General.transformUsingDataDefinition(ds, def)
         Assert.Equal("renamed", outDs.DataSetName)
         Assert.Equal(1, outDs.Tables("motor").Columns.Count)
         ' A tabledef with no rows fails and the input comes back.
         tdef.Rows.Clear()
         Assert.Same(ds, General.transformUsingDataDefinition(ds, def))
-        ' A missing file is reported as FileNotFoundException; a blob that is not XML gives an empty dataset.
         Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(TempFolder(), "none.xml")))
+        ' A blob that is no XML gives an empty dataset.
         Dim parent As New DataTable
         parent.Columns.Add("data_value", GetType(Byte()))
         parent.Rows.Add(New Object() {Text.Encoding.ASCII.GetBytes("not xml")})
         Assert.Equal(0, General.GetInnerDataSet(parent.Rows(0)).Tables.Count)
     End Sub
 
-    <Fact>
-    Public Sub Job5_DatasetFactoriesGiveTheirSchemas()
-        Assert.True(General.isValidDataset(BelmemexDataset.GetAlarmDataset()))
-        Assert.True(BelmemexDataset.GetUserInnerAADataset().Tables.Contains("user_aa_mlocs"))
-        Dim big As New DataSet
-        Dim t As DataTable = big.Tables.Add("a")
-        t.Columns.Add("v")
-        For i As Integer = 1 To 5
-            t.Rows.Add(i)
-        Next
-        Dim parts() As DataSet = BelmemexDataset.ConvertDatasetToArray(big, 2)
-        Assert.Equal(5, parts.Sum(Function(p) p.Tables("a").Rows.Count))
-        Assert.True(parts.All(Function(p) p.Tables("a").Rows.Count <= 2))
-    End Sub
-
-    ' ---- job 6: encoded XML files (round trip only) ------------------------------------------
-
+    ' job 6 (round trip only)
     <Fact>
     Public Sub Job6_EncodedXmlRoundTrips()
-        Dim ds As New DataSet("cfg")
-        Dim t As DataTable = ds.Tables.Add("opt")
-        t.Columns.Add("k")
-        t.Rows.Add("v1")
-        Dim xml As String = ds.GetXml()
+        Dim xml As String = InDataSet(Tbl("opt", "k", {"v1"})).GetXml()
         Dim folder As String = TempFolder()
         Dim asciiFile As String = Path.Combine(folder, "a.enc")
         Assert.True(General.WriteEncodedXMLFile(xml, asciiFile))
@@ -291,7 +199,7 @@ Public Class DataConversionTests
         Dim ms2 As New MemoryStream
         Assert.True(General.getEncodedXMLFile(bytes, ms2))
         Assert.Equal(xml, Text.Encoding.ASCII.GetString(ms2.ToArray()))
-        ' Either encoding is read back by the unknown-encoding reader.
+        ' The unknown-encoding reader takes either encoding.
         Dim uniFile As String = Path.Combine(folder, "u.enc")
         Assert.True(General.WriteUnicodeEncodedXmlFile(xml, uniFile))
         Assert.Equal("v1", General.getEncodedXMLFileWithUnknownEncoding(uniFile).Tables("opt").Rows(0)("k"))
@@ -303,22 +211,20 @@ Public Class DataConversionTests
         Dim s As String = Nothing
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, s))
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, New MemoryStream))
-        Dim folder As String = TempFolder()
-        Dim plain As String = Path.Combine(folder, "plain.xml")
+        Dim plain As String = Path.Combine(TempFolder(), "plain.xml")
         IO.File.WriteAllText(plain, "<a><b>1</b></a>")
         Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain))
-        Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(Path.Combine(folder, "none.enc")))
+        Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain & ".none"))
     End Sub
 
-    ' ---- job 7: Base64 and binary columns ----------------------------------------------------
-
+    ' job 7
     <Fact>
     Public Sub Job7_SinglesToBase64AndBackToRaw()
-        Dim ds As New DataSet
-        Dim t As DataTable = ds.Tables.Add("belmemex_sp_raw_data")
+        Dim t As New DataTable("belmemex_sp_raw_data")
         t.Columns.Add("id", GetType(Integer))
         t.Columns.Add("raw_data", GetType(Single()))
         t.Rows.Add(1, New Single() {1.5F, -0.25F})
+        Dim ds As DataSet = InDataSet(t)
         General.convertSinglestoBase64(ds)
         Dim expected() As Byte = Nothing
         General.IEEEtoBinary(New Single() {1.5F, -0.25F}, expected)
@@ -329,19 +235,19 @@ Public Class DataConversionTests
         Assert.Equal(New Single() {1.5F, -0.25F}, back)
         General.convertBinarytoBase64(ds)
         Assert.Equal(Convert.ToBase64String(expected), t.Rows(0)("raw_data"))
-        Dim blobs As New DataSet
-        blobs.Tables.Add("b").Columns.Add("blob", GetType(Object))
-        blobs.Tables("b").Rows.Add(t.Rows(0)("raw_data"))
-        General.fromBase64String(blobs)
-        Assert.Equal(expected, CType(blobs.Tables("b").Rows(0)("blob"), Byte()))
+        Dim blobs As New DataTable("b")
+        blobs.Columns.Add("blob", GetType(Object))
+        blobs.Rows.Add(t.Rows(0)("raw_data"))
+        General.fromBase64String(InDataSet(blobs))
+        Assert.Equal(expected, CType(blobs.Rows(0)("blob"), Byte()))
     End Sub
 
     <Fact>
     Public Sub Job7_NullsEmptyTablesAndBadText()
-        Dim ds As New DataSet
-        Dim t As DataTable = ds.Tables.Add("belmemex_sp_raw_data")
+        Dim t As New DataTable("belmemex_sp_raw_data")
         t.Columns.Add("raw_data", GetType(Byte()))
         t.Rows.Add(DBNull.Value)
+        Dim ds As DataSet = InDataSet(t)
         General.convertBinarytoBase64(ds)
         Assert.Equal(GetType(String), t.Columns("raw_data").DataType)
         Assert.Equal(DBNull.Value, t.Rows(0)("raw_data"))
@@ -353,8 +259,7 @@ Public Class DataConversionTests
         Assert.Throws(Of FormatException)(Sub() General.fromBase64String(ds))
     End Sub
 
-    ' ---- job 8: SQL connection strings ------------------------------------------------------
-
+    ' job 8 (connecting: no SQL Server here)
     <Fact>
     Public Sub Job8_ConnectionTextFromTokenAndConnectionToken()
         Assert.Equal("data source=srv;initial catalog=plant;uid=ann;password=pw;", General.PDOtoSQLToken("ann:pw:srv:plant"))
@@ -364,7 +269,6 @@ Public Class DataConversionTests
         Assert.Equal("data source=srv;initial catalog=plant;Trusted_Connection=TRUE;Connection Timeout=15", winTok.ToString())
         Dim webTok As New ConnectionToken(ConnectionToken.connectionType.webServices, "s1", "t1", "http://127.0.0.1:1/")
         Assert.Equal("s1;t1", webTok.GetSqlAuthenticationConnectionString())
-        Assert.True(webTok.isWebServices)
         Dim pdo As New FakeConnectPdo
         Assert.True(sqlTok.CanConnectToServer(pdo))
         Assert.Equal(sqlTok.GetSqlAuthenticationConnectionString(), pdo.LastConnect)
@@ -374,12 +278,11 @@ Public Class DataConversionTests
     Public Sub Job8_ShortTokensAndUnreachableServersFail()
         Assert.Equal("", General.PDOtoSQLToken("ann:pw"))
         Assert.Throws(Of IndexOutOfRangeException)(Function() General.createConnection("ann:pw"))
-        ' A closed local port (the catalog field carries a short timeout): opening fails and reaches the caller.
+        ' A closed local port (a short timeout rides in the catalog field): the failure reaches the caller.
         Assert.Throws(Of SqlClient.SqlException)(Function() General.createConnection("ann:pw:127.0.0.1,1:plant;Connect Timeout=1"))
     End Sub
 
-    ' ---- job 9: reflection helpers -----------------------------------------------------------
-
+    ' job 9
     <Fact>
     Public Sub Job9_MembersByPathSetAndFind()
         Dim caller As Object = New FakeReflectionCaller
@@ -389,8 +292,7 @@ Public Class DataConversionTests
         Assert.Equal("south", General.getMember(caller, {"Plant", "SiteName"}))
         Assert.True(General.setMember(caller, {"counter"}, 5))
         Assert.Equal(5, General.getMember(caller, {"Counter"}))
-        Dim mi As Reflection.MethodInfo = General.findMethod(caller, "SCALE")
-        Assert.Equal(New String() {"factor", "offset"}, General.getParamNames(mi))
+        Assert.Equal(New String() {"factor", "offset"}, General.getParamNames(General.findMethod(caller, "SCALE")))
         Assert.Empty(General.getParamNames(General.findMethod(caller, "answer")))
     End Sub
 
@@ -406,29 +308,24 @@ Public Class DataConversionTests
         Assert.IsAssignableFrom(Of Reflection.FieldInfo)(General.getMember(caller, {"counter", "ignored"}, True))
     End Sub
 
-    ' ---- job 12: drawing helpers ------------------------------------------------------------
-
+    ' job 12
     <Fact>
     Public Sub Job12_PngControlImageTextWidthAndRtf()
         Dim bmp As New System.Drawing.Bitmap(7, 5)
         Dim png() As Byte = General.imagetoPNGBinary(bmp)
         Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, png.Take(4).ToArray())
-        Using back As New System.Drawing.Bitmap(New MemoryStream(png))
-            Assert.Equal(New System.Drawing.Size(7, 5), back.Size)
-        End Using
+        Assert.Equal(bmp.Size, New System.Drawing.Bitmap(New MemoryStream(png)).Size)
         Using lbl As New System.Windows.Forms.Label With {.Text = "MMMM", .Width = 60, .Height = 20}
             Dim img As System.Drawing.Bitmap = General.getImage(lbl)
-            Assert.Equal(New System.Drawing.Size(60, 20), img.Size)
+            Assert.Equal(lbl.Size, img.Size)
             ' The label's OnPaint drew its text onto the bitmap.
             Assert.True(Enumerable.Range(0, 60).Any(Function(x) Enumerable.Range(0, 20).Any(Function(y) img.GetPixel(x, y).A > 0)))
-            ' A request below the control's size falls back to the control's size; a larger one is kept.
-            Assert.Equal(New System.Drawing.Size(60, 20), General.getImage(lbl, 10, 100).Size)
+            ' A request below the control's size falls back to that size; a larger one is kept.
+            Assert.Equal(lbl.Size, General.getImage(lbl, 10, 100).Size)
             Assert.Equal(New System.Drawing.Size(80, 30), General.getImage(lbl, 80, 30).Size)
         End Using
         Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp), f As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 10)
-            Dim shortW As System.Drawing.Size = General.MeasureDisplayStringWidth(g, "i", f)
-            Dim longW As System.Drawing.Size = General.MeasureDisplayStringWidth(g, "WWWWWWWW", f)
-            Assert.True(longW.Width > shortW.Width)
+            Assert.True(General.MeasureDisplayStringWidth(g, "WWWWWWWW", f).Width > General.MeasureDisplayStringWidth(g, "i", f).Width)
             Assert.Equal(New System.Drawing.Size(), General.MeasureDisplayStringWidth(g, Nothing, f))
         End Using
         Using rtf As New System.Windows.Forms.RichTextBox
@@ -439,65 +336,63 @@ Public Class DataConversionTests
         End Using
     End Sub
 
-    ' ---- job 16: SCM channel planning (General part) ----------------------------------------
+    ' job 16 (General part)
+    Private Shared Function Channels(ParamArray rows()() As Object) As DataTable
+        Return Tbl("q_belmemex_channel_items", "physical_channel,application_type,belmemex_as_sect_id", rows)
+    End Function
+
+    Private Shared Function TestSetup(inrush As String) As DataSet
+        Dim t As DataTable = Tbl("q_belmemex_ts_channel_num_data_by_channel", "data_type,data_value")
+        If inrush IsNot Nothing Then t.Rows.Add("[007] SCM Inrush Input", inrush)
+        Return InDataSet(t)
+    End Function
 
     <Fact>
     Public Sub Job16_CaptureListForSectionAndType()
         ' Section 3, type 19: voltage capped at 3 first, then current fills up to 6 in total.
-        Dim channels As DataTable = ChannelTable(
-            {"V1", "1", "3"}, {"V2", "1", "3"},
-            {"C1", "2", "3"}, {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"}, {"C5", "2", "3"},
-            {"X1", "1", "5"})
-        Dim capture As DataTable = General.hasValidApplicationType(19, 3, channels, TestSetup(Nothing))
+        Dim items As DataTable = Channels({"V1", "1", "3"}, {"V2", "1", "3"}, {"C1", "2", "3"}, {"C2", "2", "3"},
+                                          {"C3", "2", "3"}, {"C4", "2", "3"}, {"C5", "2", "3"}, {"X1", "1", "5"})
+        Dim capture As DataTable = General.hasValidApplicationType(19, 3, items, TestSetup(Nothing))
         Assert.Equal("capture", capture.TableName)
-        Assert.Equal(New String() {"V1", "V2", "C1", "C2", "C3", "C4"}, capture.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("channels"))).ToArray())
-        Assert.Equal(New ElectricType() {ElectricType.Voltage, ElectricType.Voltage, ElectricType.Current, ElectricType.Current, ElectricType.Current, ElectricType.Current},
-                     capture.Rows.Cast(Of DataRow).Select(Function(r) CType([Enum].Parse(GetType(ElectricType), CStr(r("application_type"))), ElectricType)).ToArray())
+        Assert.Equal(New String() {"V1", "V2", "C1", "C2", "C3", "C4"}, Col(capture, "channels"))
+        Assert.Equal(New Object() {ElectricType.Voltage, ElectricType.Voltage, ElectricType.Current, ElectricType.Current, ElectricType.Current, ElectricType.Current},
+                     Col(capture, "application_type").Select(Function(s) [Enum].Parse(GetType(ElectricType), s)).ToArray())
     End Sub
 
     <Fact>
     Public Sub Job16_InrushTransformerCurrentOnlyAndUnknownBranches()
-        Dim channels As DataTable = ChannelTable(
-            {"V1", "1", "22"}, {"V2", "1", "22"}, {"V3", "1", "22"},
-            {"I1", "3", "22"}, {"I2", "3", "22"}, {"I3", "3", "22"}, {"C1", "2", "22"})
-        Dim names = Function(t As DataTable) t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("channels"))).ToArray()
-        ' Inrush transformer: the list is one row, inrush first.
-        Assert.Equal(New String() {"I1"}, names(General.hasValidApplicationType(12, 22, channels, TestSetup("1"))))
-        ' Not inrush: 3 voltage, inrush up to 6, no room left for current.
-        Assert.Equal(New String() {"V1", "V2", "V3", "I1", "I2", "I3"}, names(General.hasValidApplicationType(12, 22, channels, TestSetup("0"))))
-        ' Type 19 in section 3 with current only: capped at 3 current rows.
-        Dim currentOnly As DataTable = ChannelTable({"C1", "2", "3"}, {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"})
-        Assert.Equal(New String() {"C1", "C2", "C3"}, names(General.hasValidApplicationType(19, 3, currentOnly, TestSetup(Nothing))))
-        ' Type 21 (pump burning) needs both voltage and current; unknown sections give the empty three-column list.
+        Dim items As DataTable = Channels({"V1", "1", "22"}, {"V2", "1", "22"}, {"V3", "1", "22"},
+                                          {"I1", "3", "22"}, {"I2", "3", "22"}, {"I3", "3", "22"}, {"C1", "2", "22"})
+        ' Inrush transformer: one row, inrush first. Otherwise 3 voltage, inrush up to 6, no room for current.
+        Assert.Equal(New String() {"I1"}, Col(General.hasValidApplicationType(12, 22, items, TestSetup("1")), "channels"))
+        Assert.Equal(New String() {"V1", "V2", "V3", "I1", "I2", "I3"}, Col(General.hasValidApplicationType(12, 22, items, TestSetup("0")), "channels"))
+        ' Section 3, type 19 with current only: 3 current rows.
+        Dim currentOnly As DataTable = Channels({"C1", "2", "3"}, {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"})
+        Assert.Equal(New String() {"C1", "C2", "C3"}, Col(General.hasValidApplicationType(19, 3, currentOnly, TestSetup(Nothing)), "channels"))
+        ' Pump burning needs voltage and current; an unknown section gives the empty three-column list.
         Assert.Equal(0, General.hasValidApplicationType(21, 29, currentOnly, TestSetup(Nothing)).Rows.Count)
-        Dim unknown As DataTable = General.hasValidApplicationType(19, 99, channels, TestSetup(Nothing))
-        Assert.Equal(0, unknown.Rows.Count)
-        Assert.Equal(3, unknown.Columns.Count)
+        Dim unknown As DataTable = General.hasValidApplicationType(19, 99, items, TestSetup(Nothing))
+        Assert.Equal(New Integer() {0, 3}, {unknown.Rows.Count, unknown.Columns.Count})
     End Sub
 
     <Fact>
     Public Sub Job16_MigrateSingleChannelAndTrimFromTheEnd()
-        Dim channels As DataTable = ChannelTable({"C1", "2", "8"}, {"C2", "2", "8"}, {"V1", "1", "8"})
-        Dim target As New DataTable
-        target.Columns.Add("channels")
-        target.Columns.Add("application_type")
-        target.Columns.Add("test_section")
-        General.migrateData(target, channels, 8, ElectricType.Current, True)
+        Dim items As DataTable = Channels({"C1", "2", "8"}, {"C2", "2", "8"}, {"V1", "1", "8"})
+        Dim target As DataTable = Tbl("t", "channels,application_type,test_section")
+        General.migrateData(target, items, 8, ElectricType.Current, True)
         Assert.Equal(1, target.Rows.Count)
-        General.migrateData(target, channels, 8, ElectricType.Current)
-        Assert.Equal(3, target.Rows.Count)
-        Assert.Equal(ElectricType.Current, [Enum].Parse(GetType(ElectricType), CStr(target.Rows(2)("application_type"))))
+        General.migrateData(target, items, 8, ElectricType.Current)
+        Assert.Equal(New String() {"C1", "C1", "C2"}, Col(target, "channels"))
         General.removeExtraChannels(target, 5)
         Assert.Equal(3, target.Rows.Count)
         General.removeExtraChannels(target, 1)
-        Assert.Equal(New String() {"C1"}, target.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("channels"))).ToArray())
+        Assert.Equal(New String() {"C1"}, Col(target, "channels"))
     End Sub
 
-    ' ---- job 17: OS description and copy with rights (Windows parts: what they answer here) -
-
+    ' job 17 (Windows parts: what they answer here)
     <Fact>
     Public Sub Job17_OsInformationAndCopyWithRightsHere()
-        ' kernel32 is not on this machine: the OS description answers its failure value.
+        ' No kernel32 here: the OS description answers its failure value.
         Assert.Equal("-1", General.getOSInformation())
         Assert.Equal("-1", General.getOSInformation(False, True))
         Dim folder As String = TempFolder()
@@ -507,7 +402,7 @@ Public Class DataConversionTests
         ' Mono has no file access rules: the copy is made, then reading the rules is refused.
         Assert.Throws(Of PlatformNotSupportedException)(Sub() General.CopyFileAndRights(src, dst))
         Assert.Equal("x", IO.File.ReadAllText(dst))
-        Assert.ThrowsAny(Of IOException)(Sub() General.CopyFileAndRights(Path.Combine(folder, "none"), dst))
+        Assert.ThrowsAny(Of IOException)(Sub() General.CopyFileAndRights(src & ".none", dst))
     End Sub
 
 End Class

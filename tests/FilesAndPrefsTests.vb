@@ -1,22 +1,16 @@
 ' Jobs 32 (zip round trip, version comparison, folder limits, free space) and 37 (system preferences).
 Public Class FilesAndPrefsTests
 
-    Private Shared Function TempFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "fpt_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
     ' ---- job 32 --------------------------------------------------------------------------------
 
     <Fact>
     Public Sub Job32_ZipUnzipRoundTripAndVersionComparison()
-        Dim src As String = TempFolder()
+        Dim src As String = DataConversionTests.TempFolder()
         IO.File.WriteAllText(Path.Combine(src, "a.txt"), "motor A")
         IO.File.WriteAllBytes(Path.Combine(src, "b.cal"), Enumerable.Range(0, 3000).Select(Function(i) CByte(i Mod 251)).ToArray())
-        Dim zipFile As String = Path.Combine(TempFolder(), "logs.zip")
+        Dim zipFile As String = Path.Combine(DataConversionTests.TempFolder(), "logs.zip")
         FilesControl.Zip(src, zipFile)
-        Dim dest As String = TempFolder()
+        Dim dest As String = DataConversionTests.TempFolder()
         FilesControl.Unzip(zipFile, dest)
         Assert.Equal("motor A", IO.File.ReadAllText(Path.Combine(dest, "a.txt")))
         Assert.Equal(IO.File.ReadAllBytes(Path.Combine(src, "b.cal")), IO.File.ReadAllBytes(Path.Combine(dest, "b.cal")))
@@ -32,7 +26,7 @@ Public Class FilesAndPrefsTests
         Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
         Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
         ' File comparison: a missing file gives -1, an older write time 1.
-        Dim folder As String = TempFolder()
+        Dim folder As String = DataConversionTests.TempFolder()
         Dim older As String = Path.Combine(folder, "old.txt")
         Dim newer As String = Path.Combine(folder, "new.txt")
         IO.File.WriteAllText(older, "1")
@@ -45,7 +39,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job32_FolderLimitKeepsTheNewestAndFreeSpaceFindsTheDrive()
-        Dim folder As String = TempFolder()
+        Dim folder As String = DataConversionTests.TempFolder()
         For i As Integer = 1 To 4
             Dim f As String = Path.Combine(folder, "log" & i & ".txt")
             IO.File.WriteAllText(f, CStr(i))
@@ -77,7 +71,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_FirstLoadMigratesOldSettingsThenSaveAndReload()
-        Dim ui As New FakePrefsUi With {.Folder = TempFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = DataConversionTests.TempFolder()}
         WriteUserCfg(ui.Folder)
         Dim prefs As New SystemPreferences(ui, "org-1")
         Dim st As SystemPreferencesDS.StationTesterRow = prefs.SystemPrefsDS.StationTester(0)
@@ -97,7 +91,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_SavedFileWinsMissingTablesGetDefaultsAndSaveFailureIsReported()
-        Dim ui As New FakePrefsUi With {.Folder = TempFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = DataConversionTests.TempFolder()}
         ' A saved file with only the station table: the old file is not migrated again, SystemPrefs gets its defaults.
         Dim saved As New SystemPreferencesDS
         saved.StationTester.Rows.Add(saved.StationTester.NewStationTesterRow())
@@ -117,7 +111,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_UnreadableFileIsReportedAndResetToDefaults()
-        Dim ui As New FakePrefsUi With {.Folder = TempFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = DataConversionTests.TempFolder()}
         IO.File.WriteAllText(Path.Combine(ui.Folder, "SystemPreferences.spf"), "<SystemPreferencesDS><StationTester>")
         Dim shown As New List(Of String)
         ' The library tells the user in a message box; the test reads and closes the boxes of its own thread.

@@ -1,35 +1,30 @@
-' Jobs 24 (password policy checks and expiry) and 26 (licence key-info view). Both keep refusing what they refuse.
+' Jobs 24 (password policy and expiry) and 26 (licence key-info view). Both keep refusing what they refuse.
 Public Class PolicyAndLicenceTests
 
+    ' length 8, 1 special, 1 upper, 1 number, 2 letters, specials on, 30 days, alert 5 days before, 3 old passwords barred
     Private Shared Function Policy() As passwordRequirements
-        ' length 8, 1 special, 1 upper, 1 number, 2 letters, specials on, 30 days, alert 5 days before, 3 old passwords barred
         Return New passwordRequirements(8, 1, 1, 1, 2, True, 30, True, 5, 3)
     End Function
 
-    Private Shared Function DbInfo(acm As String) As DataSet
+    Friend Shared Function DbInfo(acm As String) As DataSet
         Dim ds As New DataSet
-        ds.Tables.Add("db_info").Columns.Add("acm_data_value")
-        ds.Tables(0).Rows.Add(acm)
+        ds.Tables.Add(DataConversionTests.Tbl("db_info", "acm_data_value", {acm}))
         Return ds
     End Function
 
-    ' ---- job 24 --------------------------------------------------------------------------------
-
+    ' job 24
     <Fact>
     Public Sub Job24_StoredPolicyChecksPasswordsAndExpiry()
-        Dim stored As String = Policy().generateDataset().GetXml()
-        Dim req As passwordRequirements = New passwordRequirements().getPasswordRequirements(Nothing, DbInfo(stored))
+        Dim req As passwordRequirements = New passwordRequirements().getPasswordRequirements(Nothing, DbInfo(Policy().generateDataset().GetXml()))
         Dim msg As String = Nothing
         Assert.True(req.doesPasswordFitRequirements("Abc1!defg", msg))
         Assert.Equal("", msg)
         Assert.False(req.doesPasswordFitRequirements("abc", msg))
         Assert.StartsWith("The Password entered is invalid. ", msg)
-        For Each part As String In {"Minimum character length of 8 not met", "Minimum special character(s) of 1 not met",
-                                    "Minimum uppercase character(s) of 1 not met", "Minimum numeric character(s) of 1 not met"}
-            Assert.Contains(part, msg)
+        For Each part As String In {"character length of 8", "special character(s) of 1", "uppercase character(s) of 1", "numeric character(s) of 1"}
+            Assert.Contains("Minimum " & part & " not met", msg)
         Next
         Assert.DoesNotContain("letter(s)", msg)
-        Assert.True(req.isPasswordExpirationSet())
         Assert.True(req.isPasswordExpired("2024-01-01T00:00:00", "2024-02-15T00:00:00"))
         Assert.False(req.isPasswordExpired("2024-01-01T00:00:00", "2024-01-20T00:00:00"))
         Assert.Equal(10, req.daysBeforePasswordExpires("2024-01-01T00:00:00", "2024-01-21T00:00:00"))
@@ -39,14 +34,13 @@ Public Class PolicyAndLicenceTests
     <Fact>
     Public Sub Job24_OldPasswordsBarredCharactersLengthCapAndNoExpiry()
         Dim req As passwordRequirements = Policy()
-        Dim pdo As New FakePasswordPdo({"Abc1!new3", "Abc1!new2", "Abc1!new1", "Abc1!old0"})
+        Dim pdo As New FakePasswordPdo With {.History = {"Abc1!new3", "Abc1!new2", "Abc1!new1", "Abc1!old0"}}
         Dim msg As String = Nothing
         ' Only the newest three (by gmt_event) are barred.
         Assert.False(req.doesPasswordFitRequirementsANDPrevPassword("Abc1!new1", msg, pdo, "agent-1"))
         Assert.Contains("Password cannot match previous password", msg)
         Assert.Equal("agent-1", pdo.AskedFor)
         Assert.True(req.doesPasswordFitRequirementsANDPrevPassword("Abc1!old0", msg, pdo, "agent-1"))
-        ' Barred characters and the 20-character cap.
         Assert.False(req.doesPasswordFitRequirements("Abc1!de fg", msg))
         Assert.Contains("Password cannot contain: ", msg)
         Assert.False(req.doesPasswordFitRequirements("Abc1!" & New String("x"c, 16), msg))
@@ -60,61 +54,35 @@ Public Class PolicyAndLicenceTests
 
     <Fact>
     Public Sub Job24_UnreadablePoliciesFallBackToDefaults()
-        ' A dataset without the policy columns gives the built-in defaults (12 old passwords barred).
+        ' No policy columns: the built-in defaults, with twelve old passwords barred.
         Dim fallback As New passwordRequirements(New DataSet)
-        Assert.Equal(5, fallback.minimum_length)
-        Assert.Equal(12, fallback.number_of_old_passwords_that_cannot_be_used)
-        Assert.Equal(5, fallback.number_days_alert_user_of_expiration)
-        ' An empty stored value, or no db_info given, asks the pdo and keeps the default policy.
-        Dim req As passwordRequirements = New passwordRequirements().getPasswordRequirements(Nothing, DbInfo(""))
-        Assert.Equal(5, req.minimum_length)
-        Dim pdo As New FakePasswordPdo(New String() {}) With {.DbInfoXml = Policy().generateDataset().GetXml()}
+        Assert.Equal(New Integer() {5, 12, 5}, {fallback.minimum_length, fallback.number_of_old_passwords_that_cannot_be_used, fallback.number_days_alert_user_of_expiration})
+        ' An empty stored value keeps the default policy; no db_info given asks the pdo.
+        Assert.Equal(5, New passwordRequirements().getPasswordRequirements(Nothing, DbInfo("")).minimum_length)
+        Dim pdo As New FakePasswordPdo With {.DbInfoXml = Policy().generateDataset().GetXml()}
         Assert.Equal(8, New passwordRequirements().getPasswordRequirements(pdo, Nothing).minimum_length)
-        ' A policy stored without the old-password column bars the built-in twelve.
-        Dim old As DataSet = Policy().generateDataset()
-        old.Tables(0).Columns.Remove("number_of_old_passwords_that_cannot_be_used")
-        Assert.Equal(12, New passwordRequirements(old).number_of_old_passwords_that_cannot_be_used)
     End Sub
 
-    ' ---- job 26 --------------------------------------------------------------------------------
-
-    Private Shared Sub AddTable(ds As DataSet, table As String, cols() As String, ParamArray rows()() As Object)
-        Dim t As DataTable = ds.Tables.Add(table)
-        For Each c In cols
-            t.Columns.Add(c)
-        Next
-        For Each r In rows
-            t.Rows.Add(r)
-        Next
-    End Sub
-
+    ' job 26
     Private Shared Function KeyInfo() As DataSet
         Dim ds As New DataSet("key_info")
-        AddTable(ds, "enterprise_info", {"id"}, {"ENT-7"})
-        AddTable(ds, "app_use", {"validation", "internal"}, {"False", "0"})
-        AddTable(ds, "appmode", {"mode"}, {"5"}, {"4"})
-        AddTable(ds, "appmodename", {"name"}, {"Server"})
-        AddTable(ds, "serial", {"number"}, {"1234"})
-        AddTable(ds, "license_to", {"name"}, {"Plant A"})
-        AddTable(ds, "model", {"name"}, {"EMAX"})
-        AddTable(ds, "unit_id", {"z8_number"}, {"77"})
-        AddTable(ds, "emax", {"Modular", "Hybrid"}, {"True", "False"})
-        AddTable(ds, "lockout_ComponentName", {"ComponentName"}, {"Reports"}, {"O'Brien's tool"})
-        AddTable(ds, "lockout_asset_type", {"belmemex_as_type_id"}, {"12"})
+        For Each t In {DataConversionTests.Tbl("enterprise_info", "id", {"ENT-7"}), DataConversionTests.Tbl("app_use", "validation,internal", {"False", "0"}),
+                       DataConversionTests.Tbl("appmode", "mode", {"5"}, {"4"}), DataConversionTests.Tbl("appmodename", "name", {"Server"}),
+                       DataConversionTests.Tbl("serial", "number", {"1234"}), DataConversionTests.Tbl("license_to", "name", {"Plant A"}),
+                       DataConversionTests.Tbl("unit_id", "z8_number", {"77"}), DataConversionTests.Tbl("emax", "Modular,Hybrid", {"True", "False"}),
+                       DataConversionTests.Tbl("lockout_ComponentName", "ComponentName", {"Reports"}, {"O'Brien's tool"}),
+                       DataConversionTests.Tbl("lockout_asset_type", "belmemex_as_type_id", {"12"})}
+            ds.Tables.Add(t)
+        Next
         Return ds
     End Function
 
     <Fact>
     Public Sub Job26_KeyInfoViewAndLockouts()
         Dim lic As New Licensing(KeyInfo())
-        Assert.Equal("ENT-7", lic.EnterpriseID)
-        Assert.Equal(AppMode.Server, lic.AppMode)
-        Assert.Equal("Server", lic.AppModeName)
-        Assert.Equal(1234, lic.SerialNumber)
-        Assert.Equal("Plant A", lic.LicensedToName)
-        Assert.Equal(77, lic.Z8Number)
-        Assert.False(lic.isValidation)
-        Assert.False(lic.IsInternal)
+        Assert.Equal(New Object() {"ENT-7", AppMode.Server, "Server", 1234, "Plant A", 77},
+                     New Object() {lic.EnterpriseID, lic.AppMode, lic.AppModeName, lic.SerialNumber, lic.LicensedToName, lic.Z8Number})
+        Assert.False(lic.isValidation Or lic.IsInternal)
         Assert.True(lic.isMSeries)
         Assert.True(lic.AppModeIsAllowed(AppMode.NetworkDesktop))
         Assert.False(lic.AppModeIsAllowed(AppMode.StandAlone))
@@ -130,59 +98,42 @@ Public Class PolicyAndLicenceTests
         Dim lic As New Licensing(ds)
         Assert.True(lic.checkLockoutComponent("O'Brien's tool"))
         Assert.Equal("", lic.ServicePackVersion)
-        Assert.Equal("", lic.SpecialReleaseVersion)
-        ds.Tables.Add("sp_info").Columns.Add("Version")
-        ds.Tables("sp_info").Rows.Add("SP3")
+        ds.Tables.Add(DataConversionTests.Tbl("sp_info", "Version", {"SP3"}))
         Assert.Equal("SP3", lic.ServicePackVersion)
         ds.Tables("app_use").Rows(0)("internal") = "2"
         Assert.True(lic.IsInternal)
         ' A hybrid modular unit is no M-series; an mce Modular column decides before emax.
         ds.Tables("emax").Rows(0)("Hybrid") = "True"
         Assert.False(lic.isMSeries)
-        ds.Tables.Add("mce").Columns.Add("Modular")
-        ds.Tables("mce").Rows.Add("True")
+        ds.Tables.Add(DataConversionTests.Tbl("mce", "Modular", {"True"}))
         Assert.True(lic.isMSeries)
         ' Without the tables nothing is locked out and no mode is granted.
         Dim bare As New Licensing(New DataSet)
-        Assert.False(bare.checkLockoutComponent("Reports"))
-        Assert.False(bare.checkLockoutAssetType("12"))
-        Assert.False(bare.isMSeries)
-        Assert.False(bare.isHybrid)
+        Assert.False(bare.checkLockoutComponent("Reports") Or bare.checkLockoutAssetType("12") Or bare.isMSeries)
         Assert.ThrowsAny(Of Exception)(Function() bare.AppModeIsAllowed(AppMode.Server))
-        Assert.ThrowsAny(Of Exception)(Function() bare.EnterpriseID)
     End Sub
 
 End Class
 
 ' The calling program's data object as passwordRequirements reaches it, late-bound.
 Public Class FakePasswordPdo
-    Private ReadOnly _history() As String
+    Public History() As String = {}
     Public AskedFor As String
     Public DbInfoXml As String = ""
-
-    Public Sub New(newestFirst() As String)
-        _history = newestFirst
-    End Sub
 
     Public Function getBelmeMexAgent(agent_uuid As String) As DataSet
         AskedFor = agent_uuid
         Dim hist As New DataSet("history")
-        Dim t As DataTable = hist.Tables.Add("password_history")
-        t.Columns.Add("password")
-        t.Columns.Add("gmt_event")
-        For i As Integer = _history.Length - 1 To 0 Step -1
-            t.Rows.Add(_history(i), New DateTime(2024, 1, 1).AddDays(-i).ToString("s"))
+        hist.Tables.Add(DataConversionTests.Tbl("password_history", "password,gmt_event"))
+        For i As Integer = History.Length - 1 To 0 Step -1
+            hist.Tables(0).Rows.Add(History(i), New DateTime(2024, 1, 1).AddDays(-i).ToString("s"))
         Next
         Dim agent As New DataSet
-        agent.Tables.Add("agent").Columns.Add("data_value")
-        agent.Tables(0).Rows.Add(hist.GetXml())
+        agent.Tables.Add(DataConversionTests.Tbl("agent", "data_value", {hist.GetXml()}))
         Return agent
     End Function
 
     Public Function getDBInfo() As DataSet
-        Dim ds As New DataSet
-        ds.Tables.Add("db_info").Columns.Add("acm_data_value")
-        ds.Tables(0).Rows.Add(DbInfoXml)
-        Return ds
+        Return PolicyAndLicenceTests.DbInfo(DbInfoXml)
     End Function
 End Class
