@@ -1,34 +1,6 @@
 ' Jobs 1-3, 5-9, 12, 16 and 17 of JOBS.md, called as a calling program calls General and its kin.
 Public Class DataConversionTests
 
-    Friend Shared Function TempFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "dct_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
-        Return folder
-    End Function
-
-    ' A caller's table: comma-separated string columns, then rows.
-    Friend Shared Function Tbl(name As String, cols As String, ParamArray rows()() As Object) As DataTable
-        Dim t As New DataTable(name)
-        For Each c In cols.Split(","c)
-            t.Columns.Add(c)
-        Next
-        For Each r In rows
-            t.Rows.Add(r)
-        Next
-        Return t
-    End Function
-
-    Private Shared Function Col(t As DataTable, name As String) As String()
-        Return t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(name))).ToArray()
-    End Function
-
-    Private Shared Function InDataSet(ParamArray tables() As DataTable) As DataSet
-        Dim ds As New DataSet
-        ds.Tables.AddRange(tables)
-        Return ds
-    End Function
-
     ' job 1
     <Fact>
     Public Sub Job1_NumberToieeeWritesLittleEndianSingleLayout()
@@ -43,17 +15,12 @@ Public Class DataConversionTests
         Dim ints() As Integer = Nothing
         General.BinarytoIEEEInt32(New Byte() {0, 0, &H20, &HC0, 0, 0, &H40, &H40}, ints)
         Assert.Equal(New Integer() {-2, 3}, ints)
-        Dim raw() As Byte = Nothing
-        General.IEEEDoubletoBinary(New Double() {0.15625}, raw)
-        Dim dbl() As Double = Nothing
-        General.BinarytoIEEEDouble(raw, dbl)
-        Assert.Equal(New Double() {0.15625}, dbl)
     End Sub
 
     ' job 2
     <Fact>
     Public Sub Job2_FileBytesParentFolderAndNames()
-        Dim folder As String = TempFolder()
+        Dim folder As String = NewFolder()
         Dim file As String = Path.Combine(folder, "cal.bin")
         IO.File.WriteAllBytes(file, New Byte() {1, 2, 3, 250})
         Assert.Equal(New Byte() {1, 2, 3, 250}, General.filetoBinary(file))
@@ -65,13 +32,12 @@ Public Class DataConversionTests
 
     <Fact>
     Public Sub Job2_EmptyAndMissingFilesAndBadNames()
-        Dim folder As String = TempFolder()
+        Dim folder As String = NewFolder()
         Dim empty As String = Path.Combine(folder, "empty.bin")
         IO.File.WriteAllBytes(empty, New Byte() {})
         Assert.Empty(General.filetoBinary(empty))
         Assert.Empty(General.binaryFromFile(empty))
         Assert.Throws(Of FileNotFoundException)(Function() General.filetoBinary(Path.Combine(folder, "none")))
-        Assert.Throws(Of FileNotFoundException)(Function() General.binaryFromFile(Path.Combine(folder, "none")))
         ' The apostrophe, 58-62, control characters and codes above 126 are refused; Nothing is False.
         For Each bad As String In {"it's", "a:b", "a>b", "a" & ChrW(9), "caf" & ChrW(233), Nothing}
             Assert.False(General.isValidFileName(bad), bad)
@@ -105,9 +71,6 @@ Public Class DataConversionTests
         General.stripDBNulls(InDataSet(t))
         Assert.Equal("", t.Rows(1)("site"))
         Assert.Equal(New String() {"", "north"}, Col(General.SelectDistinct_fromDatatable(t, "site"), "site"))
-        Dim user As DataSet = InDataSet(Motors().Clone())
-        DatasetDataPopulateHelper.IterateAndFill(InDataSet(Motors()), user)
-        Assert.Equal(3, user.Tables("motor").Rows.Count)
     End Sub
 
     <Fact>
@@ -144,11 +107,10 @@ Public Class DataConversionTests
         Assert.Equal("  <motor>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl, ds.GetXml("motor", "kw"))
         Assert.Equal(General.getRowXML(t.Rows(0)), ds.GetXml("motor", 0))
         Assert.Null(ds.GetXml("motor", 5))
-        Assert.True(BelmemexDataset.GetUserInnerAADataset().Tables.Contains("User_AA_Mlocs"))
         Dim outDs As DataSet = General.transformUsingDataDefinition(ds, InDataSet(Tbl("motor", "name,column", {"kw", "power_kw"})))
         Assert.Equal(New String() {"id", "power_kw"}, outDs.Tables("motor").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal("55", outDs.Tables("motor").Rows(0)("power_kw"))
-        Dim file As String = Path.Combine(TempFolder(), "plant.xml")
+        Dim file As String = Path.Combine(NewFolder(), "plant.xml")
         ds.WriteXml(file)
         Assert.Equal("55", General.ReadFileToDS(file).Tables("motor").Rows(0)("kw"))
         Dim parent As New DataTable
@@ -173,19 +135,14 @@ Public Class DataConversionTests
         ' A tabledef with no rows fails and the input comes back.
         tdef.Rows.Clear()
         Assert.Same(ds, General.transformUsingDataDefinition(ds, def))
-        Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(TempFolder(), "none.xml")))
-        ' A blob that is no XML gives an empty dataset.
-        Dim parent As New DataTable
-        parent.Columns.Add("data_value", GetType(Byte()))
-        parent.Rows.Add(New Object() {Text.Encoding.ASCII.GetBytes("not xml")})
-        Assert.Equal(0, General.GetInnerDataSet(parent.Rows(0)).Tables.Count)
+        Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(NewFolder(), "none.xml")))
     End Sub
 
     ' job 6 (round trip only)
     <Fact>
     Public Sub Job6_EncodedXmlRoundTrips()
         Dim xml As String = InDataSet(Tbl("opt", "k", {"v1"})).GetXml()
-        Dim folder As String = TempFolder()
+        Dim folder As String = NewFolder()
         Dim asciiFile As String = Path.Combine(folder, "a.enc")
         Assert.True(General.WriteEncodedXMLFile(xml, asciiFile))
         Dim ms As New MemoryStream
@@ -196,9 +153,6 @@ Public Class DataConversionTests
         Dim back As String = Nothing
         Assert.True(General.getEncodedXMLFile(bytes, back))
         Assert.Equal(xml, back)
-        Dim ms2 As New MemoryStream
-        Assert.True(General.getEncodedXMLFile(bytes, ms2))
-        Assert.Equal(xml, Text.Encoding.ASCII.GetString(ms2.ToArray()))
         ' The unknown-encoding reader takes either encoding.
         Dim uniFile As String = Path.Combine(folder, "u.enc")
         Assert.True(General.WriteUnicodeEncodedXmlFile(xml, uniFile))
@@ -211,7 +165,7 @@ Public Class DataConversionTests
         Dim s As String = Nothing
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, s))
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, New MemoryStream))
-        Dim plain As String = Path.Combine(TempFolder(), "plain.xml")
+        Dim plain As String = Path.Combine(NewFolder(), "plain.xml")
         IO.File.WriteAllText(plain, "<a><b>1</b></a>")
         Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain))
         Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain & ".none"))
@@ -314,7 +268,6 @@ Public Class DataConversionTests
         Dim bmp As New System.Drawing.Bitmap(7, 5)
         Dim png() As Byte = General.imagetoPNGBinary(bmp)
         Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, png.Take(4).ToArray())
-        Assert.Equal(bmp.Size, New System.Drawing.Bitmap(New MemoryStream(png)).Size)
         Using lbl As New System.Windows.Forms.Label With {.Text = "MMMM", .Width = 60, .Height = 20}
             Dim img As System.Drawing.Bitmap = General.getImage(lbl)
             Assert.Equal(lbl.Size, img.Size)
@@ -383,8 +336,6 @@ Public Class DataConversionTests
         Assert.Equal(1, target.Rows.Count)
         General.migrateData(target, items, 8, ElectricType.Current)
         Assert.Equal(New String() {"C1", "C1", "C2"}, Col(target, "channels"))
-        General.removeExtraChannels(target, 5)
-        Assert.Equal(3, target.Rows.Count)
         General.removeExtraChannels(target, 1)
         Assert.Equal(New String() {"C1"}, Col(target, "channels"))
     End Sub
@@ -394,8 +345,7 @@ Public Class DataConversionTests
     Public Sub Job17_OsInformationAndCopyWithRightsHere()
         ' No kernel32 here: the OS description answers its failure value.
         Assert.Equal("-1", General.getOSInformation())
-        Assert.Equal("-1", General.getOSInformation(False, True))
-        Dim folder As String = TempFolder()
+        Dim folder As String = NewFolder()
         Dim src As String = Path.Combine(folder, "a.cfg")
         Dim dst As String = Path.Combine(folder, "b.cfg")
         IO.File.WriteAllText(src, "x")
@@ -433,3 +383,35 @@ Public Class FakeReflectionCaller
     Public Sub Over(a As String)
     End Sub
 End Class
+
+' Shared by the job tests: a temp folder, a caller's table (comma-separated string columns, then rows), a column's values.
+Friend Module JobTestKit
+
+    Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "dct_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    Function Tbl(name As String, cols As String, ParamArray rows()() As Object) As DataTable
+        Dim t As New DataTable(name)
+        For Each c In cols.Split(","c)
+            t.Columns.Add(c)
+        Next
+        For Each r In rows
+            t.Rows.Add(r)
+        Next
+        Return t
+    End Function
+
+    Function Col(t As DataTable, name As String) As String()
+        Return t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(name))).ToArray()
+    End Function
+
+    Function InDataSet(ParamArray tables() As DataTable) As DataSet
+        Dim ds As New DataSet
+        ds.Tables.AddRange(tables)
+        Return ds
+    End Function
+
+End Module

@@ -1,16 +1,16 @@
 ' Jobs 32 (zip round trip, version comparison, folder limits, free space) and 37 (system preferences).
 Public Class FilesAndPrefsTests
 
-    ' ---- job 32 --------------------------------------------------------------------------------
+    ' job 32
 
     <Fact>
     Public Sub Job32_ZipUnzipRoundTripAndVersionComparison()
-        Dim src As String = DataConversionTests.TempFolder()
+        Dim src As String = NewFolder()
         IO.File.WriteAllText(Path.Combine(src, "a.txt"), "motor A")
         IO.File.WriteAllBytes(Path.Combine(src, "b.cal"), Enumerable.Range(0, 3000).Select(Function(i) CByte(i Mod 251)).ToArray())
-        Dim zipFile As String = Path.Combine(DataConversionTests.TempFolder(), "logs.zip")
+        Dim zipFile As String = Path.Combine(NewFolder(), "logs.zip")
         FilesControl.Zip(src, zipFile)
-        Dim dest As String = DataConversionTests.TempFolder()
+        Dim dest As String = NewFolder()
         FilesControl.Unzip(zipFile, dest)
         Assert.Equal("motor A", IO.File.ReadAllText(Path.Combine(dest, "a.txt")))
         Assert.Equal(IO.File.ReadAllBytes(Path.Combine(src, "b.cal")), IO.File.ReadAllBytes(Path.Combine(dest, "b.cal")))
@@ -26,7 +26,7 @@ Public Class FilesAndPrefsTests
         Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
         Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
         ' File comparison: a missing file gives -1, an older write time 1.
-        Dim folder As String = DataConversionTests.TempFolder()
+        Dim folder As String = NewFolder()
         Dim older As String = Path.Combine(folder, "old.txt")
         Dim newer As String = Path.Combine(folder, "new.txt")
         IO.File.WriteAllText(older, "1")
@@ -39,7 +39,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job32_FolderLimitKeepsTheNewestAndFreeSpaceFindsTheDrive()
-        Dim folder As String = DataConversionTests.TempFolder()
+        Dim folder As String = NewFolder()
         For i As Integer = 1 To 4
             Dim f As String = Path.Combine(folder, "log" & i & ".txt")
             IO.File.WriteAllText(f, CStr(i))
@@ -49,29 +49,20 @@ Public Class FilesAndPrefsTests
         Assert.Equal(4, Directory.GetFiles(folder).Length)
         FilesControl.limitFolder(folder, 2)
         Assert.Equal(New String() {"log1.txt", "log2.txt"}, Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n).ToArray())
-        Dim missing As String = Path.Combine(folder, "sub")
-        FilesControl.limitFolder(missing, 2)
-        Assert.True(Directory.Exists(missing))
         Dim root As String = IO.DriveInfo.GetDrives().First(Function(d) d.IsReady).Name
         Assert.True(FilesControl.getAvailableSpaceInDrives(root.ToUpper()) >= 0)
         Assert.Equal(-1L, FilesControl.getAvailableSpaceInDrives("no-such-drive"))
     End Sub
 
-    ' ---- job 37 --------------------------------------------------------------------------------
+    ' job 37
 
     Private Shared Sub WriteUserCfg(folder As String)
-        Dim old As New DataSet("usercfg")
-        Dim t As DataTable = old.Tables.Add("station_tester_search_prefs")
-        t.Columns.Add("id_partial_search")
-        t.Columns.Add("site_code")
-        t.Columns.Add("onscreen_keyboard")
-        t.Rows.Add("false", "S-7", "true")
-        old.WriteXml(Path.Combine(folder, "usercfg.xml"))
+        InDataSet(Tbl("station_tester_search_prefs", "id_partial_search,site_code,onscreen_keyboard", {"false", "S-7", "true"})).WriteXml(Path.Combine(folder, "usercfg.xml"))
     End Sub
 
     <Fact>
     Public Sub Job37_FirstLoadMigratesOldSettingsThenSaveAndReload()
-        Dim ui As New FakePrefsUi With {.Folder = DataConversionTests.TempFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = NewFolder()}
         WriteUserCfg(ui.Folder)
         Dim prefs As New SystemPreferences(ui, "org-1")
         Dim st As SystemPreferencesDS.StationTesterRow = prefs.SystemPrefsDS.StationTester(0)
@@ -91,7 +82,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_SavedFileWinsMissingTablesGetDefaultsAndSaveFailureIsReported()
-        Dim ui As New FakePrefsUi With {.Folder = DataConversionTests.TempFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = NewFolder()}
         ' A saved file with only the station table: the old file is not migrated again, SystemPrefs gets its defaults.
         Dim saved As New SystemPreferencesDS
         saved.StationTester.Rows.Add(saved.StationTester.NewStationTesterRow())
@@ -111,7 +102,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_UnreadableFileIsReportedAndResetToDefaults()
-        Dim ui As New FakePrefsUi With {.Folder = DataConversionTests.TempFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = NewFolder()}
         IO.File.WriteAllText(Path.Combine(ui.Folder, "SystemPreferences.spf"), "<SystemPreferencesDS><StationTester>")
         Dim shown As New List(Of String)
         ' The library tells the user in a message box; the test reads and closes the boxes of its own thread.

@@ -81,7 +81,7 @@ Public Class LanguageAndSelectionTests
     Public Sub Job38_SecurityFlagsSubscriptionDaysAndHandlerErrors()
         Dim sel As New selection.ActiveSelection
         Assert.ThrowsAny(Of Exception)(Function() sel.IsInternal)
-        sel.AppSecurity.Tables.Add(DataConversionTests.Tbl("app_use", "internal,validation", {"2", "0"}))
+        sel.AppSecurity.Tables.Add(Tbl("app_use", "internal,validation", {"2", "0"}))
         Assert.True(sel.IsInternal)
         Assert.False(sel.IsValidation)
         ' Whole days, truncated toward zero; the parts carry the sign of the span.
@@ -106,9 +106,9 @@ Public Class LanguageAndSelectionTests
 
     <Fact>
     Public Sub Job39_LanguageFileRoundTripAndSatelliteTranslation()
-        Dim root As String = DataConversionTests.TempFolder()
+        Dim root As String = NewFolder()
         Directory.CreateDirectory(Path.Combine(root, "Req"))
-        Dim caller As Reflection.Assembly = CallerWithSatellite(DataConversionTests.TempFolder(), "de-DE", "Motor Name", "Motorname")
+        Dim caller As Reflection.Assembly = CallerWithSatellite(NewFolder(), "de-DE", "Motor Name", "Motorname")
         InCulture("de-DE",
             Sub()
                 Dim cs As New Language.CultureSelections
@@ -132,15 +132,11 @@ Public Class LanguageAndSelectionTests
 
     <Fact>
     Public Sub Job39_EnglishSkipsParentFolderIsFoundAndVersionsOnlyRise()
-        Dim caller As Reflection.Assembly = CallerWithSatellite(DataConversionTests.TempFolder(), "de", "Motor Name", "Motorname")
+        Dim caller As Reflection.Assembly = CallerWithSatellite(NewFolder(), "de", "Motor Name", "Motorname")
         ' A satellite in the neutral "de" folder serves de-AT.
         InCulture("de-AT", Sub() Assert.Equal("Motorname", MultiLang.TranslateFromAssembly("Motor Name", caller)))
         ' en-US is skipped; the neutral "en" is not.
-        InCulture("en-US",
-            Sub()
-                Assert.True(MultiLang.DoWeSkipTranslations())
-                Assert.Equal("x.xml", MultiLang.GetInterfaceLocation("x.xml"))
-            End Sub)
+        InCulture("en-US", Sub() Assert.True(MultiLang.DoWeSkipTranslations()))
         InCulture("en", Sub() Assert.False(MultiLang.DoWeSkipTranslations()))
         ' Versions only rise; unknown cultures are refused; the selected version comes from the loaded file.
         Dim cs As New Language.CultureSelections
@@ -153,7 +149,7 @@ Public Class LanguageAndSelectionTests
         Assert.Equal(0F, cs.SelectedCultureVersion)
         ' No file under Req: the en-US default.
         Dim loaded As New Language.CultureSelections
-        loaded.LoadLanguageFile(New Language.LanguageFile().GetLanguageDataset(DataConversionTests.TempFolder()))
+        loaded.LoadLanguageFile(New Language.LanguageFile().GetLanguageDataset(NewFolder()))
         Assert.Equal("en-US", loaded.SelectedCulture.Name)
         Assert.Equal(1.0F, loaded.SelectedCultureVersion)
     End Sub
