@@ -102,9 +102,8 @@ Public Class DataConversionTests
         Dim ds As New BelmemexDataset("plant")
         Dim t As DataTable = Tbl("motor", "id,kw", {"7", "55"})
         ds.Tables.Add(t)
-        Dim nl As String = ControlChars.CrLf
-        Assert.Equal("<plant>" & nl & "  <motor>" & nl & "    <id>7</id>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl & "</plant>" & nl, ds.GetXml())
-        Assert.Equal("  <motor>" & nl & "    <kw>55</kw>" & nl & "  </motor>" & nl, ds.GetXml("motor", "kw"))
+        Assert.Equal("<plant>|  <motor>|    <id>7</id>|    <kw>55</kw>|  </motor>|</plant>|".Replace("|", vbCrLf), ds.GetXml())
+        Assert.Equal("  <motor>|    <kw>55</kw>|  </motor>|".Replace("|", vbCrLf), ds.GetXml("motor", "kw"))
         Assert.Equal(General.getRowXML(t.Rows(0)), ds.GetXml("motor", 0))
         Assert.Null(ds.GetXml("motor", 5))
         Dim outDs As DataSet = General.transformUsingDataDefinition(ds, InDataSet(Tbl("motor", "name,column", {"kw", "power_kw"})))
@@ -123,8 +122,7 @@ Public Class DataConversionTests
     <Fact>
     Public Sub Job5_XmlRulesAndErrorPaths()
         ' An empty table also gets a self-closing element after its structure.
-        Dim nl As String = ControlChars.CrLf
-        Assert.Equal("  <empty>" & nl & "    <a />" & nl & "  </empty>" & nl & " <empty />" & nl, General.getTableXML(Tbl("empty", "a"), True))
+        Assert.Equal("  <empty>|    <a />|  </empty>| <empty />|".Replace("|", vbCrLf), General.getTableXML(Tbl("empty", "a"), True))
         ' The tabledef names the result and, with keep_extra_columns false, drops unmapped columns.
         Dim ds As DataSet = InDataSet(Tbl("motor", "kw,extra", {"55", "x"}))
         Dim tdef As DataTable = Tbl("tabledef", "datasetname,keep_extra_columns", {"renamed", "false"})

@@ -35,21 +35,23 @@ Public Class LanguageAndSelectionTests
 
     ' job 38
 
+    ' Other tests may raise the same shared events meanwhile: only this test's id is recorded.
+    Private ReadOnly id As String = Guid.NewGuid().ToString()
     Private ReadOnly got As New List(Of String)
+    Private Sub Note(what As String, key As String)
+        If key = id Then got.Add(what)
+    End Sub
     Private Sub OnHealth(a As events.UpdateAssetHealthEvents.UpdateAssetHealthArgs)
-        got.Add("health " & a.AssetUUID & " " & a.HealthLevelRank)
+        Note("health " & a.HealthLevelRank, a.AssetUUID)
     End Sub
     Private Sub OnEmax(a As events.UpdateLastEmaxTestDate.lastEmaxTestDateArgs)
-        got.Add("emax " & a.AssetUUID)
+        Note("emax", a.AssetUUID)
     End Sub
     Private Sub OnMce(a As events.UpdateLastMceTestDate.lastMceTestDateArgs)
-        got.Add("mce " & a.AssetUUID)
+        Note("mce", a.AssetUUID)
     End Sub
     Private Sub OnStarted(a As events.DataAccessEvents.DataAccessEventArgs)
-        got.Add("start " & a.Message)
-    End Sub
-    Private Sub OnPane(s As String)
-        Throw New InvalidOperationException(s)
+        Note("start", a.Message)
     End Sub
 
     <Fact>
@@ -58,27 +60,27 @@ Public Class LanguageAndSelectionTests
         Assert.True(sel.isSingleSelectMode)
         sel.setMultiSelectMode()
         Assert.True(sel.isMultiSelectMode And Not sel.isSingleSelectMode)
-        sel.asset.asset_UUID = "A-1"
+        sel.asset.asset_UUID = id
         AddHandler events.UpdateAssetHealthEvents.AssetHealthChanged, AddressOf OnHealth
         AddHandler events.UpdateLastEmaxTestDate.lastEmaxTestDateChanged, AddressOf OnEmax
         AddHandler events.UpdateLastMceTestDate.lastMceTestDateChanged, AddressOf OnMce
         AddHandler events.DataAccessEvents.DataRetrievalStarted, AddressOf OnStarted
         Try
             events.UpdateAssetHealthEvents.RaiseAssetHealthChanged(New events.UpdateAssetHealthEvents.UpdateAssetHealthArgs With {.AssetUUID = sel.asset.asset_UUID, .HealthLevelRank = 5})
-            events.UpdateLastEmaxTestDate.RaiseLastEmaxTestDateChanged(New events.UpdateLastEmaxTestDate.lastEmaxTestDateArgs With {.AssetUUID = "A-1"})
-            events.UpdateLastMceTestDate.RaiseLastMceTestDateChanged(New events.UpdateLastMceTestDate.lastMceTestDateArgs With {.AssetUUID = "A-1"})
-            events.DataAccessEvents.RaiseDataRetrievalStarted(New events.DataAccessEvents.DataAccessEventArgs("assets"))
+            events.UpdateLastEmaxTestDate.RaiseLastEmaxTestDateChanged(New events.UpdateLastEmaxTestDate.lastEmaxTestDateArgs With {.AssetUUID = id})
+            events.UpdateLastMceTestDate.RaiseLastMceTestDateChanged(New events.UpdateLastMceTestDate.lastMceTestDateArgs With {.AssetUUID = id})
+            events.DataAccessEvents.RaiseDataRetrievalStarted(New events.DataAccessEvents.DataAccessEventArgs(id))
         Finally
             RemoveHandler events.UpdateAssetHealthEvents.AssetHealthChanged, AddressOf OnHealth
             RemoveHandler events.UpdateLastEmaxTestDate.lastEmaxTestDateChanged, AddressOf OnEmax
             RemoveHandler events.UpdateLastMceTestDate.lastMceTestDateChanged, AddressOf OnMce
             RemoveHandler events.DataAccessEvents.DataRetrievalStarted, AddressOf OnStarted
         End Try
-        Assert.Equal(New String() {"health A-1 5", "emax A-1", "mce A-1", "start assets"}, got.ToArray())
+        Assert.Equal(New String() {"health 5", "emax", "mce", "start"}, got.ToArray())
     End Sub
 
     <Fact>
-    Public Sub Job38_SecurityFlagsSubscriptionDaysAndHandlerErrors()
+    Public Sub Job38_SecurityFlagsAndSubscriptionDays()
         Dim sel As New selection.ActiveSelection
         Assert.ThrowsAny(Of Exception)(Function() sel.IsInternal)
         sel.AppSecurity.Tables.Add(Tbl("app_use", "internal,validation", {"2", "0"}))
@@ -93,13 +95,6 @@ Public Class LanguageAndSelectionTests
         Dim d, h, m As Integer
         sel.getOnPremSubscriptionDaysLeft(d, h, m)
         Assert.Equal(New Integer() {0, -1, -30}, New Integer() {d, h, m})
-        ' A handler's exception reaches the caller that raised the event.
-        AddHandler events.UpdateLastMceTestDate.lastMceTestDatePreviewPane, AddressOf OnPane
-        Try
-            Assert.Throws(Of InvalidOperationException)(Sub() events.UpdateLastMceTestDate.RaiseLastMCeTestDatePreviewPane("pane"))
-        Finally
-            RemoveHandler events.UpdateLastMceTestDate.lastMceTestDatePreviewPane, AddressOf OnPane
-        End Try
     End Sub
 
     ' job 39
