@@ -4,10 +4,10 @@ Public Class DataConversionTests
     ' job 1
     <Fact>
     Public Sub Job1_NumberToieeeWritesLittleEndianSingleLayout()
-        ' 0.15625 = 0x3E200000 (halving loop), -2.5 = 0xC0200000 (sign, doubling loop), 0 the zero path.
+        ' 0.1 = 0x3DCCCCCD (halving loop), -2.5 = 0xC0200000 (sign, doubling loop), 0 the zero path.
         Dim b(3) As Byte
-        General.NumberToieee(0.15625F, b)
-        Assert.Equal(New Byte() {0, 0, &H20, &H3E}, b)
+        General.NumberToieee(0.1F, b)
+        Assert.Equal(New Byte() {&HCD, &HCC, &HCC, &H3D}, b)
         General.NumberToieee(-2.5F, b)
         Assert.Equal(New Byte() {0, 0, &H20, &HC0}, b)
         General.NumberToieee(0F, b)
@@ -62,15 +62,17 @@ Public Class DataConversionTests
     Public Sub Job3_CopySelectReverseStripAndDistinct()
         Dim t As DataTable = Motors()
         Assert.Equal(3, General.copyTableToNewDataset(t, "copy").Tables("motor").Rows.Count)
+        t.Rows(2)("site") = "south"
         Dim sel As DataSet = General.copySelectionToNewDataset(t, "id > 1", "sel")
         Assert.Equal(New String() {"2", "3"}, Col(sel.Tables(0), "id"))
-        Assert.Equal(DataRowState.Unchanged, sel.Tables(0).Rows(0).RowState)
+        Assert.Equal(DataRowState.Unchanged, sel.Tables(0).Rows(1).RowState)
         t.PrimaryKey = Nothing
         General.reverseTable(t)
         Assert.Equal(New String() {"mill", "fan", "pump"}, Col(t, "name"))
         General.stripDBNulls(InDataSet(t))
         Assert.Equal("", t.Rows(1)("site"))
-        Assert.Equal(New String() {"", "north"}, Col(General.SelectDistinct_fromDatatable(t, "site"), "site"))
+        t.Rows.Add(4, "kiln", "north")
+        Assert.Equal(New String() {"", "north", "south"}, Col(General.SelectDistinct_fromDatatable(t, "site"), "site"))
     End Sub
 
     <Fact>
@@ -94,6 +96,19 @@ Public Class DataConversionTests
         Dim names As DataTable = Tbl("n", "ID,name", {"3", "mill-renamed"})
         General.copyToTableWhereColumnsMatch(New String() {"id"}, names, target)
         Assert.Equal(New String() {"mill-renamed", "north"}, New String() {CStr(target.Rows.Find(3)("name")), CStr(target.Rows.Find(3)("site"))})
+    End Sub
+
+    <Fact>
+    Public Sub Job3_FillHelperFillsNullsByPositionAndKeepsWhatIsAbsent()
+        Dim u As DataTable = Motors()
+        u.Rows(1)("name") = DBNull.Value
+        u.Rows(0)("site") = "east"
+        DatasetDataPopulateHelper.IterateAndFill(InDataSet(Motors()), InDataSet(u))
+        Assert.Equal(New String() {"pump", "fan", "mill"}, Col(u, "name"))
+        Assert.Equal("east", u.Rows(0)("site"))
+        Dim kept As String = "keep"
+        DatasetDataPopulateHelper.SetValueIfExisting(u.Rows(1), "no_such_column", kept)
+        Assert.Equal("keep", kept)
     End Sub
 
     ' job 5
@@ -151,6 +166,9 @@ Public Class DataConversionTests
         Dim back As String = Nothing
         Assert.True(General.getEncodedXMLFile(bytes, back))
         Assert.Equal(xml, back)
+        ms = New MemoryStream
+        Assert.True(General.getEncodedXMLFile(bytes, ms))
+        Assert.Equal(xml, Text.Encoding.ASCII.GetString(ms.ToArray()))
         ' The unknown-encoding reader takes either encoding.
         Dim uniFile As String = Path.Combine(folder, "u.enc")
         Assert.True(General.WriteUnicodeEncodedXmlFile(xml, uniFile))
@@ -301,12 +319,12 @@ Public Class DataConversionTests
     <Fact>
     Public Sub Job16_CaptureListForSectionAndType()
         ' Section 3, type 19: voltage capped at 3 first, then current fills up to 6 in total.
-        Dim items As DataTable = Channels({"V1", "1", "3"}, {"V2", "1", "3"}, {"C1", "2", "3"}, {"C2", "2", "3"},
-                                          {"C3", "2", "3"}, {"C4", "2", "3"}, {"C5", "2", "3"}, {"X1", "1", "5"})
+        Dim items As DataTable = Channels({"V1", "1", "3"}, {"V2", "1", "3"}, {"V3", "1", "3"}, {"V4", "1", "3"}, {"C1", "2", "3"},
+                                          {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"}, {"X1", "1", "5"})
         Dim capture As DataTable = General.hasValidApplicationType(19, 3, items, TestSetup(Nothing))
         Assert.Equal("capture", capture.TableName)
-        Assert.Equal(New String() {"V1", "V2", "C1", "C2", "C3", "C4"}, Col(capture, "channels"))
-        Assert.Equal(New Object() {ElectricType.Voltage, ElectricType.Voltage, ElectricType.Current, ElectricType.Current, ElectricType.Current, ElectricType.Current},
+        Assert.Equal(New String() {"V1", "V2", "V3", "C1", "C2", "C3"}, Col(capture, "channels"))
+        Assert.Equal(New Object() {ElectricType.Voltage, ElectricType.Voltage, ElectricType.Voltage, ElectricType.Current, ElectricType.Current, ElectricType.Current},
                      Col(capture, "application_type").Select(Function(s) [Enum].Parse(GetType(ElectricType), s)).ToArray())
     End Sub
 
