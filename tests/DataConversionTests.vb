@@ -20,7 +20,7 @@ Public Class DataConversionTests
     ' job 2
     <Fact>
     Public Sub Job2_FileBytesParentFolderAndNames()
-        Dim folder As String = NewFolder()
+        Dim folder As String = KitFolder()
         Dim file As String = Path.Combine(folder, "cal.bin")
         IO.File.WriteAllBytes(file, New Byte() {1, 2, 3, 250})
         Assert.Equal(New Byte() {1, 2, 3, 250}, General.filetoBinary(file))
@@ -32,7 +32,7 @@ Public Class DataConversionTests
 
     <Fact>
     Public Sub Job2_EmptyAndMissingFilesAndBadNames()
-        Dim folder As String = NewFolder()
+        Dim folder As String = KitFolder()
         Dim empty As String = Path.Combine(folder, "empty.bin")
         IO.File.WriteAllBytes(empty, New Byte() {})
         Assert.Empty(General.filetoBinary(empty))
@@ -64,15 +64,15 @@ Public Class DataConversionTests
         Assert.Equal(3, General.copyTableToNewDataset(t, "copy").Tables("motor").Rows.Count)
         t.Rows(2)("site") = "south"
         Dim sel As DataSet = General.copySelectionToNewDataset(t, "id > 1", "sel")
-        Assert.Equal(New String() {"2", "3"}, Col(sel.Tables(0), "id"))
+        Assert.Equal(New String() {"2", "3"}, KitColumn(sel.Tables(0), "id"))
         Assert.Equal(DataRowState.Unchanged, sel.Tables(0).Rows(1).RowState)
         t.PrimaryKey = Nothing
         General.reverseTable(t)
-        Assert.Equal(New String() {"mill", "fan", "pump"}, Col(t, "name"))
-        General.stripDBNulls(InDataSet(t))
+        Assert.Equal(New String() {"mill", "fan", "pump"}, KitColumn(t, "name"))
+        General.stripDBNulls(KitDataSet(t))
         Assert.Equal("", t.Rows(1)("site"))
         t.Rows.Add(4, "kiln", "north")
-        Assert.Equal(New String() {"", "north", "south"}, Col(General.SelectDistinct_fromDatatable(t, "site"), "site"))
+        Assert.Equal(New String() {"", "north", "south"}, KitColumn(General.SelectDistinct_fromDatatable(t, "site"), "site"))
     End Sub
 
     <Fact>
@@ -91,9 +91,9 @@ Public Class DataConversionTests
         src.Rows(0)("name") = "pump-new"
         src.Rows.Add(4, "kiln", "south")
         General.copySelectionToTable("id = 1 or id = 4", src, target)
-        Assert.Equal(New String() {"pump-new", "fan", "mill", "kiln"}, Col(target, "name"))
+        Assert.Equal(New String() {"pump-new", "fan", "mill", "kiln"}, KitColumn(target, "name"))
         ' copyToTableWhereColumnsMatch copies the shared columns (any case) to rows matching on the key.
-        Dim names As DataTable = Tbl("n", "ID,name", {"3", "mill-renamed"})
+        Dim names As DataTable = KitTable("n", "ID,name", {"3", "mill-renamed"})
         General.copyToTableWhereColumnsMatch(New String() {"id"}, names, target)
         Assert.Equal(New String() {"mill-renamed", "north"}, New String() {CStr(target.Rows.Find(3)("name")), CStr(target.Rows.Find(3)("site"))})
     End Sub
@@ -103,8 +103,8 @@ Public Class DataConversionTests
         Dim u As DataTable = Motors()
         u.Rows(1)("name") = DBNull.Value
         u.Rows(0)("site") = "east"
-        DatasetDataPopulateHelper.IterateAndFill(InDataSet(Motors()), InDataSet(u))
-        Assert.Equal(New String() {"pump", "fan", "mill"}, Col(u, "name"))
+        DatasetDataPopulateHelper.IterateAndFill(KitDataSet(Motors()), KitDataSet(u))
+        Assert.Equal(New String() {"pump", "fan", "mill"}, KitColumn(u, "name"))
         Assert.Equal("east", u.Rows(0)("site"))
         Dim kept As String = "keep"
         DatasetDataPopulateHelper.SetValueIfExisting(u.Rows(1), "no_such_column", kept)
@@ -115,47 +115,47 @@ Public Class DataConversionTests
     <Fact>
     Public Sub Job5_XmlViewsTransformReadFileAndInnerDataSet()
         Dim ds As New BelmemexDataset("plant")
-        Dim t As DataTable = Tbl("motor", "id,kw", {"7", "55"})
+        Dim t As DataTable = KitTable("motor", "id,kw", {"7", "55"})
         ds.Tables.Add(t)
         Assert.Equal("<plant>|  <motor>|    <id>7</id>|    <kw>55</kw>|  </motor>|</plant>|".Replace("|", vbCrLf), ds.GetXml())
         Assert.Equal("  <motor>|    <kw>55</kw>|  </motor>|".Replace("|", vbCrLf), ds.GetXml("motor", "kw"))
         Assert.Equal(General.getRowXML(t.Rows(0)), ds.GetXml("motor", 0))
         Assert.Null(ds.GetXml("motor", 5))
-        Dim outDs As DataSet = General.transformUsingDataDefinition(ds, InDataSet(Tbl("motor", "name,column", {"kw", "power_kw"})))
+        Dim outDs As DataSet = General.transformUsingDataDefinition(ds, KitDataSet(KitTable("motor", "name,column", {"kw", "power_kw"})))
         Assert.Equal(New String() {"id", "power_kw"}, outDs.Tables("motor").Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal("55", outDs.Tables("motor").Rows(0)("power_kw"))
-        Dim file As String = Path.Combine(NewFolder(), "plant.xml")
+        Dim file As String = Path.Combine(KitFolder(), "plant.xml")
         ds.WriteXml(file)
         Assert.Equal("55", General.ReadFileToDS(file).Tables("motor").Rows(0)("kw"))
         Dim parent As New DataTable
         parent.Columns.Add("data_value", GetType(Byte()))
         parent.Rows.Add(New Object() {Text.Encoding.ASCII.GetBytes("<r><cfg><v>3</v></cfg></r>")})
-        Assert.Equal("3", General.GetInnerDataSet(InDataSet(parent)).Tables("cfg").Rows(0)("v"))
+        Assert.Equal("3", General.GetInnerDataSet(KitDataSet(parent)).Tables("cfg").Rows(0)("v"))
         Assert.Equal("3", General.GetInnerDataSet(parent.Rows(0)).Tables("cfg").Rows(0)("v"))
     End Sub
 
     <Fact>
     Public Sub Job5_XmlRulesAndErrorPaths()
         ' An empty table also gets a self-closing element after its structure.
-        Assert.Equal("  <empty>|    <a />|  </empty>| <empty />|".Replace("|", vbCrLf), General.getTableXML(Tbl("empty", "a"), True))
+        Assert.Equal("  <empty>|    <a />|  </empty>| <empty />|".Replace("|", vbCrLf), General.getTableXML(KitTable("empty", "a"), True))
         ' The tabledef names the result and, with keep_extra_columns false, drops unmapped columns.
-        Dim ds As DataSet = InDataSet(Tbl("motor", "kw,extra", {"55", "x"}))
-        Dim tdef As DataTable = Tbl("tabledef", "datasetname,keep_extra_columns", {"renamed", "false"})
-        Dim def As DataSet = InDataSet(Tbl("motor", "name,column", {"kw", "power_kw"}), tdef)
+        Dim ds As DataSet = KitDataSet(KitTable("motor", "kw,extra", {"55", "x"}))
+        Dim tdef As DataTable = KitTable("tabledef", "datasetname,keep_extra_columns", {"renamed", "false"})
+        Dim def As DataSet = KitDataSet(KitTable("motor", "name,column", {"kw", "power_kw"}), tdef)
         Dim outDs As DataSet = General.transformUsingDataDefinition(ds, def)
         Assert.Equal("renamed", outDs.DataSetName)
         Assert.Equal(1, outDs.Tables("motor").Columns.Count)
         ' A tabledef with no rows fails and the input comes back.
         tdef.Rows.Clear()
         Assert.Same(ds, General.transformUsingDataDefinition(ds, def))
-        Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(NewFolder(), "none.xml")))
+        Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(KitFolder(), "none.xml")))
     End Sub
 
     ' job 6 (round trip only)
     <Fact>
     Public Sub Job6_EncodedXmlRoundTrips()
-        Dim xml As String = InDataSet(Tbl("opt", "k", {"v1"})).GetXml()
-        Dim folder As String = NewFolder()
+        Dim xml As String = KitDataSet(KitTable("opt", "k", {"v1"})).GetXml()
+        Dim folder As String = KitFolder()
         Dim asciiFile As String = Path.Combine(folder, "a.enc")
         Assert.True(General.WriteEncodedXMLFile(xml, asciiFile))
         Dim ms As New MemoryStream
@@ -181,7 +181,7 @@ Public Class DataConversionTests
         Dim s As String = Nothing
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, s))
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, New MemoryStream))
-        Dim plain As String = Path.Combine(NewFolder(), "plain.xml")
+        Dim plain As String = Path.Combine(KitFolder(), "plain.xml")
         IO.File.WriteAllText(plain, "<a><b>1</b></a>")
         Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain))
         Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain & ".none"))
@@ -194,7 +194,7 @@ Public Class DataConversionTests
         t.Columns.Add("id", GetType(Integer))
         t.Columns.Add("raw_data", GetType(Single()))
         t.Rows.Add(1, New Single() {1.5F, -0.25F})
-        Dim ds As DataSet = InDataSet(t)
+        Dim ds As DataSet = KitDataSet(t)
         General.convertSinglestoBase64(ds)
         Dim expected() As Byte = Nothing
         General.IEEEtoBinary(New Single() {1.5F, -0.25F}, expected)
@@ -208,7 +208,7 @@ Public Class DataConversionTests
         Dim blobs As New DataTable("b")
         blobs.Columns.Add("blob", GetType(Object))
         blobs.Rows.Add(t.Rows(0)("raw_data"))
-        General.fromBase64String(InDataSet(blobs))
+        General.fromBase64String(KitDataSet(blobs))
         Assert.Equal(expected, CType(blobs.Rows(0)("blob"), Byte()))
     End Sub
 
@@ -217,7 +217,7 @@ Public Class DataConversionTests
         Dim t As New DataTable("belmemex_sp_raw_data")
         t.Columns.Add("raw_data", GetType(Byte()))
         t.Rows.Add(DBNull.Value)
-        Dim ds As DataSet = InDataSet(t)
+        Dim ds As DataSet = KitDataSet(t)
         General.convertBinarytoBase64(ds)
         Assert.Equal(GetType(String), t.Columns("raw_data").DataType)
         Assert.Equal(DBNull.Value, t.Rows(0)("raw_data"))
@@ -307,13 +307,13 @@ Public Class DataConversionTests
 
     ' job 16 (General part)
     Private Shared Function Channels(ParamArray rows()() As Object) As DataTable
-        Return Tbl("q_belmemex_channel_items", "physical_channel,application_type,belmemex_as_sect_id", rows)
+        Return KitTable("q_belmemex_channel_items", "physical_channel,application_type,belmemex_as_sect_id", rows)
     End Function
 
     Private Shared Function TestSetup(inrush As String) As DataSet
-        Dim t As DataTable = Tbl("q_belmemex_ts_channel_num_data_by_channel", "data_type,data_value")
+        Dim t As DataTable = KitTable("q_belmemex_ts_channel_num_data_by_channel", "data_type,data_value")
         If inrush IsNot Nothing Then t.Rows.Add("[007] SCM Inrush Input", inrush)
-        Return InDataSet(t)
+        Return KitDataSet(t)
     End Function
 
     <Fact>
@@ -323,9 +323,9 @@ Public Class DataConversionTests
                                           {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"}, {"X1", "1", "5"})
         Dim capture As DataTable = General.hasValidApplicationType(19, 3, items, TestSetup(Nothing))
         Assert.Equal("capture", capture.TableName)
-        Assert.Equal(New String() {"V1", "V2", "V3", "C1", "C2", "C3"}, Col(capture, "channels"))
+        Assert.Equal(New String() {"V1", "V2", "V3", "C1", "C2", "C3"}, KitColumn(capture, "channels"))
         Assert.Equal(New Object() {ElectricType.Voltage, ElectricType.Voltage, ElectricType.Voltage, ElectricType.Current, ElectricType.Current, ElectricType.Current},
-                     Col(capture, "application_type").Select(Function(s) [Enum].Parse(GetType(ElectricType), s)).ToArray())
+                     KitColumn(capture, "application_type").Select(Function(s) [Enum].Parse(GetType(ElectricType), s)).ToArray())
     End Sub
 
     <Fact>
@@ -333,11 +333,11 @@ Public Class DataConversionTests
         Dim items As DataTable = Channels({"V1", "1", "22"}, {"V2", "1", "22"}, {"V3", "1", "22"},
                                           {"I1", "3", "22"}, {"I2", "3", "22"}, {"I3", "3", "22"}, {"C1", "2", "22"})
         ' Inrush transformer: one row, inrush first. Otherwise 3 voltage, inrush up to 6, no room for current.
-        Assert.Equal(New String() {"I1"}, Col(General.hasValidApplicationType(12, 22, items, TestSetup("1")), "channels"))
-        Assert.Equal(New String() {"V1", "V2", "V3", "I1", "I2", "I3"}, Col(General.hasValidApplicationType(12, 22, items, TestSetup("0")), "channels"))
+        Assert.Equal(New String() {"I1"}, KitColumn(General.hasValidApplicationType(12, 22, items, TestSetup("1")), "channels"))
+        Assert.Equal(New String() {"V1", "V2", "V3", "I1", "I2", "I3"}, KitColumn(General.hasValidApplicationType(12, 22, items, TestSetup("0")), "channels"))
         ' Section 3, type 19 with current only: 3 current rows.
         Dim currentOnly As DataTable = Channels({"C1", "2", "3"}, {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"})
-        Assert.Equal(New String() {"C1", "C2", "C3"}, Col(General.hasValidApplicationType(19, 3, currentOnly, TestSetup(Nothing)), "channels"))
+        Assert.Equal(New String() {"C1", "C2", "C3"}, KitColumn(General.hasValidApplicationType(19, 3, currentOnly, TestSetup(Nothing)), "channels"))
         ' Pump burning needs voltage and current; an unknown section gives the empty three-column list.
         Assert.Equal(0, General.hasValidApplicationType(21, 29, currentOnly, TestSetup(Nothing)).Rows.Count)
         Dim unknown As DataTable = General.hasValidApplicationType(19, 99, items, TestSetup(Nothing))
@@ -347,13 +347,13 @@ Public Class DataConversionTests
     <Fact>
     Public Sub Job16_MigrateSingleChannelAndTrimFromTheEnd()
         Dim items As DataTable = Channels({"C1", "2", "8"}, {"C2", "2", "8"}, {"V1", "1", "8"})
-        Dim target As DataTable = Tbl("t", "channels,application_type,test_section")
+        Dim target As DataTable = KitTable("t", "channels,application_type,test_section")
         General.migrateData(target, items, 8, ElectricType.Current, True)
         Assert.Equal(1, target.Rows.Count)
         General.migrateData(target, items, 8, ElectricType.Current)
-        Assert.Equal(New String() {"C1", "C1", "C2"}, Col(target, "channels"))
+        Assert.Equal(New String() {"C1", "C1", "C2"}, KitColumn(target, "channels"))
         General.removeExtraChannels(target, 1)
-        Assert.Equal(New String() {"C1"}, Col(target, "channels"))
+        Assert.Equal(New String() {"C1"}, KitColumn(target, "channels"))
     End Sub
 
     ' job 17 (Windows parts: what they answer here)
@@ -361,7 +361,7 @@ Public Class DataConversionTests
     Public Sub Job17_OsInformationAndCopyWithRightsHere()
         ' No kernel32 here: the OS description answers its failure value.
         Assert.Equal("-1", General.getOSInformation())
-        Dim folder As String = NewFolder()
+        Dim folder As String = KitFolder()
         Dim src As String = Path.Combine(folder, "a.cfg")
         Dim dst As String = Path.Combine(folder, "b.cfg")
         IO.File.WriteAllText(src, "x")
@@ -403,13 +403,13 @@ End Class
 ' Shared by the job tests: a temp folder, a caller's table (comma-separated string columns, then rows), a column's values.
 Friend Module JobTestKit
 
-    Function NewFolder() As String
+    Function KitFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "dct_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Return folder
     End Function
 
-    Function Tbl(name As String, cols As String, ParamArray rows()() As Object) As DataTable
+    Function KitTable(name As String, cols As String, ParamArray rows()() As Object) As DataTable
         Dim t As New DataTable(name)
         For Each c In cols.Split(","c)
             t.Columns.Add(c)
@@ -420,11 +420,11 @@ Friend Module JobTestKit
         Return t
     End Function
 
-    Function Col(t As DataTable, name As String) As String()
+    Function KitColumn(t As DataTable, name As String) As String()
         Return t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(name))).ToArray()
     End Function
 
-    Function InDataSet(ParamArray tables() As DataTable) As DataSet
+    Function KitDataSet(ParamArray tables() As DataTable) As DataSet
         Dim ds As New DataSet
         ds.Tables.AddRange(tables)
         Return ds

@@ -5,12 +5,12 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job32_ZipUnzipRoundTripAndVersionComparison()
-        Dim src As String = NewFolder()
+        Dim src As String = KitFolder()
         IO.File.WriteAllText(Path.Combine(src, "a.txt"), "motor A")
         IO.File.WriteAllBytes(Path.Combine(src, "b.cal"), Enumerable.Range(0, 3000).Select(Function(i) CByte(i Mod 251)).ToArray())
-        Dim zipFile As String = Path.Combine(NewFolder(), "logs.zip")
+        Dim zipFile As String = Path.Combine(KitFolder(), "logs.zip")
         FilesControl.Zip(src, zipFile)
-        Dim dest As String = NewFolder()
+        Dim dest As String = KitFolder()
         FilesControl.Unzip(zipFile, dest)
         Assert.Equal("motor A", IO.File.ReadAllText(Path.Combine(dest, "a.txt")))
         Assert.Equal(IO.File.ReadAllBytes(Path.Combine(src, "b.cal")), IO.File.ReadAllBytes(Path.Combine(dest, "b.cal")))
@@ -26,7 +26,7 @@ Public Class FilesAndPrefsTests
         Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
         Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
         ' File comparison: a missing file gives -1, an older write time 1.
-        Dim folder As String = NewFolder()
+        Dim folder As String = KitFolder()
         Dim older As String = Path.Combine(folder, "old.txt")
         Dim newer As String = Path.Combine(folder, "new.txt")
         IO.File.WriteAllText(older, "1")
@@ -39,7 +39,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job32_FolderLimitKeepsTheNewestAndFreeSpaceFindsTheDrive()
-        Dim folder As String = NewFolder()
+        Dim folder As String = KitFolder()
         For i As Integer = 1 To 4
             Dim f As String = Path.Combine(folder, "log" & i & ".txt")
             IO.File.WriteAllText(f, CStr(i))
@@ -57,12 +57,12 @@ Public Class FilesAndPrefsTests
     ' job 37
 
     Private Shared Sub WriteUserCfg(folder As String)
-        InDataSet(Tbl("station_tester_search_prefs", "id_partial_search,site_code,onscreen_keyboard", {"false", "S-7", "true"})).WriteXml(Path.Combine(folder, "usercfg.xml"))
+        KitDataSet(KitTable("station_tester_search_prefs", "id_partial_search,site_code,onscreen_keyboard", {"false", "S-7", "true"})).WriteXml(Path.Combine(folder, "usercfg.xml"))
     End Sub
 
     <Fact>
     Public Sub Job37_FirstLoadMigratesOldSettingsThenSaveAndReload()
-        Dim ui As New FakePrefsUi With {.Folder = NewFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
         WriteUserCfg(ui.Folder)
         Dim prefs As New SystemPreferences(ui, "org-1")
         Dim st As SystemPreferencesDS.StationTesterRow = prefs.SystemPrefsDS.StationTester(0)
@@ -82,7 +82,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_SavedFileWinsMissingTablesGetDefaultsAndSaveFailureIsReported()
-        Dim ui As New FakePrefsUi With {.Folder = NewFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
         ' A saved file with only the station table: the old file is not migrated again, SystemPrefs gets its defaults.
         Dim saved As New SystemPreferencesDS
         saved.StationTester.Rows.Add(saved.StationTester.NewStationTesterRow())
@@ -102,7 +102,7 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_UnreadableFileIsReportedAndResetToDefaults()
-        Dim ui As New FakePrefsUi With {.Folder = NewFolder()}
+        Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
         IO.File.WriteAllText(Path.Combine(ui.Folder, "SystemPreferences.spf"), "<SystemPreferencesDS><StationTester>")
         Dim shown As New List(Of String)
         ' The library tells the user in a message box; the test reads and closes the boxes of its own thread.

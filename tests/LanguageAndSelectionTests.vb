@@ -83,7 +83,7 @@ Public Class LanguageAndSelectionTests
     Public Sub Job38_SecurityFlagsAndSubscriptionDays()
         Dim sel As New selection.ActiveSelection
         Assert.ThrowsAny(Of Exception)(Function() sel.IsInternal)
-        sel.AppSecurity.Tables.Add(Tbl("app_use", "internal,validation", {"2", "0"}))
+        sel.AppSecurity.Tables.Add(KitTable("app_use", "internal,validation", {"2", "0"}))
         Assert.True(sel.IsInternal)
         Assert.False(sel.IsValidation)
         ' Whole days, truncated toward zero; the parts carry the sign of the span.
@@ -101,9 +101,9 @@ Public Class LanguageAndSelectionTests
 
     <Fact>
     Public Sub Job39_LanguageFileRoundTripAndSatelliteTranslation()
-        Dim root As String = NewFolder()
+        Dim root As String = KitFolder()
         Directory.CreateDirectory(Path.Combine(root, "Req"))
-        Dim caller As Reflection.Assembly = CallerWithSatellite(NewFolder(), "de-DE", "Motor Name", "Motorname")
+        Dim caller As Reflection.Assembly = CallerWithSatellite(KitFolder(), "de-DE", "Motor Name", "Motorname")
         InCulture("de-DE",
             Sub()
                 Dim cs As New Language.CultureSelections
@@ -127,7 +127,7 @@ Public Class LanguageAndSelectionTests
 
     <Fact>
     Public Sub Job39_EnglishSkipsParentFolderIsFoundAndVersionsOnlyRise()
-        Dim caller As Reflection.Assembly = CallerWithSatellite(NewFolder(), "de", "Motor Name", "Motorname")
+        Dim caller As Reflection.Assembly = CallerWithSatellite(KitFolder(), "de", "Motor Name", "Motorname")
         ' A satellite in the neutral "de" folder serves de-AT.
         InCulture("de-AT", Sub() Assert.Equal("Motorname", MultiLang.TranslateFromAssembly("Motor Name", caller)))
         ' en-US is skipped; the neutral "en" is not.
@@ -144,7 +144,7 @@ Public Class LanguageAndSelectionTests
         Assert.Equal(0F, cs.SelectedCultureVersion)
         ' No file under Req: the en-US default.
         Dim loaded As New Language.CultureSelections
-        loaded.LoadLanguageFile(New Language.LanguageFile().GetLanguageDataset(NewFolder()))
+        loaded.LoadLanguageFile(New Language.LanguageFile().GetLanguageDataset(KitFolder()))
         Assert.Equal("en-US", loaded.SelectedCulture.Name)
         Assert.Equal(1.0F, loaded.SelectedCultureVersion)
     End Sub

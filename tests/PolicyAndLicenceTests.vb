@@ -7,7 +7,7 @@ Public Class PolicyAndLicenceTests
     End Function
 
     Friend Shared Function DbInfo(acm As String) As DataSet
-        Return InDataSet(Tbl("db_info", "acm_data_value", {acm}))
+        Return KitDataSet(KitTable("db_info", "acm_data_value", {acm}))
     End Function
 
     ' job 24
@@ -63,12 +63,12 @@ Public Class PolicyAndLicenceTests
 
     ' job 26
     Private Shared Function KeyInfo() As DataSet
-        Return InDataSet(Tbl("enterprise_info", "id", {"ENT-7"}), Tbl("app_use", "validation,internal", {"False", "0"}),
-                       Tbl("appmode", "mode", {"5"}, {"4"}), Tbl("appmodename", "name", {"Server"}),
-                       Tbl("serial", "number", {"1234"}), Tbl("license_to", "name", {"Plant A"}),
-                       Tbl("unit_id", "z8_number", {"77"}), Tbl("emax", "Modular,Hybrid", {"True", "False"}),
-                       Tbl("lockout_ComponentName", "ComponentName", {"Reports"}, {"O'Brien's tool"}),
-                       Tbl("lockout_asset_type", "belmemex_as_type_id", {"12"}))
+        Return KitDataSet(KitTable("enterprise_info", "id", {"ENT-7"}), KitTable("app_use", "validation,internal", {"False", "0"}),
+                       KitTable("appmode", "mode", {"5"}, {"4"}), KitTable("appmodename", "name", {"Server"}),
+                       KitTable("serial", "number", {"1234"}), KitTable("license_to", "name", {"Plant A"}),
+                       KitTable("unit_id", "z8_number", {"77"}), KitTable("emax", "Modular,Hybrid", {"True", "False"}),
+                       KitTable("lockout_ComponentName", "ComponentName", {"Reports"}, {"O'Brien's tool"}),
+                       KitTable("lockout_asset_type", "belmemex_as_type_id", {"12"}))
     End Function
 
     <Fact>
@@ -92,14 +92,14 @@ Public Class PolicyAndLicenceTests
         Dim lic As New Licensing(ds)
         Assert.True(lic.checkLockoutComponent("O'Brien's tool"))
         Assert.Equal("", lic.ServicePackVersion)
-        ds.Tables.Add(Tbl("sp_info", "Version", {"SP3"}))
+        ds.Tables.Add(KitTable("sp_info", "Version", {"SP3"}))
         Assert.Equal("SP3", lic.ServicePackVersion)
         ds.Tables("app_use").Rows(0)("internal") = "2"
         Assert.True(lic.IsInternal)
         ' A hybrid modular unit is no M-series; an mce Modular column decides before emax.
         ds.Tables("emax").Rows(0)("Hybrid") = "True"
         Assert.False(lic.isMSeries)
-        ds.Tables.Add(Tbl("mce", "Modular", {"True"}))
+        ds.Tables.Add(KitTable("mce", "Modular", {"True"}))
         Assert.True(lic.isMSeries)
         ' Without the tables nothing is locked out and no mode is granted.
         Dim bare As New Licensing(New DataSet)
@@ -118,11 +118,11 @@ Public Class FakePasswordPdo
     Public Function getBelmeMexAgent(agent_uuid As String) As DataSet
         AskedFor = agent_uuid
         Dim hist As New DataSet("history")
-        hist.Tables.Add(Tbl("password_history", "password,gmt_event"))
+        hist.Tables.Add(KitTable("password_history", "password,gmt_event"))
         For i As Integer = History.Length - 1 To 0 Step -1
             hist.Tables(0).Rows.Add(History(i), New DateTime(2024, 1, 1).AddDays(-i).ToString("s"))
         Next
-        Return InDataSet(Tbl("agent", "data_value", {hist.GetXml()}))
+        Return KitDataSet(KitTable("agent", "data_value", {hist.GetXml()}))
     End Function
 
     Public Function getDBInfo() As DataSet
