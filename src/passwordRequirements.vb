@@ -289,6 +289,7 @@ Public Class passwordRequirements
         'Single quotes, double quotes, less than sign, greater than sign, percent, backslash, space
         Dim disallow_string = Util.MultiLang.Translate(" - Password cannot contain: ")
         Dim disallow_yes_no As Boolean = False
+        count = 0
         For Each disallowed_char In Me._disallowedSpecialCharacters
             If password_to_validate.Contains(disallowed_char) Then
                 disallow_yes_no = True

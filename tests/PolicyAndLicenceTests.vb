@@ -40,7 +40,7 @@ Public Class PolicyAndLicenceTests
         Assert.Equal("agent-1", pdo.AskedFor)
         Assert.True(req.doesPasswordFitRequirementsANDPrevPassword("Abc1!old0", msg, pdo, "agent-1"))
         Assert.False(req.doesPasswordFitRequirements("Abc1!de fg", msg))
-        Assert.Contains("Password cannot contain: ", msg)
+        Assert.Contains("Password cannot contain: (Spaces) , ", msg)
         Assert.False(req.doesPasswordFitRequirements("Abc1!" & New String("x"c, 16), msg))
         Assert.Contains("Password cannot be more than 20 characters", msg)
         ' Expiry off: never expired, days answer -100.
