@@ -39,7 +39,7 @@ Public Class PolicyAndLicenceTests
         Assert.Contains("Password cannot match previous password", msg)
         Assert.Equal("agent-1", pdo.AskedFor)
         Assert.True(req.doesPasswordFitRequirementsANDPrevPassword("Abc1!old0", msg, pdo, "agent-1"))
-        Assert.False(req.doesPasswordFitRequirements("Abc1!de fg", msg))
+        Assert.False(req.doesPasswordFitRequirements("Abc1!#$&*( fg", msg))
         Assert.Contains("Password cannot contain: (Spaces) , ", msg)
         Assert.False(req.doesPasswordFitRequirements("Abc1!" & New String("x"c, 16), msg))
         Assert.Contains("Password cannot be more than 20 characters", msg)
