@@ -1,6 +1,6 @@
 ' Base form and controller, health level control and its dialog, the last-test controls and the
-' resolution formatter, joined to a caller's UI object and pdo. Runs under Xvfb; every modal window
-' is closed from a timer.
+' resolution formatter, joined to a caller's UI object and pdo. Runs under Xvfb on the tests'
+' shared UI thread; every modal window is closed from a timer.
 Public Class FormsAndControlsTests
 
     Private Shared Function NewCaller(ByRef ui As FormsCallerUI, ByRef pdo As FormsCallerPdo, Optional ByVal asset_uuid As String = Nothing) As ReferenceObjects
@@ -98,49 +98,53 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub ResizeFormTakesThePercentOrPixelRowOfItsName()
-        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
-        Dim refs = NewCaller(ui, pdo)
-        Dim sizing As New DataTable("form_sizes")
-        For Each col As String In {"name", "is_percent", "width", "height", "xlocation", "ylocation"}
-            sizing.Columns.Add(col)
-        Next
-        sizing.Rows.Add("PercentForm", "True", "0.5", "0.25", "0.25", "0.1")
-        sizing.Rows.Add("PixelForm", "False", "320", "240", "15", "25")
-        Dim ds As New DataSet
-        ds.Tables.Add(sizing)
+        UiThread.Run(Sub()
+            Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
+            Dim refs = NewCaller(ui, pdo)
+            Dim sizing As New DataTable("form_sizes")
+            For Each col As String In {"name", "is_percent", "width", "height", "xlocation", "ylocation"}
+                sizing.Columns.Add(col)
+            Next
+            sizing.Rows.Add("PercentForm", "True", "0.5", "0.25", "0.25", "0.1")
+            sizing.Rows.Add("PixelForm", "False", "320", "240", "15", "25")
+            Dim ds As New DataSet
+            ds.Tables.Add(sizing)
 
-        Using percent_form As New BelmemexForm(refs, False), pixel_form As New BelmemexForm(refs, False), other_form As New BelmemexForm(refs, False)
-            percent_form.Name = "PercentForm"
-            pixel_form.Name = "PixelForm"
-            other_form.Name = "OtherForm"
-            other_form.Size = New Drawing.Size(200, 150)
-            other_form.Location = New Drawing.Point(7, 9)
+            Using percent_form As New BelmemexForm(refs, False), pixel_form As New BelmemexForm(refs, False), other_form As New BelmemexForm(refs, False)
+                percent_form.Name = "PercentForm"
+                pixel_form.Name = "PixelForm"
+                other_form.Name = "OtherForm"
+                other_form.Size = New Drawing.Size(200, 150)
+                other_form.Location = New Drawing.Point(7, 9)
 
-            percent_form.ResizeForm(ds)
-            pixel_form.ResizeForm(ds)
-            other_form.ResizeForm(ds)
+                percent_form.ResizeForm(ds)
+                pixel_form.ResizeForm(ds)
+                other_form.ResizeForm(ds)
 
-            Assert.Equal(New Drawing.Rectangle(300, 80, 600, 200), percent_form.Bounds)
-            Assert.Equal(New Drawing.Rectangle(15, 25, 320, 240), pixel_form.Bounds)
-            Assert.Equal(New Drawing.Rectangle(7, 9, 200, 150), other_form.Bounds)
-        End Using
+                Assert.Equal(New Drawing.Rectangle(300, 80, 600, 200), percent_form.Bounds)
+                Assert.Equal(New Drawing.Rectangle(15, 25, 320, 240), pixel_form.Bounds)
+                Assert.Equal(New Drawing.Rectangle(7, 9, 200, 150), other_form.Bounds)
+            End Using
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub ShownFormIsRegisteredWithTheCallerUntilClosed()
-        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
-        Dim refs = NewCaller(ui, pdo)
-        Dim form As New BelmemexForm(refs, False)
-        Try
-            Assert.Empty(ui.openformdata.Forms)
-            form.Show()
-            Assert.Same(form, ui.openformdata.Forms(form.GetHashCode))
-            Assert.Same(ui, form.UI)
-            form.Close()
-            Assert.Empty(ui.openformdata.Forms)
-        Finally
-            form.Dispose()
-        End Try
+        UiThread.Run(Sub()
+            Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
+            Dim refs = NewCaller(ui, pdo)
+            Dim form As New BelmemexForm(refs, False)
+            Try
+                Assert.Empty(ui.openformdata.Forms)
+                form.Show()
+                Assert.Same(form, ui.openformdata.Forms(form.GetHashCode))
+                Assert.Same(ui, form.UI)
+                form.Close()
+                Assert.Empty(ui.openformdata.Forms)
+            Finally
+                form.Dispose()
+            End Try
+        End Sub)
     End Sub
 
     <Fact>
@@ -157,85 +161,89 @@ Public Class FormsAndControlsTests
 
     <Fact>
     Public Sub HealthLevelControlShowsTheAssetHealthAndChangesItThroughTheDialog()
-        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
-        Dim refs = NewCaller(ui, pdo, Guid.NewGuid.ToString)
-        Dim manager As FormsCallerAssetManager = ui.Components(ComponentNames.AssetManager)
-        Dim saved_context = Threading.SynchronizationContext.Current
-        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext)
-        Try
-            Using host As New Windows.Forms.Form
-                host.Show()
-                Dim control = NewRightsCheckedHealthControl(refs, host)
-                Dim other = NewRightsCheckedHealthControl(refs, host)
-                Dim button As Windows.Forms.Button = control.Controls(0)
-                Assert.Equal("Good", control.ConditionText)
-                Assert.Equal(Drawing.Color.FromArgb(0, 255, 0).ToArgb, button.BackColor.ToArgb)
+        UiThread.Run(Sub()
+            Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
+            Dim refs = NewCaller(ui, pdo, Guid.NewGuid.ToString)
+            Dim manager As FormsCallerAssetManager = ui.Components(ComponentNames.AssetManager)
+            Dim saved_context = Threading.SynchronizationContext.Current
+            Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext)
+            Try
+                Using host As New Windows.Forms.Form
+                    host.Show()
+                    Dim control = NewRightsCheckedHealthControl(refs, host)
+                    Dim other = NewRightsCheckedHealthControl(refs, host)
+                    Dim button As Windows.Forms.Button = control.Controls(0)
+                    Assert.Equal("Good", control.ConditionText)
+                    Assert.Equal(Drawing.Color.FromArgb(0, 255, 0).ToArgb, button.BackColor.ToArgb)
 
-                ' Without the right: a message, no dialog
-                SetHealthLevelRight(ui, pdo, False)
-                Dim seen = WithModal(Sub() button.PerformClick(), Sub(f) f.Close())
-                Assert.NotNull(seen)
-                Assert.IsNotType(Of FormChangeHealthLevel)(seen)
-                Assert.Empty(manager.Messages)
+                    ' Without the right: a message, no dialog
+                    SetHealthLevelRight(ui, pdo, False)
+                    Dim seen = WithModal(Sub() button.PerformClick(), Sub(f) f.Close())
+                    Assert.NotNull(seen)
+                    Assert.IsNotType(Of FormChangeHealthLevel)(seen)
+                    Assert.Empty(manager.Messages)
 
-                ' With it: Cancel changes nothing, OK records the picked level and every control shows it
-                SetHealthLevelRight(ui, pdo, True)
-                Dim listed As New List(Of String)
-                Dim preselected As Object = Nothing
-                seen = WithModal(Sub() button.PerformClick(),
-                                 Sub(f)
-                                     Dim list As Windows.Forms.ListBox = f.Controls.OfType(Of Windows.Forms.ListBox).First
-                                     listed.AddRange(list.Items.Cast(Of String))
-                                     preselected = list.SelectedItem
-                                     CType(f, FormChangeHealthLevel).CancelButton.PerformClick()
-                                 End Sub)
-                Assert.IsType(Of FormChangeHealthLevel)(seen)
-                Assert.Equal({"Good", "Caution", "Severe"}, listed)
-                Assert.Equal("Good", preselected)
-                Assert.Empty(manager.Messages)
-                Assert.Equal("Good", control.ConditionText)
+                    ' With it: Cancel changes nothing, OK records the picked level and every control shows it
+                    SetHealthLevelRight(ui, pdo, True)
+                    Dim listed As New List(Of String)
+                    Dim preselected As Object = Nothing
+                    seen = WithModal(Sub() button.PerformClick(),
+                                     Sub(f)
+                                         Dim list As Windows.Forms.ListBox = f.Controls.OfType(Of Windows.Forms.ListBox).First
+                                         listed.AddRange(list.Items.Cast(Of String))
+                                         preselected = list.SelectedItem
+                                         CType(f, FormChangeHealthLevel).CancelButton.PerformClick()
+                                     End Sub)
+                    Assert.IsType(Of FormChangeHealthLevel)(seen)
+                    Assert.Equal({"Good", "Caution", "Severe"}, listed)
+                    Assert.Equal("Good", preselected)
+                    Assert.Empty(manager.Messages)
+                    Assert.Equal("Good", control.ConditionText)
 
-                seen = WithModal(Sub() button.PerformClick(),
-                                 Sub(f)
-                                     f.Controls.OfType(Of Windows.Forms.ListBox).First.SelectedItem = "Severe"
-                                     CType(f, FormChangeHealthLevel).AcceptButton.PerformClick()
-                                 End Sub)
-                Assert.Equal(Windows.Forms.DialogResult.OK, seen.DialogResult)
-                Dim msg As methodInterfaceObjects.assethealthlevelchange = Assert.Single(manager.Messages)
-                Assert.Equal({"5", "Good", "2", "Severe"}, {msg.old_HealthLevelID, msg.old_HealthLevelName, msg.new_HealthLevelID, msg.new_HealthLevelName})
-                Assert.Equal("Severe", control.ConditionText)
-                Assert.Equal(2, control.HealthLevelID)
-                Assert.Equal(Drawing.Color.FromArgb(255, 0, 0).ToArgb, button.BackColor.ToArgb)
-                Assert.Equal("Severe", other.ConditionText)
-            End Using
-        Finally
-            Threading.SynchronizationContext.SetSynchronizationContext(saved_context)
-        End Try
+                    seen = WithModal(Sub() button.PerformClick(),
+                                     Sub(f)
+                                         f.Controls.OfType(Of Windows.Forms.ListBox).First.SelectedItem = "Severe"
+                                         CType(f, FormChangeHealthLevel).AcceptButton.PerformClick()
+                                     End Sub)
+                    Assert.Equal(Windows.Forms.DialogResult.OK, seen.DialogResult)
+                    Dim msg As methodInterfaceObjects.assethealthlevelchange = Assert.Single(manager.Messages)
+                    Assert.Equal({"5", "Good", "2", "Severe"}, {msg.old_HealthLevelID, msg.old_HealthLevelName, msg.new_HealthLevelID, msg.new_HealthLevelName})
+                    Assert.Equal("Severe", control.ConditionText)
+                    Assert.Equal(2, control.HealthLevelID)
+                    Assert.Equal(Drawing.Color.FromArgb(255, 0, 0).ToArgb, button.BackColor.ToArgb)
+                    Assert.Equal("Severe", other.ConditionText)
+                End Using
+            Finally
+                Threading.SynchronizationContext.SetSynchronizationContext(saved_context)
+            End Try
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub LastTestControlsShowTheCallersLastTestDateAndFollowItsChanges()
-        Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
-        Dim uuid As String = Guid.NewGuid.ToString
-        Dim refs = NewCaller(ui, pdo, uuid)
-        BelmemexTimeZoneInformation.Init(ui)
-        pdo.LastTests.Rows.Add(uuid, "2", "2024-03-05 10:20:30.000")
-        pdo.LastTests.Rows.Add(uuid, "1", "2024-01-02 08:00:00.000")
+        UiThread.Run(Sub()
+            Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
+            Dim uuid As String = Guid.NewGuid.ToString
+            Dim refs = NewCaller(ui, pdo, uuid)
+            BelmemexTimeZoneInformation.Init(ui)
+            pdo.LastTests.Rows.Add(uuid, "2", "2024-03-05 10:20:30.000")
+            pdo.LastTests.Rows.Add(uuid, "1", "2024-01-02 08:00:00.000")
 
-        Using host As New Windows.Forms.Form, emax As New LastEmaxTestControl, mce As New LastMceTestControl
-            host.Controls.AddRange({emax, mce})
-            emax.Initialize(refs, Nothing)
-            mce.Initialize(refs, Nothing)
-            Assert.Equal("Last EMAX Test: " & Environment.NewLine & "2024-03-05 10:20", emax.Controls(0).Text)
-            Assert.Equal("Last MCE Test: " & Environment.NewLine & "2024-01-02 08:00", mce.Controls(0).Text)
+            Using host As New Windows.Forms.Form, emax As New LastEmaxTestControl, mce As New LastMceTestControl
+                host.Controls.AddRange({emax, mce})
+                emax.Initialize(refs, Nothing)
+                mce.Initialize(refs, Nothing)
+                Assert.Equal("Last EMAX Test: " & Environment.NewLine & "2024-03-05 10:20", emax.Controls(0).Text)
+                Assert.Equal("Last MCE Test: " & Environment.NewLine & "2024-01-02 08:00", mce.Controls(0).Text)
 
-            pdo.LastTests.Rows(0)("Latest_Test_Date") = "2024-06-07 11:12:13"
-            pdo.LastTests.Rows(1)("Latest_Test_Date") = "2024-06-08 09:30:00"
-            events.UpdateLastEmaxTestDate.RaiseLastEmaxTestDateChanged(New events.UpdateLastEmaxTestDate.lastEmaxTestDateArgs With {.AssetUUID = uuid})
-            events.UpdateLastMceTestDate.RaiseLastMceTestDateChanged(New events.UpdateLastMceTestDate.lastMceTestDateArgs With {.AssetUUID = uuid})
-            Assert.Equal("Last EMAX Test: " & Environment.NewLine & "2024-06-07 11:12", emax.Controls(0).Text)
-            Assert.Equal("Last MCE Test: " & Environment.NewLine & "2024-06-08 09:30", mce.Controls(0).Text)
-        End Using
+                pdo.LastTests.Rows(0)("Latest_Test_Date") = "2024-06-07 11:12:13"
+                pdo.LastTests.Rows(1)("Latest_Test_Date") = "2024-06-08 09:30:00"
+                events.UpdateLastEmaxTestDate.RaiseLastEmaxTestDateChanged(New events.UpdateLastEmaxTestDate.lastEmaxTestDateArgs With {.AssetUUID = uuid})
+                events.UpdateLastMceTestDate.RaiseLastMceTestDateChanged(New events.UpdateLastMceTestDate.lastMceTestDateArgs With {.AssetUUID = uuid})
+                Assert.Equal("Last EMAX Test: " & Environment.NewLine & "2024-06-07 11:12", emax.Controls(0).Text)
+                Assert.Equal("Last MCE Test: " & Environment.NewLine & "2024-06-08 09:30", mce.Controls(0).Text)
+            End Using
+        End Sub)
     End Sub
 
     <Fact>

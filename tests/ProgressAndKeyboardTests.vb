@@ -1,39 +1,12 @@
 ''' <summary>
 ''' On-screen keyboard and progress dialog (jobs 43 and 44) under Xvfb. All forms are made and
-''' shown on one UI thread of these tests; every modal dialog is closed by a timer.
+''' shown on the tests' shared UI thread (UiThread); every modal dialog is closed by a timer.
 ''' </summary>
 Public Class ProgressAndKeyboardTests
 
-    Private Shared ReadOnly uiWork As New System.Collections.Concurrent.BlockingCollection(Of Action)
-    Private Shared uiThread As Threading.Thread
-
-    ''' <summary>Runs work on the shared UI thread and rethrows what it threw.</summary>
+    ''' <summary>Runs work on the tests' shared UI thread and rethrows what it threw.</summary>
     Private Shared Sub OnUi(work As Action)
-        SyncLock uiWork
-            If uiThread Is Nothing Then
-                uiThread = New Threading.Thread(Sub()
-                                                    For Each a As Action In uiWork.GetConsumingEnumerable()
-                                                        a()
-                                                    Next
-                                                End Sub)
-                uiThread.IsBackground = True
-                uiThread.SetApartmentState(Threading.ApartmentState.STA)
-                uiThread.Start()
-            End If
-        End SyncLock
-        Dim failure As Exception = Nothing
-        Dim done As New Threading.ManualResetEventSlim(False)
-        uiWork.Add(Sub()
-                       Try
-                           work()
-                       Catch ex As Exception
-                           failure = ex
-                       Finally
-                           done.Set()
-                       End Try
-                   End Sub)
-        Assert.True(done.Wait(30000), "UI work did not finish")
-        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+        UiThread.Run(work)
     End Sub
 
     Private Shared Sub Press(form As Windows.Forms.Form, ParamArray names() As String)

@@ -15,162 +15,178 @@ Public Class SpreadsTests
 
     <Fact>
     Public Sub GetImageDrawsTheUsedCells()
-        Dim grid = NewGrid(6, 3, Function(r, c) (r = 0 AndAlso c = 0) OrElse (r = 3 AndAlso c = 1))
-        grid.ActiveSheet.Columns(1).Width = 80
-        Dim image As Drawing.Bitmap = Spreads.getImage(grid)
-        ' Columns 0-1 (60 + 80) and rows 0-3 (4 x 20) are in use; column 2 and rows 4-5 are not.
-        Assert.Equal(New Drawing.Size(140, 80), image.Size)
-        Dim drawn = From x In Enumerable.Range(0, 140) From y In Enumerable.Range(0, 80) Where image.GetPixel(x, y).A > 0
-        Assert.NotEmpty(drawn)
+        UiThread.Run(Sub()
+            Dim grid = NewGrid(6, 3, Function(r, c) (r = 0 AndAlso c = 0) OrElse (r = 3 AndAlso c = 1))
+            grid.ActiveSheet.Columns(1).Width = 80
+            Dim image As Drawing.Bitmap = Spreads.getImage(grid)
+            ' Columns 0-1 (60 + 80) and rows 0-3 (4 x 20) are in use; column 2 and rows 4-5 are not.
+            Assert.Equal(New Drawing.Size(140, 80), image.Size)
+            Dim drawn = From x In Enumerable.Range(0, 140) From y In Enumerable.Range(0, 80) Where image.GetPixel(x, y).A > 0
+            Assert.NotEmpty(drawn)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub GetMaxPrintableRowsHidesRowsUntilOnePage()
-        Dim grid = NewGrid(50, 2)
-        Dim page As New Drawing.Rectangle(0, 0, 300, 300)
-        Using g As Drawing.Graphics = Drawing.Graphics.FromImage(New Drawing.Bitmap(300, 300))
-            Assert.True(grid.GetOwnerPrintPageCount(g, page, 0) > 1)
-            Dim shown As Integer = Spreads.getMaxPrintableRows(grid, g, page)
-            Assert.InRange(shown, 1, 48)
-            Assert.Equal(1, grid.GetOwnerPrintPageCount(g, page, 0))
-            Assert.True(grid.ActiveSheet.Rows(shown - 1).Visible)
-            Assert.False(grid.ActiveSheet.Rows(shown).Visible)
-            ' One more row would not fit.
-            grid.ActiveSheet.Rows(shown).Visible = True
-            Assert.Equal(2, grid.GetOwnerPrintPageCount(g, page, 0))
-        End Using
+        UiThread.Run(Sub()
+            Dim grid = NewGrid(50, 2)
+            Dim page As New Drawing.Rectangle(0, 0, 300, 300)
+            Using g As Drawing.Graphics = Drawing.Graphics.FromImage(New Drawing.Bitmap(300, 300))
+                Assert.True(grid.GetOwnerPrintPageCount(g, page, 0) > 1)
+                Dim shown As Integer = Spreads.getMaxPrintableRows(grid, g, page)
+                Assert.InRange(shown, 1, 48)
+                Assert.Equal(1, grid.GetOwnerPrintPageCount(g, page, 0))
+                Assert.True(grid.ActiveSheet.Rows(shown - 1).Visible)
+                Assert.False(grid.ActiveSheet.Rows(shown).Visible)
+                ' One more row would not fit.
+                grid.ActiveSheet.Rows(shown).Visible = True
+                Assert.Equal(2, grid.GetOwnerPrintPageCount(g, page, 0))
+            End Using
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub NamePlatePanelShowsTheCallersAsset()
-        Dim ui As New GridUI
-        Dim asset As New GridNode With {.UserTag = "M-101", .oBELMEMEXAssetType = New GridNode With {.BELMEMEXAssetTypeID = "1"},
-                                        .oManuf = New GridNode With {.ManufTradeName = "ACME Motors Intl"}}
-        asset.oAttribute.Add(New GridNode With {.ShortTag = "HP", .[Decimal] = "2", .oValueContent = New GridNode With {.Value = 12.345}})
-        asset.oAttribute.Add(New GridNode With {.ShortTag = "Frame", .[Decimal] = "", .oValueContent = New GridNode With {.Value = "445T"}})
-        ui.ProcessLayer.Summary = New GridNode With {.oAsset = asset}
-        Dim data As New DataSet
+        UiThread.Run(Sub()
+            Dim ui As New GridUI
+            Dim asset As New GridNode With {.UserTag = "M-101", .oBELMEMEXAssetType = New GridNode With {.BELMEMEXAssetTypeID = "1"},
+                                            .oManuf = New GridNode With {.ManufTradeName = "ACME Motors Intl"}}
+            asset.oAttribute.Add(New GridNode With {.ShortTag = "HP", .[Decimal] = "2", .oValueContent = New GridNode With {.Value = 12.345}})
+            asset.oAttribute.Add(New GridNode With {.ShortTag = "Frame", .[Decimal] = "", .oValueContent = New GridNode With {.Value = "445T"}})
+            ui.ProcessLayer.Summary = New GridNode With {.oAsset = asset}
+            Dim data As New DataSet
 
-        Dim panel As Windows.Forms.Panel = Spreads.CreateNamePlatePanel(ui, data)
+            Dim panel As Windows.Forms.Panel = Spreads.CreateNamePlatePanel(ui, data)
 
-        Assert.Equal("S1/U1", ui.ProcessLayer.Asked)
-        Dim grid As FarPoint.Win.Spread.FpSpread = panel.Controls(0)
-        Dim sheet = grid.ActiveSheet
-        Assert.Equal({"Nameplate Information", "Type", "Manufacturer", "User Asset ID", "HP", "Frame"}, TextsOf(sheet, 0))
-        Assert.Equal({"", "AC Mtr.", "ACME Motor..", "M-101", 12.345.ToString("F2"), "445T"}, TextsOf(sheet, 1))
-        ' A click goes to the caller's asset manager with the dataset the panel was given.
-        grid.GetType.GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(grid, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 5, 5, 0)})
-        Assert.Equal("editNamePlateByAssetSummary", ui.AssetManager.Called)
-        Assert.Same(data, ui.AssetManager.Argument)
+            Assert.Equal("S1/U1", ui.ProcessLayer.Asked)
+            Dim grid As FarPoint.Win.Spread.FpSpread = panel.Controls(0)
+            Dim sheet = grid.ActiveSheet
+            Assert.Equal({"Nameplate Information", "Type", "Manufacturer", "User Asset ID", "HP", "Frame"}, TextsOf(sheet, 0))
+            Assert.Equal({"", "AC Mtr.", "ACME Motor..", "M-101", 12.345.ToString("F2"), "445T"}, TextsOf(sheet, 1))
+            ' A click goes to the caller's asset manager with the dataset the panel was given.
+            grid.GetType.GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                Invoke(grid, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 5, 5, 0)})
+            Assert.Equal("editNamePlateByAssetSummary", ui.AssetManager.Called)
+            Assert.Same(data, ui.AssetManager.Argument)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub TestSetupPanelShowsTheCallersSetupOrSaysThereIsNone()
-        Dim ui As New GridUI
-        Dim setup As New GridNode With {.TS = New GridNode, .TSProbes = New List(Of Object)}
-        setup.TS.oTestSetupAttribute.Add(New GridNode With {.TSType = New GridNode With {.TSNCID = "15"}, .TSValueContent = New GridNode With {.Value = "480"}})
-        setup.TS.oTestSetupAttribute.Add(New GridNode With {.TSType = New GridNode With {.TSNCID = "8"},
-                                         .TSValueContent = New GridNode With {.TSUnitType = New GridNode With {.BELMEMEXTag = "Delta"}}})
-        setup.TSProbes.Add(New GridNode With {.TSTestType = New GridNode With {.TestTypeID = "12"}, .Tag = "Probe 12"})
-        setup.TSProbes.Add(New GridNode With {.TSTestType = New GridNode With {.TestTypeID = "3"}, .Tag = "Probe 3"})
-        ui.ProcessLayer.Summary = setup
+        UiThread.Run(Sub()
+            Dim ui As New GridUI
+            Dim setup As New GridNode With {.TS = New GridNode, .TSProbes = New List(Of Object)}
+            setup.TS.oTestSetupAttribute.Add(New GridNode With {.TSType = New GridNode With {.TSNCID = "15"}, .TSValueContent = New GridNode With {.Value = "480"}})
+            setup.TS.oTestSetupAttribute.Add(New GridNode With {.TSType = New GridNode With {.TSNCID = "8"},
+                                             .TSValueContent = New GridNode With {.TSUnitType = New GridNode With {.BELMEMEXTag = "Delta"}}})
+            setup.TSProbes.Add(New GridNode With {.TSTestType = New GridNode With {.TestTypeID = "12"}, .Tag = "Probe 12"})
+            setup.TSProbes.Add(New GridNode With {.TSTestType = New GridNode With {.TestTypeID = "3"}, .Tag = "Probe 3"})
+            ui.ProcessLayer.Summary = setup
 
-        Dim sheet = Spreads.CreateTestSetupPanel(ui, New DataSet).ActiveSheet
+            Dim sheet = Spreads.CreateTestSetupPanel(ui, New DataSet).ActiveSheet
 
-        Assert.Equal({"Auto Test Setup", "MCE Voltage", "480", "Probes", "Probe 3", "CT Ratio", "-", "PT Ratio", "-", "Configuration", "Delta", "", ""},
-                     TextsOf(sheet, 0))
-        Assert.Equal(FarPoint.Win.Spread.CellHorizontalAlignment.Left, sheet.Cells(1, 0).HorizontalAlignment)
-        Assert.Equal(FarPoint.Win.Spread.CellHorizontalAlignment.Center, sheet.Cells(2, 0).HorizontalAlignment)
+            Assert.Equal({"Auto Test Setup", "MCE Voltage", "480", "Probes", "Probe 3", "CT Ratio", "-", "PT Ratio", "-", "Configuration", "Delta", "", ""},
+                         TextsOf(sheet, 0))
+            Assert.Equal(FarPoint.Win.Spread.CellHorizontalAlignment.Left, sheet.Cells(1, 0).HorizontalAlignment)
+            Assert.Equal(FarPoint.Win.Spread.CellHorizontalAlignment.Center, sheet.Cells(2, 0).HorizontalAlignment)
 
-        ui.ProcessLayer.Summary = New GridNode With {.TS = New GridNode}
-        sheet = Spreads.CreateTestSetupPanel(ui, New DataSet, True, "Setup").ActiveSheet
-        Assert.Equal({"Setup", "No test setup found"}, TextsOf(sheet, 0))
+            ui.ProcessLayer.Summary = New GridNode With {.TS = New GridNode}
+            sheet = Spreads.CreateTestSetupPanel(ui, New DataSet, True, "Setup").ActiveSheet
+            Assert.Equal({"Setup", "No test setup found"}, TextsOf(sheet, 0))
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub SaveToExcelWritesAnXlsThatReadsBack()
-        Dim grid = NewGrid(3, 2, Function(r, c) c = 0)
-        Dim number As New FarPoint.Win.Spread.CellType.NumberCellType With {.DecimalPlaces = 1}
-        grid.ActiveSheet.Cells(1, 1).CellType = number
-        grid.ActiveSheet.Cells(1, 1).Text = "2.25"
-        Dim file As String = Path.Combine(Path.GetTempPath, "spreads_" & Guid.NewGuid.ToString("N") & ".xls")
-        ' Accept the save dialog with the name handed in, then the message that follows; give up after 10 s.
-        Dim answer As New Windows.Forms.Timer With {.Interval = 200}
-        Dim ticks As Integer = 0
-        AddHandler answer.Tick, Sub()
-                                    ticks += 1
-                                    For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList
-                                        If f.Text <> "Please Select Location For Your New MCEGold Database" AndAlso f.Text <> "Save To Excel File" Then Continue For
-                                        If f.AcceptButton IsNot Nothing AndAlso ticks < 50 Then f.AcceptButton.PerformClick() Else f.Close()
-                                    Next
-                                End Sub
-        answer.Start()
-        Try
-            Spreads.SaveToExcel(grid, file)
-        Finally
-            answer.Stop()
-        End Try
-        Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
-            Dim ws = New NPOI.HSSF.UserModel.HSSFWorkbook(stream).GetSheetAt(0)
-            Assert.Equal("2,0", ws.GetRow(2).GetCell(0).StringCellValue)
-            Assert.Equal(2.25, ws.GetRow(1).GetCell(1).NumericCellValue)
-        End Using
-        IO.File.Delete(file)
+        UiThread.Run(Sub()
+            Dim grid = NewGrid(3, 2, Function(r, c) c = 0)
+            Dim number As New FarPoint.Win.Spread.CellType.NumberCellType With {.DecimalPlaces = 1}
+            grid.ActiveSheet.Cells(1, 1).CellType = number
+            grid.ActiveSheet.Cells(1, 1).Text = "2.25"
+            Dim file As String = Path.Combine(Path.GetTempPath, "spreads_" & Guid.NewGuid.ToString("N") & ".xls")
+            ' Accept the save dialog with the name handed in, then the message that follows; give up after 10 s.
+            Dim answer As New Windows.Forms.Timer With {.Interval = 200}
+            Dim ticks As Integer = 0
+            AddHandler answer.Tick, Sub()
+                                        ticks += 1
+                                        For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList
+                                            If f.Text <> "Please Select Location For Your New MCEGold Database" AndAlso f.Text <> "Save To Excel File" Then Continue For
+                                            If f.AcceptButton IsNot Nothing AndAlso ticks < 50 Then f.AcceptButton.PerformClick() Else f.Close()
+                                        Next
+                                    End Sub
+            answer.Start()
+            Try
+                Spreads.SaveToExcel(grid, file)
+            Finally
+                answer.Stop()
+            End Try
+            Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
+                Dim ws = New NPOI.HSSF.UserModel.HSSFWorkbook(stream).GetSheetAt(0)
+                Assert.Equal("2,0", ws.GetRow(2).GetCell(0).StringCellValue)
+                Assert.Equal(2.25, ws.GetRow(1).GetCell(1).NumericCellValue)
+            End Using
+            IO.File.Delete(file)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub CopyActiveSheetToNewSpreadCopiesTheCells()
-        Dim grid = NewGrid(4, 3)
-        Dim sheet = grid.ActiveSheet
-        sheet.Cells(1, 1).CellType = New FarPoint.Win.Spread.CellType.NumberCellType With {.DecimalPlaces = 3}
-        sheet.Cells(1, 1).Value = 1.5
-        sheet.Cells(0, 0).ColumnSpan = 2
-        sheet.Rows(2).Visible = False
-        sheet.Columns(2).Width = 90
+        UiThread.Run(Sub()
+            Dim grid = NewGrid(4, 3)
+            Dim sheet = grid.ActiveSheet
+            sheet.Cells(1, 1).CellType = New FarPoint.Win.Spread.CellType.NumberCellType With {.DecimalPlaces = 3}
+            sheet.Cells(1, 1).Value = 1.5
+            sheet.Cells(0, 0).ColumnSpan = 2
+            sheet.Rows(2).Visible = False
+            sheet.Columns(2).Width = 90
 
-        Dim copy = Spreads.copyActiveSheetToNewSpread(grid).ActiveSheet
+            Dim copy = Spreads.copyActiveSheetToNewSpread(grid).ActiveSheet
 
-        Assert.Equal(TextsOf(sheet, 0), TextsOf(copy, 0))
-        Assert.Equal(TextsOf(sheet, 2), TextsOf(copy, 2))
-        Assert.Equal(1.5.ToString("F3"), copy.Cells(1, 1).Text)
-        Assert.Equal(2, copy.Cells(0, 0).ColumnSpan)
-        Assert.False(copy.Rows(2).Visible)
-        Assert.Equal(90.0F, copy.Columns(2).Width)
-        copy.Cells(3, 2).Text = "changed"
-        Assert.Equal("3,2", sheet.Cells(3, 2).Text)
+            Assert.Equal(TextsOf(sheet, 0), TextsOf(copy, 0))
+            Assert.Equal(TextsOf(sheet, 2), TextsOf(copy, 2))
+            Assert.Equal(1.5.ToString("F3"), copy.Cells(1, 1).Text)
+            Assert.Equal(2, copy.Cells(0, 0).ColumnSpan)
+            Assert.False(copy.Rows(2).Visible)
+            Assert.Equal(90.0F, copy.Columns(2).Width)
+            copy.Cells(3, 2).Text = "changed"
+            Assert.Equal("3,2", sheet.Cells(3, 2).Text)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub SelectedRowsComeInSelectionOrder()
-        Dim sheet = NewGrid(10, 2).ActiveSheet
-        Assert.Null(spreadsheet.SpreadsheetUtil.getFpListSelectedItemsCurrentRows(sheet))
-        sheet.AddSelection(2, 0, 3, 2)
-        sheet.AddSelection(7, 1, 1, 1)
-        Assert.Equal(New Short() {2, 3, 4, 7}, spreadsheet.SpreadsheetUtil.getFpListSelectedItemsCurrentRows(sheet))
+        UiThread.Run(Sub()
+            Dim sheet = NewGrid(10, 2).ActiveSheet
+            Assert.Null(spreadsheet.SpreadsheetUtil.getFpListSelectedItemsCurrentRows(sheet))
+            sheet.AddSelection(2, 0, 3, 2)
+            sheet.AddSelection(7, 1, 1, 1)
+            Assert.Equal(New Short() {2, 3, 4, 7}, spreadsheet.SpreadsheetUtil.getFpListSelectedItemsCurrentRows(sheet))
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub TranslateSpreadSheetTranslatesEveryCellOfEverySheet()
-        Dim grid = NewGrid(2, 2, Function(r, c) False)
-        grid.ActiveSheet.Cells(1, 1).Text = "Motor"
-        grid.ActiveSheet.Cells(0, 0).Text = "no such key"
-        Dim second As New FarPoint.Win.Spread.SheetView With {.RowCount = 1, .ColumnCount = 3}
-        second.Cells(0, 2).Text = "Generator"
-        grid.Sheets.Add(second)
-        Dim before = Threading.Thread.CurrentThread.CurrentCulture
-        Dim chosen = MultiLang.SelectedCulture
-        Try
-            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-            MultiLang.SelectedCulture = New Globalization.CultureInfo("de-DE")
-            MultiLang.TranslateSpreadSheet(grid)
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = before
-            MultiLang.SelectedCulture = chosen
-        End Try
-        Assert.Equal("Motor (de)", grid.Sheets(0).Cells(1, 1).Text)
-        Assert.Equal("no such key", grid.Sheets(0).Cells(0, 0).Text)
-        Assert.Equal("Generator (de)", grid.Sheets(1).Cells(0, 2).Text)
+        UiThread.Run(Sub()
+            Dim grid = NewGrid(2, 2, Function(r, c) False)
+            grid.ActiveSheet.Cells(1, 1).Text = "Motor"
+            grid.ActiveSheet.Cells(0, 0).Text = "no such key"
+            Dim second As New FarPoint.Win.Spread.SheetView With {.RowCount = 1, .ColumnCount = 3}
+            second.Cells(0, 2).Text = "Generator"
+            grid.Sheets.Add(second)
+            Dim before = Threading.Thread.CurrentThread.CurrentCulture
+            Dim chosen = MultiLang.SelectedCulture
+            Try
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                MultiLang.SelectedCulture = New Globalization.CultureInfo("de-DE")
+                MultiLang.TranslateSpreadSheet(grid)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = before
+                MultiLang.SelectedCulture = chosen
+            End Try
+            Assert.Equal("Motor (de)", grid.Sheets(0).Cells(1, 1).Text)
+            Assert.Equal("no such key", grid.Sheets(0).Cells(0, 0).Text)
+            Assert.Equal("Generator (de)", grid.Sheets(1).Cells(0, 2).Text)
+        End Sub)
     End Sub
 
     Private Shared Function TextsOf(sheet As FarPoint.Win.Spread.SheetView, c As Integer) As String()
