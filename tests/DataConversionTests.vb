@@ -281,28 +281,30 @@ Public Class DataConversionTests
     ' job 12
     <Fact>
     Public Sub Job12_PngControlImageTextWidthAndRtf()
-        Dim bmp As New System.Drawing.Bitmap(7, 5)
-        Dim png() As Byte = General.imagetoPNGBinary(bmp)
-        Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, png.Take(4).ToArray())
-        Using lbl As New System.Windows.Forms.Label With {.Text = "MMMM", .Width = 60, .Height = 20}
-            Dim img As System.Drawing.Bitmap = General.getImage(lbl)
-            Assert.Equal(lbl.Size, img.Size)
-            ' The label's OnPaint drew its text onto the bitmap.
-            Assert.True(Enumerable.Range(0, 60).Any(Function(x) Enumerable.Range(0, 20).Any(Function(y) img.GetPixel(x, y).A > 0)))
-            ' A request below the control's size falls back to that size; a larger one is kept.
-            Assert.Equal(lbl.Size, General.getImage(lbl, 10, 100).Size)
-            Assert.Equal(New System.Drawing.Size(80, 30), General.getImage(lbl, 80, 30).Size)
-        End Using
-        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp), f As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 10)
-            Assert.True(General.MeasureDisplayStringWidth(g, "WWWWWWWW", f).Width > General.MeasureDisplayStringWidth(g, "i", f).Width)
-            Assert.Equal(New System.Drawing.Size(), General.MeasureDisplayStringWidth(g, Nothing, f))
-        End Using
-        Using rtf As New System.Windows.Forms.RichTextBox
-            General.FormatWindowsRTF_AppendString(rtf, "Arial", 9, True, "Result: ", False)
-            General.FormatWindowsRTF_AppendString(rtf, StringToAdd:="OK", AddReturnToEnd:=True)
-            Assert.StartsWith("Result: OK", rtf.Text)
-            Assert.Equal(11, rtf.Text.Length)
-        End Using
+        UiThread.Run(Sub()
+            Dim bmp As New System.Drawing.Bitmap(7, 5)
+            Dim png() As Byte = General.imagetoPNGBinary(bmp)
+            Assert.Equal(New Byte() {&H89, &H50, &H4E, &H47}, png.Take(4).ToArray())
+            Using lbl As New System.Windows.Forms.Label With {.Text = "MMMM", .Width = 60, .Height = 20}
+                Dim img As System.Drawing.Bitmap = General.getImage(lbl)
+                Assert.Equal(lbl.Size, img.Size)
+                ' The label's OnPaint drew its text onto the bitmap.
+                Assert.True(Enumerable.Range(0, 60).Any(Function(x) Enumerable.Range(0, 20).Any(Function(y) img.GetPixel(x, y).A > 0)))
+                ' A request below the control's size falls back to that size; a larger one is kept.
+                Assert.Equal(lbl.Size, General.getImage(lbl, 10, 100).Size)
+                Assert.Equal(New System.Drawing.Size(80, 30), General.getImage(lbl, 80, 30).Size)
+            End Using
+            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp), f As New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 10)
+                Assert.True(General.MeasureDisplayStringWidth(g, "WWWWWWWW", f).Width > General.MeasureDisplayStringWidth(g, "i", f).Width)
+                Assert.Equal(New System.Drawing.Size(), General.MeasureDisplayStringWidth(g, Nothing, f))
+            End Using
+            Using rtf As New System.Windows.Forms.RichTextBox
+                General.FormatWindowsRTF_AppendString(rtf, "Arial", 9, True, "Result: ", False)
+                General.FormatWindowsRTF_AppendString(rtf, StringToAdd:="OK", AddReturnToEnd:=True)
+                Assert.StartsWith("Result: OK", rtf.Text)
+                Assert.Equal(11, rtf.Text.Length)
+            End Using
+                     End Sub)
     End Sub
 
     ' job 16 (General part)

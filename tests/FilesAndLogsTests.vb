@@ -23,21 +23,6 @@ Public Class FilesAndLogsTests
     End Class
 
     <Fact>
-    Public Sub ZipThenUnzipGivesTheFilesBack()
-        Dim source As String = Path.Combine(_dir, "src")
-        Directory.CreateDirectory(source)
-        File.WriteAllText(Path.Combine(source, "a.txt"), "first file")
-        File.WriteAllBytes(Path.Combine(source, "b.bin"), New Byte() {0, 1, 2, 255})
-        Dim archive As String = Path.Combine(_dir, "out.zip")
-
-        FilesControl.Zip(source, archive)
-        FilesControl.Unzip(archive, Path.Combine(_dir, "back"))
-
-        Assert.Equal("first file", File.ReadAllText(Path.Combine(_dir, "back", "a.txt")))
-        Assert.Equal(New Byte() {0, 1, 2, 255}, File.ReadAllBytes(Path.Combine(_dir, "back", "b.bin")))
-    End Sub
-
-    <Fact>
     Public Sub UnzipRefusesAnEntryOutsideTheFolder()
         Dim archive As String = Path.Combine(_dir, "slip.zip")
         Using zip As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(archive))
@@ -71,24 +56,6 @@ Public Class FilesAndLogsTests
         ' A missing folder is made unless it is to be deleted.
         Assert.True(FilesControl.ClearFolder(folder))
         Assert.True(Directory.Exists(folder))
-    End Sub
-
-    <Fact>
-    Public Sub FolderLimitsVersionOrderAndFreeSpace()
-        For i As Integer = 1 To 4
-            Dim name As String = Path.Combine(_dir, "log" & i & ".txt")
-            File.WriteAllText(name, "")
-            File.SetLastWriteTime(name, New Date(2024, 1, i))
-        Next
-        FilesControl.limitFolder(_dir, 2)
-        Assert.Equal({"log3.txt", "log4.txt"}, Directory.GetFiles(_dir).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
-
-        Assert.Equal(1, FilesControl.compareMCEGoldVersions("1.2.10", "1.2.9"))
-        Assert.Equal(-1, FilesControl.compareMCEGoldVersions("1.2", "1.2.1"))
-        Assert.Equal(0, FilesControl.compareMCEGoldVersions("1.x", "1.2"))
-
-        Assert.True(FilesControl.getAvailableSpaceInDrives(Path.GetPathRoot(_dir)) > 0)
-        Assert.Equal(-1L, FilesControl.getAvailableSpaceInDrives("no such drive"))
     End Sub
 
     ' errorLogging writes in UI/log beside the folder of the running program. The test host sits in

@@ -102,24 +102,26 @@ Public Class FilesAndPrefsTests
 
     <Fact>
     Public Sub Job37_UnreadableFileIsReportedAndResetToDefaults()
-        Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
-        IO.File.WriteAllText(Path.Combine(ui.Folder, "SystemPreferences.spf"), "<SystemPreferencesDS><StationTester>")
-        Dim shown As New List(Of String)
-        ' The library tells the user in a message box; the test reads and closes the boxes of its own thread.
-        Using closer As New System.Windows.Forms.Timer With {.Interval = 100}
-            AddHandler closer.Tick, Sub()
-                                        For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(x) Not x.InvokeRequired).ToList()
-                                            shown.Add(f.Text)
-                                            f.Close()
-                                        Next
-                                    End Sub
-            closer.Start()
-            Dim prefs As New SystemPreferences(ui, "org")
-            closer.Stop()
-            Assert.Equal(New String() {"Error"}, shown.ToArray())
-            Assert.Equal("-1", prefs.SystemPrefsDS.StationTester(0).DefaultSiteCode)
-            Assert.Equal(2S, prefs.SystemPrefsDS.SystemPrefs(0).DetachDatabaseOnCloseOptions)
-        End Using
+        UiThread.Run(Sub()
+            Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
+            IO.File.WriteAllText(Path.Combine(ui.Folder, "SystemPreferences.spf"), "<SystemPreferencesDS><StationTester>")
+            Dim shown As New List(Of String)
+            ' The library tells the user in a message box; the test reads and closes the boxes of its own thread.
+            Using closer As New System.Windows.Forms.Timer With {.Interval = 100}
+                AddHandler closer.Tick, Sub()
+                                            For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(x) Not x.InvokeRequired).ToList()
+                                                shown.Add(f.Text)
+                                                f.Close()
+                                            Next
+                                        End Sub
+                closer.Start()
+                Dim prefs As New SystemPreferences(ui, "org")
+                closer.Stop()
+                Assert.Equal(New String() {"Error"}, shown.ToArray())
+                Assert.Equal("-1", prefs.SystemPrefsDS.StationTester(0).DefaultSiteCode)
+                Assert.Equal(2S, prefs.SystemPrefsDS.SystemPrefs(0).DetachDatabaseOnCloseOptions)
+            End Using
+                     End Sub)
     End Sub
 
 End Class
