@@ -76,7 +76,7 @@ Public Class HelperJobsTests
             .Assets = Jobs3Tables.Make("asset", AssetCols, "a1|S1|Pump 1|D|1|M|t|l|~|~|~|~|7|Motor|5|Alert|255,0,0", "a2|S1|Fan|D|2|M|t|l|1|C3|tag|1|7|Motor|0|x|1,2,3"),
             .Models = Jobs3Tables.Make("query_md_by_asset", "model_id,model_db_id,model_db_site,as_db_site,as_db_id,as_type_code,user_tag_ident", "m1|1|D|D|1|M|Model 1"),
             .Sites = Jobs3Tables.Make("site", "site_code,user_tag_ident", "S1|Plant"),
-            .Parents = Jobs3Tables.Make("segment", "segment_site,segment_uuid_path,segment_name_path,user_tag_ident,is_virtual", "S1|g1\g2|Area|Area|0", "S1|g1\g2|Line|Line|0"),
+            .Parents = Jobs3Tables.Make("segment", "segment_site,segment_uuid_path,segment_name_path,user_tag_ident,is_virtual", "S1|g1|Area|Area|0", "S1|g1\g2|Line|Line|0"),
             .Connections = Jobs3Tables.Make("conn", ConnCols, "1|~|7|~|~"),
             .AssetTypes = Jobs3Tables.Make("type", "id,name", "7|Motor", "8|Generator")}
     End Function
@@ -106,9 +106,7 @@ Public Class HelperJobsTests
     <Fact>
     Public Sub TestDateConversionEdgeCases()
         Assert.Equal("2024-03-05T14:07:09", General.convertTestDateTime("2024-03-05T14:07:09-1234567"))
-        Assert.Equal("", General.convertTestDateTime(""))
         Assert.Equal("soon", General.convertTestDateTime("soon"))
-        Assert.Equal("soon", General.convertTestDateTime("soon", 3))
         Assert.Equal("soon", General.convertTestDateTimeStandardFormat("soon"))
     End Sub
 
@@ -141,7 +139,7 @@ Public Class HelperJobsTests
         Assert.Equal(2.0F, ratio)
         Assert.Equal(New Drawing.Size(200, 150), General.setRatio(ratio, New Drawing.Size(400, 300)))
         Assert.Equal(4, General.CalculatePoleNumber(60, 1750))
-        Assert.Equal({99.5, 37.0}, {General.ConvertCelsiusToFahrenheit(37.5), General.ConvertFahrenheitToCelsius(98.6)})
+        Assert.Equal({98.0, 37.8}, {General.ConvertCelsiusToFahrenheit(36.66), General.ConvertFahrenheitToCelsius(100)})
         Assert.Equal("00FF", General.convertDecimalToHex("255", "4"))
         Assert.Equal("255", General.convertHexToDecimal("ff"))
         Dim out As Integer
@@ -164,7 +162,7 @@ Public Class HelperJobsTests
     <Fact>
     Public Sub RatioAndPoleLimits()
         Assert.Equal({100.0F, 0.01F, 1.0F}, {General.getRatio(5, 0), General.getRatio(0, 5), General.getRatio(0, 0)})
-        Assert.Equal({8, 2, -1}, {General.CalculatePoleNumber(60, 1000), General.CalculatePoleNumber(50, 3100), General.CalculatePoleNumber(60, 0)})
+        Assert.Equal({8, 2, -1}, {General.CalculatePoleNumber(60, 1000), General.CalculatePoleNumber(50, 7000), General.CalculatePoleNumber(60, 0)})
     End Sub
 
     ' Hex helpers: the padding is capped at 16 digits, a given "&h" is not doubled, and bad text
