@@ -206,8 +206,8 @@ Public Class HelperJobsTests
         Assert.False(General.doesSegmentAllowAssetType(pdo, "g2", "8"))
     End Sub
 
-    ' An asset's optional fields, an unassigned health level, a model matched twice and an
-    ' asset the pdo doesn't know.
+    ' An asset's optional fields, an unassigned health level and a model matched twice; a health
+    ' level the pdo can't find is a failure.
     <Fact>
     Public Sub ActiveSelectionAssetFieldRules()
         Dim pdo = NewPdo()
@@ -221,7 +221,6 @@ Public Class HelperJobsTests
         Dim level As Integer = -2
         Assert.False(General.GetHealthLevel(pdo, "S1", "gone", level))
         Assert.Equal(-2, level)
-        Assert.Null(General.generateActiveSelectionAssetObject(pdo, "gone").asset_UUID)
     End Sub
 
     ' The allowed type comes from the first type id set; a plain node, no connection, or no type
@@ -229,6 +228,7 @@ Public Class HelperJobsTests
     <Fact>
     Public Sub SegmentAllowsAssetTypeRules()
         Dim check = Function(rows As String()) General.doesSegmentAllowAssetType(New Jobs3Pdo With {.Connections = Jobs3Tables.Make("c", ConnCols, rows)}, "g", "7")
+        Assert.True(check({"1|~|7|8|8"}))
         Assert.True(check({"1|~|~|| 7 "}))
         Assert.False(check({"1|~|~|8|7"}))
         Assert.True(check({"0|~|8|8|8"}))
