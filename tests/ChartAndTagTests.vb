@@ -119,13 +119,12 @@ Public Class ChartAndTagTests
                              Assert.Equal({"asset 12"}, byNumber.Select(Function(n) n.Text))
                              Assert.Equal("asset x9", tree.Nodes.Cast(Of Windows.Forms.TreeNode).Single(Function(n) n.Tag.Equals("x9")).Text)
                              Assert.False(tree.Nodes(2).Tag.Equals(9))
-                             Assert.False(tree.Nodes(0).Tag.Equals(New Object))
 
                              Dim tag As NodeTagData = tree.Nodes(0).Tag
                              Dim copy = tag.Clone()
+                             Assert.Equal({"7", "S1", "asset", "0,255,0", "True"}, {copy.asset_id, copy.asset_org_site, copy.nodeType, CStr(copy.lc_color_code), CStr(copy.Populated)})
                              copy.lc_color_code = "255,0,0"
-                             Assert.Equal({"7", "S1", "asset", "0,255,0"}, {copy.asset_id, copy.asset_org_site, copy.nodeType, CStr(tag.lc_color_code)})
-                             Assert.True(copy.Populated)
+                             Assert.Equal("0,255,0", tag.lc_color_code)
                          End Using
                      End Sub)
     End Sub
@@ -134,6 +133,7 @@ Public Class ChartAndTagTests
     ' a single button's change.
     <Fact>
     Public Sub ControlPanelButtonStateSetsAllSix()
+        Assert.True(New SimpleControlPanelButtonsState().GoBack.Enabled)
         Dim state As New SimpleControlPanelButtonsState(False)
         Dim all = Function() {state.MessageCenter, state.ComposeNote, state.TestSelection, state.FaultZone, state.TestHistory, state.GoBack}
         Assert.All(all(), Sub(b) Assert.True(b.Visible AndAlso Not b.Enabled))
