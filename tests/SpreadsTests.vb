@@ -107,16 +107,20 @@ Public Class SpreadsTests
             ' Accept the save dialog with the name handed in, then the message that follows; give up after 10 s.
             Dim answer As New Windows.Forms.Timer With {.Interval = 200}
             Dim ticks As Integer = 0
+            Dim answered As Boolean = False
             AddHandler answer.Tick, Sub()
                                         ticks += 1
                                         For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList
                                             If f.Text <> "Please Select Location For Your New MCEGold Database" AndAlso f.Text <> "Save To Excel File" Then Continue For
+                                            answered = True
                                             If f.AcceptButton IsNot Nothing AndAlso ticks < 50 Then f.AcceptButton.PerformClick() Else f.Close()
                                         Next
                                     End Sub
             answer.Start()
             Try
                 Spreads.SaveToExcel(grid, file)
+                ' Mono can dismiss its file dialog before it shows, on a message left by an earlier window: ask again once.
+                If Not answered Then Spreads.SaveToExcel(grid, file)
             Finally
                 answer.Stop()
             End Try

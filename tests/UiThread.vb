@@ -30,6 +30,8 @@ Friend NotInheritable Class UiThread
         Dim done As New Threading.ManualResetEventSlim(False)
         uiWork.Add(Sub()
                        Try
+                           ' Messages left for an earlier test's windows are handled before this test's run.
+                           Windows.Forms.Application.DoEvents()
                            work()
                        Catch ex As Exception
                            failure = ex
