@@ -6,45 +6,36 @@ Namespace Microsoft.Web.Services3.Security
 
     Public Class Security
         Public ReadOnly Property Tokens As New List(Of Tokens.SecurityToken)
-        Public ReadOnly Property Elements As New List(Of ISecurityElement)
+        Public ReadOnly Property Elements As New List(Of SecurityElement)
     End Class
 
-    Public Interface ISecurityElement
-        ReadOnly Property SecurityToken As Tokens.SecurityToken
-    End Interface
+    ''' <summary>An element of the security header: it holds the token it was made for.</summary>
+    Public MustInherit Class SecurityElement
+
+        Protected Sub New(token As Tokens.SecurityToken)
+            If token Is Nothing Then Throw New ArgumentNullException("token")
+            SecurityToken = token
+        End Sub
+
+        Public ReadOnly Property SecurityToken As Tokens.SecurityToken
+    End Class
 
     ''' <summary>Signs the message with the token's certificate.</summary>
     Public Class MessageSignature
-        Implements ISecurityElement
+        Inherits SecurityElement
 
         Public Sub New(token As Tokens.SecurityToken)
-            If token Is Nothing Then Throw New ArgumentNullException("token")
-            _token = token
+            MyBase.New(token)
         End Sub
-
-        Private ReadOnly _token As Tokens.SecurityToken
-        Public ReadOnly Property SecurityToken As Tokens.SecurityToken Implements ISecurityElement.SecurityToken
-            Get
-                Return _token
-            End Get
-        End Property
     End Class
 
     ''' <summary>Encrypts the message for the token's certificate.</summary>
     Public Class EncryptedData
-        Implements ISecurityElement
+        Inherits SecurityElement
 
         Public Sub New(token As Tokens.SecurityToken)
-            If token Is Nothing Then Throw New ArgumentNullException("token")
-            _token = token
+            MyBase.New(token)
         End Sub
-
-        Private ReadOnly _token As Tokens.SecurityToken
-        Public ReadOnly Property SecurityToken As Tokens.SecurityToken Implements ISecurityElement.SecurityToken
-            Get
-                Return _token
-            End Get
-        End Property
     End Class
 
     Public Class SecurityFault
