@@ -243,61 +243,26 @@ Namespace FarPoint.Win.Spread
         End Function
     End Class
 
-    ''' <summary>Rows of a sheet; inserting rows moves the cells below them down.</summary>
-    Public Class RowCollection
+    ''' <summary>
+    ''' The rows or the columns of a sheet. Inserting moves the cells after the insertion point along;
+    ''' shrinking the count drops the last lines.
+    ''' </summary>
+    Public MustInherit Class LineCollection(Of T)
         Implements IEnumerable
-        Private ReadOnly _sheet As SheetView
-        Private ReadOnly _items As New List(Of Row)
+        Protected ReadOnly _sheet As SheetView
+        Private ReadOnly _items As New List(Of T)
 
         Friend Sub New(ByVal sheet As SheetView)
             _sheet = sheet
         End Sub
 
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Row
-            Get
-                Return _items(index)
-            End Get
-        End Property
+        Protected MustOverride Function NewLine() As T
 
-        Public Property Count As Integer
-            Get
-                Return _items.Count
-            End Get
-            Set(value As Integer)
-                If value < _items.Count Then _items.RemoveRange(value, _items.Count - value)
-                While _items.Count < value
-                    _items.Add(New Row(_sheet))
-                End While
-            End Set
-        End Property
-
-        Public Sub Add(ByVal index As Integer, ByVal count As Integer)
-            If index < 0 OrElse index > _items.Count Then Throw New ArgumentOutOfRangeException(NameOf(index))
-            For i As Integer = 1 To count
-                _items.Insert(index, New Row(_sheet))
-            Next
+        ''' <summary>Called before a line is dropped by lowering the count.</summary>
+        Protected Overridable Sub Dropping(ByVal line As T)
         End Sub
 
-        Friend Function IndexOf(ByVal r As Row) As Integer
-            Return _items.IndexOf(r)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _items.ToArray.GetEnumerator
-        End Function
-    End Class
-
-    ''' <summary>Columns of a sheet; inserting columns moves the cells right of them along.</summary>
-    Public Class ColumnCollection
-        Implements IEnumerable
-        Private ReadOnly _sheet As SheetView
-        Private ReadOnly _items As New List(Of Column)
-
-        Friend Sub New(ByVal sheet As SheetView)
-            _sheet = sheet
-        End Sub
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Column
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
             Get
                 Return _items(index)
             End Get
@@ -309,14 +274,11 @@ Namespace FarPoint.Win.Spread
             End Get
             Set(value As Integer)
                 While _items.Count > value
-                    Dim gone As Column = _items(_items.Count - 1)
-                    For Each r As Row In _sheet.Rows
-                        r.CellsByColumn.Remove(gone)
-                    Next
+                    Dropping(_items(_items.Count - 1))
                     _items.RemoveAt(_items.Count - 1)
                 End While
                 While _items.Count < value
-                    _items.Add(New Column(_sheet))
+                    _items.Add(NewLine())
                 End While
             End Set
         End Property
@@ -324,17 +286,50 @@ Namespace FarPoint.Win.Spread
         Public Sub Add(ByVal index As Integer, ByVal count As Integer)
             If index < 0 OrElse index > _items.Count Then Throw New ArgumentOutOfRangeException(NameOf(index))
             For i As Integer = 1 To count
-                _items.Insert(index, New Column(_sheet))
+                _items.Insert(index, NewLine())
             Next
         End Sub
 
-        Friend Function IndexOf(ByVal c As Column) As Integer
-            Return _items.IndexOf(c)
+        Friend Function IndexOf(ByVal line As T) As Integer
+            Return _items.IndexOf(line)
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _items.ToArray.GetEnumerator
         End Function
+    End Class
+
+    ''' <summary>Rows of a sheet; inserting rows moves the cells below them down.</summary>
+    Public Class RowCollection
+        Inherits LineCollection(Of Row)
+
+        Friend Sub New(ByVal sheet As SheetView)
+            MyBase.New(sheet)
+        End Sub
+
+        Protected Overrides Function NewLine() As Row
+            Return New Row(_sheet)
+        End Function
+    End Class
+
+    ''' <summary>Columns of a sheet; inserting columns moves the cells right of them along.</summary>
+    Public Class ColumnCollection
+        Inherits LineCollection(Of Column)
+
+        Friend Sub New(ByVal sheet As SheetView)
+            MyBase.New(sheet)
+        End Sub
+
+        Protected Overrides Function NewLine() As Column
+            Return New Column(_sheet)
+        End Function
+
+        ''' <summary>A dropped column takes its cells with it.</summary>
+        Protected Overrides Sub Dropping(ByVal gone As Column)
+            For Each r As Row In _sheet.Rows
+                r.CellsByColumn.Remove(gone)
+            Next
+        End Sub
     End Class
 
     ''' <summary>The cells of a sheet by row and column; a cell outside the sheet's rows and columns throws.</summary>
