@@ -165,57 +165,51 @@ Public Class FormsAndControlsTests
             Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
             Dim refs = NewCaller(ui, pdo, Guid.NewGuid.ToString)
             Dim manager As FormsCallerAssetManager = ui.Components(ComponentNames.AssetManager)
-            Dim saved_context = Threading.SynchronizationContext.Current
-            Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext)
-            Try
-                Using host As New Windows.Forms.Form
-                    host.Show()
-                    Dim control = NewRightsCheckedHealthControl(refs, host)
-                    Dim other = NewRightsCheckedHealthControl(refs, host)
-                    Dim button As Windows.Forms.Button = control.Controls(0)
-                    Assert.Equal("Good", control.ConditionText)
-                    Assert.Equal(Drawing.Color.FromArgb(0, 255, 0).ToArgb, button.BackColor.ToArgb)
+            Using host As New Windows.Forms.Form
+                host.Show()
+                Dim control = NewRightsCheckedHealthControl(refs, host)
+                Dim other = NewRightsCheckedHealthControl(refs, host)
+                Dim button As Windows.Forms.Button = control.Controls(0)
+                Assert.Equal("Good", control.ConditionText)
+                Assert.Equal(Drawing.Color.FromArgb(0, 255, 0).ToArgb, button.BackColor.ToArgb)
 
-                    ' Without the right: a message, no dialog
-                    SetHealthLevelRight(ui, pdo, False)
-                    Dim seen = WithModal(Sub() button.PerformClick(), Sub(f) f.Close())
-                    Assert.NotNull(seen)
-                    Assert.IsNotType(Of FormChangeHealthLevel)(seen)
-                    Assert.Empty(manager.Messages)
+                ' Without the right: a message, no dialog
+                SetHealthLevelRight(ui, pdo, False)
+                Dim seen = WithModal(Sub() button.PerformClick(), Sub(f) f.Close())
+                Assert.NotNull(seen)
+                Assert.IsNotType(Of FormChangeHealthLevel)(seen)
+                Assert.Empty(manager.Messages)
 
-                    ' With it: Cancel changes nothing, OK records the picked level and every control shows it
-                    SetHealthLevelRight(ui, pdo, True)
-                    Dim listed As New List(Of String)
-                    Dim preselected As Object = Nothing
-                    seen = WithModal(Sub() button.PerformClick(),
-                                     Sub(f)
-                                         Dim list As Windows.Forms.ListBox = f.Controls.OfType(Of Windows.Forms.ListBox).First
-                                         listed.AddRange(list.Items.Cast(Of String))
-                                         preselected = list.SelectedItem
-                                         CType(f, FormChangeHealthLevel).CancelButton.PerformClick()
-                                     End Sub)
-                    Assert.IsType(Of FormChangeHealthLevel)(seen)
-                    Assert.Equal({"Good", "Caution", "Severe"}, listed)
-                    Assert.Equal("Good", preselected)
-                    Assert.Empty(manager.Messages)
-                    Assert.Equal("Good", control.ConditionText)
+                ' With it: Cancel changes nothing, OK records the picked level and every control shows it
+                SetHealthLevelRight(ui, pdo, True)
+                Dim listed As New List(Of String)
+                Dim preselected As Object = Nothing
+                seen = WithModal(Sub() button.PerformClick(),
+                                 Sub(f)
+                                     Dim list As Windows.Forms.ListBox = f.Controls.OfType(Of Windows.Forms.ListBox).First
+                                     listed.AddRange(list.Items.Cast(Of String))
+                                     preselected = list.SelectedItem
+                                     CType(f, FormChangeHealthLevel).CancelButton.PerformClick()
+                                 End Sub)
+                Assert.IsType(Of FormChangeHealthLevel)(seen)
+                Assert.Equal({"Good", "Caution", "Severe"}, listed)
+                Assert.Equal("Good", preselected)
+                Assert.Empty(manager.Messages)
+                Assert.Equal("Good", control.ConditionText)
 
-                    seen = WithModal(Sub() button.PerformClick(),
-                                     Sub(f)
-                                         f.Controls.OfType(Of Windows.Forms.ListBox).First.SelectedItem = "Severe"
-                                         CType(f, FormChangeHealthLevel).AcceptButton.PerformClick()
-                                     End Sub)
-                    Assert.Equal(Windows.Forms.DialogResult.OK, seen.DialogResult)
-                    Dim msg As methodInterfaceObjects.assethealthlevelchange = Assert.Single(manager.Messages)
-                    Assert.Equal({"5", "Good", "2", "Severe"}, {msg.old_HealthLevelID, msg.old_HealthLevelName, msg.new_HealthLevelID, msg.new_HealthLevelName})
-                    Assert.Equal("Severe", control.ConditionText)
-                    Assert.Equal(2, control.HealthLevelID)
-                    Assert.Equal(Drawing.Color.FromArgb(255, 0, 0).ToArgb, button.BackColor.ToArgb)
-                    Assert.Equal("Severe", other.ConditionText)
-                End Using
-            Finally
-                Threading.SynchronizationContext.SetSynchronizationContext(saved_context)
-            End Try
+                seen = WithModal(Sub() button.PerformClick(),
+                                 Sub(f)
+                                     f.Controls.OfType(Of Windows.Forms.ListBox).First.SelectedItem = "Severe"
+                                     CType(f, FormChangeHealthLevel).AcceptButton.PerformClick()
+                                 End Sub)
+                Assert.Equal(Windows.Forms.DialogResult.OK, seen.DialogResult)
+                Dim msg As methodInterfaceObjects.assethealthlevelchange = Assert.Single(manager.Messages)
+                Assert.Equal({"5", "Good", "2", "Severe"}, {msg.old_HealthLevelID, msg.old_HealthLevelName, msg.new_HealthLevelID, msg.new_HealthLevelName})
+                Assert.Equal("Severe", control.ConditionText)
+                Assert.Equal(2, control.HealthLevelID)
+                Assert.Equal(Drawing.Color.FromArgb(255, 0, 0).ToArgb, button.BackColor.ToArgb)
+                Assert.Equal("Severe", other.ConditionText)
+            End Using
         End Sub)
     End Sub
 
