@@ -78,9 +78,6 @@ Partial Public Class General
             Select Case object_type_to_return.ToLower
                 Case "string"
                     return_val = IO.Path.Combine(site_name, return_val)
-                    ' Drops the last character of the combined path. If the path is empty,
-                    ' Substring throws and the outer Catch takes over.
-                    return_val = return_val.Substring(0, return_val.Length - 1)
                     Return return_val
                 Case "dataset"
                     ' Marks the added rows Unchanged, so callers do not see them as pending

@@ -114,9 +114,17 @@ Public Class SlipTests
         End Try
     End Sub
 
-    ' Job 15: a failed lookup answers the text "Nothing", not a Boolean.
+    ' Job 15: the path runs from the site down to the asset's segment, whole; a failed lookup
+    ' answers the text "Nothing", not a Boolean.
     <Fact>
-    Public Sub AssetPathFinderAnswersTextOnFailure()
+    Public Sub AssetPathFinderAnswersThePathOrTextOnFailure()
+        Dim segments As New DataSet
+        segments.Tables.Add(NewTable("segment_children", {"child_segment_uuid", "segment_uuid", "user_tag_ident", "is_virtual"},
+                                     New Object() {"L", "A", "Line", 0}, New Object() {"A", "P", "Area", 0}, New Object() {"P", "root", "Plant", 1}))
+        Dim assets As New DataSet
+        assets.Tables.Add(NewTable("as_and_sg_child", {"child_id", "parent_uuid"}, New Object() {"asset-1", "L"}))
+        Assert.Equal(Of Object)(Path.Combine("North Works", "Plant", "Area", "Line"), General.findassetpathfrom("asset-1", "North Works", segments, assets, "string"))
+
         Dim result = General.findassetpathfrom("asset-1", "Plant", New DataSet, New DataSet, "string")
         Assert.Equal(Of Object)("Nothing", result)
     End Sub
