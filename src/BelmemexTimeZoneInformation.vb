@@ -80,10 +80,10 @@ Public Class BelmemexTimeZoneInformation
 
     Public Shared Function ConvertDateTimeToUtc(ByVal sourceDT As DateTime, ByVal sourcetz As TimeZoneInfo) As DateTime
         Dim dateTimenotAware As DateTime
-        ' Resetting Kind to Unspecified stops ConvertTimeFromUtc from throwing on a value marked
-        ' Local. The ticks are then read as UTC and shifted into sourcetz.
+        ' Resetting Kind to Unspecified stops ConvertTimeToUtc from throwing on a value marked
+        ' Local. The ticks are then read as sourcetz time and shifted into UTC.
         dateTimenotAware = New DateTime(sourceDT.Ticks, DateTimeKind.Unspecified)
-        Return TimeZoneInfo.ConvertTimeFromUtc(dateTimenotAware, sourcetz)
+        Return TimeZoneInfo.ConvertTimeToUtc(dateTimenotAware, sourcetz)
     End Function
 
     Public Shared Function ConvertDateTimeToUtc(ByVal sourceDT As DateTime) As DateTime

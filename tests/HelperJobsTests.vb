@@ -82,7 +82,7 @@ Public Class HelperJobsTests
     End Function
 
     ' Job 10: a stamp with a test type sorts by type within the second; a table's gmt columns get
-    ' local display columns.
+    ' local display columns; a time in a zone converts back to UTC.
     <Fact>
     Public Sub TestDatesConvertForDisplay()
         Assert.Equal("2024-03-05T14:07:09.000000042", General.convertTestDateTime("2024-03-05 14:07:09.5", 42))
@@ -99,6 +99,7 @@ Public Class HelperJobsTests
         Assert.Equal(New Object() {#3/5/2024 4:07:09 PM#, DBNull.Value, DBNull.Value}, shown)
         Assert.False(ds.Tables("test").Columns.Contains("display_name"))
         Assert.Equal(#1/1/2025 1:30:00 AM#, ds.Tables("note").Rows(0)("display_gmt_sent"))
+        Assert.Equal(#3/5/2024 2:07:09 PM#, BelmemexTimeZoneInformation.ConvertDateTimeToUtc(#3/5/2024 4:07:09 PM#, tz))
     End Sub
 
     ' Text that isn't a date comes back as given; a stamp with a 7-digit negative part is cut to
