@@ -218,7 +218,7 @@ Public Class SQLSMO_Interface
 
     ''' <summary>
     ''' Runs a script (GO batches allowed) on the database. non_query False fills results with
-    ''' what the script returns. Errors go to the log and give False.
+    ''' what the script returns. Errors go to the log and are then thrown on to the caller.
     ''' </summary>
     Public Function SMOScriptExecute(ByVal database_name As String, ByVal sql_script As String, ByRef log_string As String,
                                      ByVal non_query As Boolean, ByRef results As DataSet) As Boolean
@@ -233,7 +233,7 @@ Public Class SQLSMO_Interface
         Catch ex As Exception
             log_string &= "  ERROR - " & getInnerMessage(ex) & Environment.NewLine
             showError(ex)
-            Return False
+            Throw
         End Try
     End Function
 

@@ -271,7 +271,7 @@ Partial Public Class clsDBUpdate
 
                                 LogString &= "Running command #" & r("order") & " : '" & cmd_type & "' script for " & table_name & Environment.NewLine
                                 Dim sqlScript As String = r("sql_command")
-                                ' The script result is not checked except for procedures.
+                                ' A failing script is logged and thrown on to the Catch below.
                                 server_smo.SMOScriptExecute(db_name, sqlScript, LogString, True, Nothing)
 
                                 If cmd_type = "create_procedure" Then ' For procedures, retry a few times.

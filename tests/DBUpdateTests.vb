@@ -142,6 +142,29 @@ Public Class DBUpdateTests
         Assert.Equal(0, newUpdater().checkDBStructure(db_info, AppMode.NetworkDesktop, "1004.000.000", changed, False))
     End Sub
 
+    ' A script that fails (here: no server) is logged and stops the update: the structure update
+    ' answers -1 and keeps the old version; a special-case table stops at its row.
+    <Fact>
+    Public Sub FailingScriptStopsTheStructureUpdate()
+        writeScript("mcegold.dbu", "<NewDataSet><update_1005><order>1</order><table>asset</table><command_type>create_table</command_type>" &
+                    "<sql_command>create table asset (id int)</sql_command></update_1005></NewDataSet>")
+        writeScript("s_case.dbu", "<NewDataSet><case.1005><action>first</action><sql_command>select 1</sql_command></case.1005>" &
+                    "<case.1005><action>second</action><sql_command>select 2</sql_command></case.1005></NewDataSet>")
+        Dim db_info As New DataSet
+        db_info.Tables.Add("db_info").Columns.Add("db_version")
+        db_info.Tables(0).Columns.Add("version_id")
+        db_info.Tables(0).Rows.Add("1004.000.000", "1004")
+        Dim changed As Boolean = True
+        Assert.Equal(-1, newUpdater().checkDBStructure(db_info, AppMode.NetworkDesktop, "1005.000.000", changed, False))
+        Assert.False(changed)
+        Assert.Equal("1004.000.000", db_info.Tables(0).Rows(0)("db_version"))
+
+        Dim log As String = ""
+        newUpdater().runSpecialCaseUpdates(New SQLSMO_Interface, "1005", log)
+        Assert.Contains("ERROR - special_case #0", log)
+        Assert.DoesNotContain("Running special_case #1", log)
+    End Sub
+
     <Fact>
     Public Sub TableAccessReportsAnUnusableConnectionInTheLog()
         Dim updater = newUpdater()
