@@ -83,6 +83,14 @@ Public Class oAuthClass
 
         End If
 
+        ' The issuer the sign-in service writes into its version 1 and version 2 tokens.
+        Select Case oauth_version
+            Case 1
+                _tenantURI = "https://sts.windows.net/" & _tenantID & "/"
+            Case 2
+                _tenantURI = "https://login.microsoftonline.com/" & _tenantID & "/v2.0"
+        End Select
+
         ' Starting the expiry at the current time means a refresh timer set before any token is
         ' acquired takes the five-minute fallback.
         _tokenExpirationDate = DateTime.UtcNow
@@ -570,6 +578,7 @@ Public Class oAuthClass
             _tokenExpirationDate = GetTokenExpiredDate(_currentToken)
 
             SetChildFormTokens()
+            SetRefreshTimer()
         Catch ex As Exception
             Console.WriteLine($"Error acquiring token: {ex.Message}")
             return_value = ""
@@ -614,6 +623,7 @@ Public Class oAuthClass
 
                     _currentToken = jsonResponse.RootElement.GetProperty("access_token").GetString()
                     _tokenExpirationDate = GetTokenExpiredDate(_currentToken)
+                    SetRefreshTimer()
                     Console.WriteLine("New Access Token received.")
 
                 Else
@@ -660,6 +670,7 @@ Public Class oAuthClass
             _tokenExpirationDate = GetTokenExpiredDate(_currentToken)
 
             SetChildFormTokens()
+            SetRefreshTimer()
         Catch ex As Exception
             Console.WriteLine($"Error acquiring token: {ex.Message}")
             _tokenValidationError = "ERROR - " & ex.Message

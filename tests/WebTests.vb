@@ -145,6 +145,26 @@ Public Class WebTests
         End Using
     End Function
 
+    ' A token that expires in five minutes and three seconds is refreshed by itself about three
+    ' seconds later.
+    <Fact>
+    Public Async Function RefreshedTokenIsRefreshedAgainBeforeItExpires() As Task
+        Dim port As Integer = FreePort()
+        Using endpoint As New WebServices.TokenEndpoint(port, "tenant-1", "client-1", "secret-1", 5.05)
+            Dim auth As New oAuthClass(Nothing, "client-1", "tenant-1", "http://localhost/", "api://app/.default", "", "secret-1", 2, "http://127.0.0.1:" & port)
+            Dim token As New ConnectionToken()
+            auth.AddFormToList(token)
+            Await auth.RefreshAccessToken()
+            Dim first As String = token.GetOAuthToken
+            Assert.NotEqual("", first)
+            Dim waited = Stopwatch.StartNew()
+            Do While token.GetOAuthToken = first AndAlso waited.Elapsed.TotalSeconds < 15
+                Await Task.Delay(100)
+            Loop
+            Assert.NotEqual(first, token.GetOAuthToken)
+        End Using
+    End Function
+
     <Fact>
     Public Sub TokenFileRoundTrip()
         Dim file_path As String = Path.Combine(Path.GetTempPath(), "belmemex_" & Guid.NewGuid().ToString("N") & ".dat")

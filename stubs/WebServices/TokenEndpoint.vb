@@ -15,7 +15,7 @@ Public Class TokenEndpoint
     Private ReadOnly _signingKey() As Byte = Guid.NewGuid().ToByteArray()
 
     Public Sub New(ByVal port As Integer, ByVal tenant_id As String, ByVal client_id As String, ByVal client_secret As String,
-                   Optional ByVal lifetime_minutes As Integer = 60, Optional ByVal idle_seconds As Integer = 30)
+                   Optional ByVal lifetime_minutes As Double = 60, Optional ByVal idle_seconds As Integer = 30)
         MyBase.New(port, idle_seconds)
         _tenantID = tenant_id
         _clientID = client_id
