@@ -242,23 +242,25 @@ Public Class AES_Encryption
 
             Dim key_bytes() As Byte = Encoding.UTF8.GetBytes(return_key)
             Dim iv_bytes() As Byte = Encoding.UTF8.GetBytes(return_iv)
-            Dim AES As New System.Security.Cryptography.AesCryptoServiceProvider()
+            Using AES As New System.Security.Cryptography.AesCryptoServiceProvider()
 
-            AES.BlockSize = 128
-            AES.KeySize = 256
-            AES.Key = key_bytes
+                AES.BlockSize = 128
+                AES.KeySize = 256
+                AES.Key = key_bytes
 
-            Dim ivBytes(15) As Byte
-            Array.Copy(iv_bytes, ivBytes, 16) ' Copy first 16 bytes of iv_bytes array into ivBytes
-            AES.IV = ivBytes
+                Dim ivBytes(15) As Byte
+                Array.Copy(iv_bytes, ivBytes, 16) ' Copy first 16 bytes of iv_bytes array into ivBytes
+                AES.IV = ivBytes
 
-            AES.Padding = PaddingMode.PKCS7
-            AES.Mode = Security.Cryptography.CipherMode.CBC
-            Dim DESEncrypter As ICryptoTransform = AES.CreateEncryptor(AES.Key, AES.IV)
-            Dim password_bytes() As Byte = Encoding.UTF8.GetBytes(text_to_encrypt)
-            Dim encrypted_byte() As Byte = DESEncrypter.TransformFinalBlock(password_bytes, 0, password_bytes.Length)
-            Dim encrypted_output_string As String = Convert.ToBase64String(encrypted_byte)
-            encrypted = encrypted_output_string
+                AES.Padding = PaddingMode.PKCS7
+                AES.Mode = Security.Cryptography.CipherMode.CBC
+                Using DESEncrypter As ICryptoTransform = AES.CreateEncryptor(AES.Key, AES.IV)
+                    Dim password_bytes() As Byte = Encoding.UTF8.GetBytes(text_to_encrypt)
+                    Dim encrypted_byte() As Byte = DESEncrypter.TransformFinalBlock(password_bytes, 0, password_bytes.Length)
+                    Dim encrypted_output_string As String = Convert.ToBase64String(encrypted_byte)
+                    encrypted = encrypted_output_string
+                End Using
+            End Using
 
         Catch ex As Exception
             tracking_string &= "AES_Encrypt ERROR = " & ex.Message & System.Environment.NewLine
@@ -272,8 +274,11 @@ Public Class AES_Encryption
 
     Public Shared Function AES_Decrypt(ByVal encrypted_text As String, ByVal iv_and_key() As Byte, Optional ByRef tracking_string As String = "") As String
 
-        If encrypted_text Is Nothing OrElse encrypted_text.Length <= 0 Then
+        If encrypted_text Is Nothing Then
             Throw New ArgumentNullException("cipherText")
+        End If
+        If encrypted_text.Length <= 0 Then
+            Return encrypted_text
         End If
         If iv_and_key Is Nothing OrElse iv_and_key.Length <= 0 Then
             Throw New ArgumentNullException("Key")
@@ -333,8 +338,11 @@ Public Class AES_Encryption
 
     Public Shared Function AES_Decrypt_MOBILE(ByVal encrypted_text As String, ByVal iv_and_key() As Byte, Optional ByRef tracking_string As String = "") As String
 
-        If encrypted_text Is Nothing OrElse encrypted_text.Length <= 0 Then
+        If encrypted_text Is Nothing Then
             Throw New ArgumentNullException("cipherText")
+        End If
+        If encrypted_text.Length <= 0 Then
+            Return encrypted_text
         End If
         If iv_and_key Is Nothing OrElse iv_and_key.Length <= 0 Then
             Throw New ArgumentNullException("Key")
@@ -351,25 +359,27 @@ Public Class AES_Encryption
 
             Dim key_bytes() As Byte = Encoding.UTF8.GetBytes(return_key)
             Dim iv_bytes() As Byte = Encoding.UTF8.GetBytes(return_iv)
-            Dim AES As New System.Security.Cryptography.AesCryptoServiceProvider()
+            Using AES As New System.Security.Cryptography.AesCryptoServiceProvider()
 
-            AES.BlockSize = 128
-            AES.KeySize = 256
-            AES.Key = key_bytes
+                AES.BlockSize = 128
+                AES.KeySize = 256
+                AES.Key = key_bytes
 
-            Dim ivBytes(15) As Byte
-            Array.Copy(iv_bytes, ivBytes, 16) ' Copy first 16 bytes of iv_bytes array into ivBytes
-            AES.IV = ivBytes
+                Dim ivBytes(15) As Byte
+                Array.Copy(iv_bytes, ivBytes, 16) ' Copy first 16 bytes of iv_bytes array into ivBytes
+                AES.IV = ivBytes
 
-            AES.Padding = PaddingMode.PKCS7
-            AES.Mode = Security.Cryptography.CipherMode.CBC
-            Dim DESDecrypter As ICryptoTransform = AES.CreateDecryptor(AES.Key, AES.IV)
-            Dim staff_encrypted_bytes_array() As Byte = Convert.FromBase64String(encrypted_text)
+                AES.Padding = PaddingMode.PKCS7
+                AES.Mode = Security.Cryptography.CipherMode.CBC
+                Using DESDecrypter As ICryptoTransform = AES.CreateDecryptor(AES.Key, AES.IV)
+                    Dim staff_encrypted_bytes_array() As Byte = Convert.FromBase64String(encrypted_text)
 
-            Dim decrypted_bytes_array() As Byte = DESDecrypter.TransformFinalBlock(staff_encrypted_bytes_array, 0, staff_encrypted_bytes_array.Length)
+                    Dim decrypted_bytes_array() As Byte = DESDecrypter.TransformFinalBlock(staff_encrypted_bytes_array, 0, staff_encrypted_bytes_array.Length)
 
-            Dim the_converted_string As String = Encoding.UTF8.GetString(decrypted_bytes_array)
-            decrypted_data = the_converted_string
+                    Dim the_converted_string As String = Encoding.UTF8.GetString(decrypted_bytes_array)
+                    decrypted_data = the_converted_string
+                End Using
+            End Using
         Catch ex As Exception
             tracking_string &= "AES_Decrypt ERROR = " & ex.Message & System.Environment.NewLine
             decrypted_data = ""

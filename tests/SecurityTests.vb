@@ -29,7 +29,9 @@ Public Class SecurityTests
         Assert.Equal("", AES_Encryption.AES_Decrypt_MOBILE(cipher, AES_Encryption.GenerateEncryptionKey_MOBILE()))
         Assert.Equal("", AES_Encryption.AES_Encrypt("", AES_Encryption.GenerateEncryptionKey()))
         Assert.Throws(Of ArgumentNullException)(Function() AES_Encryption.AES_Encrypt("x", Nothing))
-        Assert.Throws(Of ArgumentNullException)(Function() AES_Encryption.AES_Decrypt("", AES_Encryption.GenerateEncryptionKey()))
+        ' An empty text encrypts to an empty text, and that decrypts back to it.
+        Assert.Equal("", AES_Encryption.AES_Decrypt("", AES_Encryption.GenerateEncryptionKey()))
+        Assert.Equal("", AES_Encryption.AES_Decrypt_MOBILE(AES_Encryption.AES_Encrypt_MOBILE("", AES_Encryption.GenerateEncryptionKey_MOBILE()), AES_Encryption.GenerateEncryptionKey_MOBILE()))
     End Sub
 
     <Fact>
