@@ -15,6 +15,7 @@ Public Class BelmemexForm : Inherits System.Windows.Forms.Form
 
     Private _displayedAsDialog As Boolean = False
     Private _hasKeyboardEvent As Boolean = False
+    Private _addedFormTracking As Boolean = False
 
     Public Sub setReferences(ByRef referenceObject As ReferenceObjects)
         _references = referenceObject
@@ -193,8 +194,9 @@ Public Class BelmemexForm : Inherits System.Windows.Forms.Form
         Me.TopLevel = True
         Me.Visible = False
         Try
-            ' Set before ShowDialog so OnFormClosing skips removal from form tracking. Nothing
-            ' resets it, so once the form has been a dialog, later closes also skip removal.
+            ' Set before ShowDialog so OnFormClosing skips removal from form tracking unless the
+            ' constructor registered the form. Nothing resets it, so once an untracked form has
+            ' been a dialog, later closes also skip removal.
             _displayedAsDialog = True
             ' The UI object is passed as the dialog owner.
             ShowDialog(_references.UI)
@@ -211,7 +213,7 @@ Public Class BelmemexForm : Inherits System.Windows.Forms.Form
     Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
         Try
             MyBase.OnFormClosing(e)
-            If Not e.Cancel AndAlso Not _displayedAsDialog Then
+            If Not e.Cancel AndAlso (Not _displayedAsDialog OrElse _addedFormTracking) Then
                 If _references.UI IsNot Nothing Then _references.UI.openformdata.CloseFormForGood(Me.GetHashCode)
             End If
         Catch ex As Exception
@@ -232,7 +234,10 @@ Public Class BelmemexForm : Inherits System.Windows.Forms.Form
         If addFormTracking Then
             ' Text is read before any derived constructor body runs, so a caption set later is not
             ' what gets registered.
-            If _references.UI IsNot Nothing Then _references.UI.openformdata.addForm(Me.GetHashCode, Me.Text, Me)
+            If _references.UI IsNot Nothing Then
+                _references.UI.openformdata.addForm(Me.GetHashCode, Me.Text, Me)
+                _addedFormTracking = True
+            End If
         End If
     End Sub
 
