@@ -128,7 +128,7 @@ Imports System.Security.Cryptography.X509Certificates
 
             Case connectionType.sqlAuthentication
 
-                connectionString = String.Format("{0};initial catalog={1};uid={2};password={3};Trusted_Connection=False;Connection Timeout={4}", server_string, _database, _login, _password, _timeOut)
+                connectionString = String.Format("{0};initial catalog={1};uid={2};password={3};Trusted_Connection=False;Connection Timeout={4}", server_string, _database, _login, QuoteConnectionValue(_password), _timeOut)
                 Return connectionString
 
             Case connectionType.windowsAuthentication
@@ -147,6 +147,16 @@ Imports System.Security.Cryptography.X509Certificates
                 Return ""
 
         End Select
+    End Function
+
+    ''' <summary>
+    ''' A value holding a semicolon or a quote, or with spaces at either end, is put in double
+    ''' quotes with its own double quotes doubled, so it stays one connection-string value. Any
+    ''' other value is written as it is.
+    ''' </summary>
+    Friend Shared Function QuoteConnectionValue(value As String) As String
+        If value Is Nothing OrElse (value.IndexOfAny({";"c, """"c, "'"c}) < 0 AndAlso value.Trim() = value) Then Return value
+        Return """" & value.Replace("""", """""") & """"
     End Function
 
     ''' <summary>

@@ -235,6 +235,9 @@ Public Class DataConversionTests
         Assert.Equal("data source=srv;initial catalog=plant;uid=ann;password=pw;", General.PDOtoSQLToken("ann:pw:srv:plant"))
         Dim sqlTok As New ConnectionToken(ConnectionToken.connectionType.sqlAuthentication, "ann", "pw", "srv", "plant", False, "1433")
         Assert.Equal("data source=srv,1433;initial catalog=plant;uid=ann;password=pw;Trusted_Connection=False;Connection Timeout=15", sqlTok.GetSqlAuthenticationConnectionString())
+        ' A password holding a semicolon stays one value.
+        sqlTok = New ConnectionToken(ConnectionToken.connectionType.sqlAuthentication, "ann", "p;w=1", "srv", "plant", False, "1433")
+        Assert.Equal("p;w=1", New SqlClient.SqlConnectionStringBuilder(sqlTok.GetSqlAuthenticationConnectionString()).Password)
         Dim winTok As New ConnectionToken(ConnectionToken.connectionType.windowsAuthentication, "ann", "pw", "srv", "plant")
         Assert.Equal("data source=srv;initial catalog=plant;Trusted_Connection=TRUE;Connection Timeout=15", winTok.ToString())
         Dim webTok As New ConnectionToken(ConnectionToken.connectionType.webServices, "s1", "t1", "http://127.0.0.1:1/")
