@@ -113,6 +113,7 @@ Public Class Debug
 	Public Shared Sub DisplayError(ex As Exception, Optional message As String = "")
 		'Only display these errors if we are in dev mode
 		If _inDevMode Then
+			If message <> "" Then Debug.Danger(message)
 			If ex IsNot Nothing Then
 				Debug.Danger("Message: " + ex.Message)
 				Debug.Danger("TargetSite: " + ex.TargetSite.Name)
