@@ -14,28 +14,30 @@ Public Class FilesControl
         Dim dirInf As DirectoryInfo = New DirectoryInfo(SourceFolder)
         Dim files As FileInfo() = dirInf.GetFiles()
         Dim crc As Crc32 = New Crc32()
-        Dim zipStream As ZipOutputStream = New ZipOutputStream(File.Create(DestFile))
-        zipStream.SetLevel(9)
-        For Each fil As FileInfo In files
-            Dim fsInf As FileStream = File.OpenRead(fil.FullName)
-            Dim bytes As Byte() = New Byte(CInt(fsInf.Length - 1)) {}
-            fsInf.Read(bytes, 0, bytes.Length)
-            Dim entry As ZipEntry = New ZipEntry(fil.Name)
-            ' Every entry gets the time of zipping, not the file's own write time.
-            entry.DateTime = DateTime.Now
-            entry.Size = fsInf.Length
-            fsInf.Close()
-            ' Reset per file so each entry's CRC covers only that file's bytes. Size and CRC are
-            ' set before PutNextEntry writes the header.
-            crc.Reset()
-            crc.Update(bytes)
-            entry.Crc = crc.Value
-            zipStream.PutNextEntry(entry)
-            zipStream.Write(bytes, 0, bytes.Length)
-        Next
+        Using zipStream As ZipOutputStream = New ZipOutputStream(File.Create(DestFile))
+            zipStream.SetLevel(9)
+            For Each fil As FileInfo In files
+                Using fsInf As FileStream = File.OpenRead(fil.FullName)
+                    Dim bytes As Byte() = New Byte(CInt(fsInf.Length - 1)) {}
+                    fsInf.Read(bytes, 0, bytes.Length)
+                    Dim entry As ZipEntry = New ZipEntry(fil.Name)
+                    ' Every entry gets the time of zipping, not the file's own write time.
+                    entry.DateTime = DateTime.Now
+                    entry.Size = fsInf.Length
+                    fsInf.Close()
+                    ' Reset per file so each entry's CRC covers only that file's bytes. Size and CRC are
+                    ' set before PutNextEntry writes the header.
+                    crc.Reset()
+                    crc.Update(bytes)
+                    entry.Crc = crc.Value
+                    zipStream.PutNextEntry(entry)
+                    zipStream.Write(bytes, 0, bytes.Length)
+                End Using
+            Next
 
-        zipStream.Finish()
-        zipStream.Close()
+            zipStream.Finish()
+            zipStream.Close()
+        End Using
     End Sub
 
     ''' <summary>
@@ -49,6 +51,7 @@ Public Class FilesControl
         Dim zent As ZipEntry = Nothing
         Dim zfile As ZipFile = New ZipFile(File.OpenRead(Source))
         Dim cnt As Integer = zfile.Size
+        zfile.Close()
         If Not File.Exists(DestFolder) Then CreateNewFolder(DestFolder)
         For i = 1 To cnt
             Dim zipInpStream As ZipInputStream = New ZipInputStream(File.OpenRead(Source))
@@ -61,18 +64,19 @@ Public Class FilesControl
             ' already written stay.
             Dim entryPath As String = GetEntryPath(DestFolder, zent.Name)
             If Path.HasExtension(zent.Name) Then
-                Dim infile As FileStream = File.OpenWrite(entryPath)
+                Dim infile As FileStream = File.Create(entryPath)
 
-                For byteIndex As Long = 1 To zent.Size
-                    Dim b As Byte = CByte(zipInpStream.ReadByte())
-                    infile.WriteByte(b)
-                Next
+                Dim b As Integer = zipInpStream.ReadByte()
+                Do While b <> -1
+                    infile.WriteByte(CByte(b))
+                    b = zipInpStream.ReadByte()
+                Loop
 
                 infile.Close()
-                zipInpStream.Close()
             Else
                 Directory.CreateDirectory(entryPath)
             End If
+            zipInpStream.Close()
         Next
 
     End Sub

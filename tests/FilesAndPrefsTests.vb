@@ -11,6 +11,8 @@ Public Class FilesAndPrefsTests
         Dim zipFile As String = Path.Combine(KitFolder(), "logs.zip")
         FilesControl.Zip(src, zipFile)
         Dim dest As String = KitFolder()
+        ' A longer file already in the folder is replaced whole.
+        IO.File.WriteAllText(Path.Combine(dest, "a.txt"), "an older, longer log of motor A")
         FilesControl.Unzip(zipFile, dest)
         Assert.Equal("motor A", IO.File.ReadAllText(Path.Combine(dest, "a.txt")))
         Assert.Equal(IO.File.ReadAllBytes(Path.Combine(src, "b.cal")), IO.File.ReadAllBytes(Path.Combine(dest, "b.cal")))
