@@ -754,10 +754,9 @@ Public Class methodInterfaceObjects
                 Me.ObjectID = array(6)
                 Me.ComponentID = array(7)
                 If array.Length > 8 Then Me.DisplayEventType = array(8)
-                ' Names are read only when there are exactly 11 fields, and legend and scale
-                ' only when there are exactly 13. So a 13-field string leaves TestName and
-                ' SectionName empty, and 12 fields set neither group.
-                If array.Length = 11 Then
+                ' Names are read when there are exactly 11 or 13 fields, and legend and scale
+                ' only when there are exactly 13. So 12 fields set neither group.
+                If array.Length = 11 Or array.Length = 13 Then
                     Me.TestName = array(9)
                     Me.SectionName = array(10)
                 End If
