@@ -40,7 +40,7 @@ Partial Public Class General
         '
         myDataSet = myDataSet.GetChanges()
 
-        If newDataSetName <> "" Then
+        If myDataSet IsNot Nothing AndAlso newDataSetName <> "" Then
             myDataSet.DataSetName = newDataSetName
         End If
 
@@ -291,6 +291,7 @@ Partial Public Class General
         Dim newString As String
         Dim search_string As String = "System.String"
         For Each table As System.Data.DataTable In incoming_dataset.Tables
+            retypeStringColumns(table)
             For Each row As System.Data.DataRow In table.Rows
                 For i As Integer = 0 To table.Columns.Count - 1
                     ' Only cells holding a String are decoded; DBNull and other types are skipped.
@@ -301,6 +302,20 @@ Partial Public Class General
                     End If
                 Next
             Next
+        Next
+    End Sub
+    Private Shared Sub retypeStringColumns(ByVal table As System.Data.DataTable)
+        For c As Integer = table.Columns.Count - 1 To 0 Step -1
+            Dim strCol As System.Data.DataColumn = table.Columns(c)
+            If strCol.DataType Is GetType(String) Then
+                Dim objCol As System.Data.DataColumn = table.Columns.Add(strCol.ColumnName & "_tmpconvert", GetType(Object))
+                For Each r As System.Data.DataRow In table.Rows
+                    r.Item(objCol) = r.Item(strCol)
+                Next
+                table.Columns.Remove(strCol)
+                objCol.ColumnName = strCol.ColumnName
+                objCol.SetOrdinal(c)
+            End If
         Next
     End Sub
     Public Shared Function createDataSetFromArray(ByVal incomingArray(,) As Object, ByVal tableName As String) As DataSet
@@ -334,6 +349,11 @@ Partial Public Class General
         Dim retdataset As New DataSet(datasetname)
         retdataset.Tables.Add(tablename)
         Try
+            If rows.Length > 0 Then
+                For Each dc As DataColumn In rows(0).Table.Columns
+                    retdataset.Tables.Item(tablename).Columns.Add(dc.ColumnName, dc.DataType)
+                Next
+            End If
             For Each row As DataRow In rows
                 retdataset.Tables.Item(tablename).ImportRow(row)
             Next
@@ -614,7 +634,7 @@ Partial Public Class General
                 ' security is used instead of a SQL login.
                 retconnection = New SqlClient.SqlConnection("data source=" & datasource & ";initial catalog=" & catalog & ";Integrated Security=TRUE")
             Else
-                retconnection = New SqlClient.SqlConnection("data source=" & datasource & ";initial catalog=" & catalog & ";uid=" & username & ";password=" & password & ";")
+                retconnection = New SqlClient.SqlConnection("data source=" & datasource & ";initial catalog=" & catalog & ";uid=" & username & ";password=" & ConnectionToken.QuoteConnectionValue(password) & ";")
             End If
 
             ' The connection is returned open; the caller owns it and must close it.
@@ -665,7 +685,7 @@ Partial Public Class General
                     If datatype = "numeric" Then
                         'replace empty strings with null in every row of this column
                         For Each row As System.Data.DataRow In current_datatable.Rows
-                            If row.Item(column.ColumnName) = "" Then
+                            If row.Item(column.ColumnName) IsNot DBNull.Value AndAlso row.Item(column.ColumnName) = "" Then
                                 row.Item(column.ColumnName) = DBNull.Value
                             End If
                         Next

@@ -210,6 +210,10 @@ Public Class DataConversionTests
         blobs.Rows.Add(t.Rows(0)("raw_data"))
         General.fromBase64String(KitDataSet(blobs))
         Assert.Equal(expected, CType(blobs.Rows(0)("blob"), Byte()))
+        ' A text column is given the bytes too, not their type name.
+        Dim texts As DataTable = KitTable("t", "blob", {Convert.ToBase64String(expected)})
+        General.fromBase64String(KitDataSet(texts))
+        Assert.Equal(expected, CType(texts.Rows(0)("blob"), Byte()))
     End Sub
 
     <Fact>
