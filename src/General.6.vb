@@ -100,9 +100,10 @@ Partial Public Class General
                 asset_count = 0
             End If
             If (asset_count > 0) Then
-                ' The subfolders are sorted by name as text, and the last one is taken as the
-                ' current subfolder to fill.
+                ' The subfolders are sorted by the first number in their name, and the last one is
+                ' taken as the current subfolder to fill.
                 selectedRows = ds_SearchReturn.Tables(0).Select("", "user_tag_ident ASC") ' sort the segments by name
+                selectedRows = selectedRows.OrderBy(Function(r) GetSubFolderStart(r("user_tag_ident").ToString())).ToArray()
                 path_segment_uuid = selectedRows(asset_count - 1)("segment_uuid")
                 ' get the count of the selectable assets on the current new asset subfolder
                 pdo_ref.getAssetsOnSegmentList(parent_segment_site, path_segment_uuid, , True, search_asset_count)
@@ -111,7 +112,7 @@ Partial Public Class General
                 If (CInt(search_asset_count) >= max_assets_per_folder) Then
                     ' need to create a new asset folder use the ordering sequence number as the number of assets  in the folder to be created
                     Dim min_asset_count As Integer = ((asset_count * max_assets_per_folder) + 1)
-                    Dim max_asset_count As Integer = min_asset_count + max_assets_per_folder
+                    Dim max_asset_count As Integer = min_asset_count + max_assets_per_folder - 1
                     ' set the segment name = to the next available name and add to the parent new_asset_segment_uuid
                     segment_name = displayNewAssets & " Sub Folder " & min_asset_count & " - " & max_asset_count
                     new_asset_folder_needed = True
@@ -133,6 +134,12 @@ Partial Public Class General
             path_segment_uuid = ""
         End Try
         Return displayManagedPath
+    End Function
+
+    Private Shared Function GetSubFolderStart(ByVal folder_name As String) As Double
+        Dim marker As Integer = folder_name.LastIndexOf("Sub Folder ")
+        If marker < 0 Then Return 0
+        Return Val(folder_name.Substring(marker + 11).Split(" "c)(0))
     End Function
 
     Public Shared Function GetAssetParentDisplayPath(ByRef Pdo As Object, ByVal asset_UUID As String, ByVal asset_org_site As String, Optional ByRef parent_name As String = "") As String
@@ -201,9 +208,10 @@ Partial Public Class General
                     dsReturn_BaselineTestDataDataSet = pdo.getBelmeMexTestScalarData(asset_org_site, asset_UUID, "", belmemex_as_sect_id, test_type_id, dsReturn_baselinedate, dsReturn_baselinedate)
                 End If
             End If
-            ' Any exception falls through to the end, so the function returns False.
+            ' Any exception is passed on to the caller.
             Return d_baseline_exists
         Catch ex As Exception
+            Throw
         End Try
 	End Function
 
@@ -240,6 +248,8 @@ Partial Public Class General
 					End If
 				Next
 			End If
+			If measure_graphics IsNot Nothing Then measure_graphics.Dispose()
+			measure_bitmap.Dispose()
 			Dim s As New Size(width, CType(string_size.Height, Integer))
 			Return s
 		End If
@@ -262,6 +272,10 @@ Partial Public Class General
 			sf.SetMeasurableCharacterRanges(ranges)
 			regions = graphics.MeasureCharacterRanges(text, font, rectf, sf)
 			rectf = regions(0).GetBounds(graphics)
+			sf.Dispose()
+			For Each rg As Region In regions
+				rg.Dispose()
+			Next
 			' Both the right edge and the height get one extra pixel, and the Single values are
 			' rounded to Integer.
 			Return New Size(rectf.Right + 1.0F, rectf.Height + 1.0F)
@@ -313,6 +327,11 @@ Partial Public Class General
 						End If
 					Next
 					dr = ds_sample.Select(sqls)
+					If Array.IndexOf(dr, ds_sample.Rows(0)) < 0 Then
+						Dim first_row As DataRow = ds_sample.Rows(0)
+						Dim key_list As String() = keycols
+						dr = ds_sample.Select().Where(Function(r) key_list.All(Function(k) r(k).Equals(first_row(k)))).ToArray()
+					End If
 					For Each sample_dr In dr
 						ds_sample.Rows.Remove(sample_dr)
                     Next
@@ -383,7 +402,7 @@ Partial Public Class General
         Try
 
             'Clean up the hex number
-            If InStr(inputHex, "&h") = 0 Then inputHex = "&h" & inputHex
+            If InStr(1, inputHex, "&h", CompareMethod.Text) = 0 Then inputHex = "&h" & inputHex
             Return CStr(Val(inputHex))
         Catch : Return "0"
         End Try
