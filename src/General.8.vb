@@ -79,13 +79,13 @@ Partial Public Class General
                         If (Not CDbl(AssetRow("data_value")) <= CDbl(ConstraintRow("constraint_value"))) Then canAdd = False
                     End If
                 ' Not-equal is the reverse of the "=" case: both empty fails, exactly one empty
-                ' passes, and otherwise the two sides are compared as numbers.
+                ' passes, and otherwise the two sides are compared as they are, as in "=".
                 Case "<>"
                     If constraintNull And assetNull Then
                         canAdd = False
                     Else
                         If constraintNull Or assetNull Then Exit Select
-                        If (CDbl(AssetRow("data_value")) = CDbl(ConstraintRow("constraint_value"))) Then canAdd = False
+                        If (ConstraintRow("constraint_value") = AssetRow("data_value")) Then canAdd = False
                     End If
 
                 ' An unknown operator rejects the asset rather than letting it through.
@@ -292,9 +292,8 @@ Partial Public Class General
 
         Try
             If StringToAdd <> "" Then
-                ' Int16 holds lengths up to 32767. Longer text makes this conversion throw, and
-                ' the empty catch then skips the append with no message.
-                Dim intCt As Int16 = rtf.Text.Length
+                ' Integer holds the full text length, so long text is appended as well.
+                Dim intCt As Integer = rtf.Text.Length
                 ' The string is inserted at the end and then selected again, so the font is
                 ' applied only to the new text and not to what was already there.
                 rtf.SelectionStart = intCt
@@ -329,9 +328,9 @@ Partial Public Class General
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function TruncateDecimalPlaces(ByVal number As Double, ByVal num_digits As Integer) As Double
-        ' Math.Floor rounds toward minus infinity. With 2 digits, 2.567 gives 2.56, but -2.567
-        ' gives -2.57. Binary doubles can also be off by one in the last kept digit.
-        Return Math.Floor((10 ^ num_digits) * number) / (10 ^ num_digits)
+        ' Math.Truncate drops digits toward zero. With 2 digits, 2.567 gives 2.56, and -2.567
+        ' gives -2.56. Binary doubles can also be off by one in the last kept digit.
+        Return Math.Truncate((10 ^ num_digits) * number) / (10 ^ num_digits)
     End Function
 
     Public Shared Function ConvertCelsiusToFahrenheit(ByVal c As Double) As Double
@@ -366,12 +365,12 @@ Partial Public Class General
                 intReturn = GetVersionAdv(osvi)
                 strAbout = Environment.NewLine & "Version: " & osvi.dwMajorVersion & "." & osvi.dwMinorVersion & "." & osvi.dwBuildNumber & Environment.NewLine & osvi.szCSDVersion
                 'PlatformID.Win32Windows == 1, and the Version is == 4.0.0.0
-                Select Case Len(osvi)
+                Select Case osvi.dwMinorVersion
                     Case 0
                         output = "Windows 95"
                     Case 10
                         output = "Windows 98"
-                    Case 9
+                    Case 90
                         output = "Windows ME"
                 End Select
             Else
@@ -442,8 +441,8 @@ Partial Public Class General
 
                     End If
                 ElseIf (osviex.dwMajorVersion = 6) Then
-                    ' Only minor versions 0 and 1 are named here. Any other 6.x leaves output at
-                    ' its starting value of "-1".
+                    ' Only minor versions 0 and 1 are named here. Any other 6.x is reported as an
+                    ' unknown Windows system.
                     If (osviex.dwMinorVersion = 0) Then
                         'Windows Vista / Windows Longhorn
                         If (osviex.wProductType = 1) Then
@@ -458,6 +457,8 @@ Partial Public Class General
                     ElseIf (osviex.dwMinorVersion = 1) Then
                         'Windows 7
                         output = "Windows 7"
+                    Else
+                        output = "Unknown Windows Operating System"
                     End If
                 Else
                     ' Reached only for major versions other than 4, 5 and 6.
