@@ -163,11 +163,11 @@ Partial Public Class General
             ' rounds to single precision, so Double callers get no extra precision.
             numerical_value = CSng(sign * (1 + frac) * (2 ^ (exp - 127)))
         ElseIf exp = 0 And Not frac = 0 Then
-            numerical_value = Double.PositiveInfinity
+            numerical_value = CSng(sign * frac * (2 ^ (-126)))
         ElseIf exp = 255 And frac = 0 Then
-            numerical_value = Double.PositiveInfinity
+            numerical_value = sign * Double.PositiveInfinity
         ElseIf exp = 255 And Not frac = 0 Then
-            numerical_value = Double.PositiveInfinity
+            numerical_value = Double.NaN
         End If
         ' The value is returned as text. The BinarytoIEEE routines turn it back into numbers
         ' through the implicit conversions that Option Strict Off allows.
@@ -256,6 +256,10 @@ Partial Public Class General
         'basic conversions into a 4 byte number to start
         If Raw = 0 Then
             Temp = "00000000"
+        ElseIf Single.IsNaN(Raw) Then
+            Temp = "7FC00000"
+        ElseIf Single.IsInfinity(Raw) Then
+            If Raw < 0 Then Temp = "FF800000" Else Temp = "7F800000"
         Else
             exp = Raw
             If exp < 0 Then
@@ -313,7 +317,7 @@ Partial Public Class General
     Public Shared Function filetoBinary(ByVal file_name As String) As Byte()
         Dim ex As Exception
         Try
-            Dim in_file As New System.IO.FileStream(file_name, IO.FileMode.Open)
+            Dim in_file As New System.IO.FileStream(file_name, IO.FileMode.Open, IO.FileAccess.Read)
             ' The Finally closes the file even when reading fails. A missing file throws from
             ' FileMode.Open.
             Try
@@ -457,21 +461,26 @@ Partial Public Class General
             ' This is the meat of the operation. Loop through each of the
             ' rows in the table and...
             For Each row In sourceTable.Rows
-                ' Each key column is matched separately, so one source row may update target rows
-                ' that agree on any single column rather than all of them.
+                ' The key columns are combined, so one source row updates only target rows
+                ' that agree on all of them.
+                Dim keyFilter As String = ""
                 For Each col In colList
+                    If keyFilter <> "" Then keyFilter &= " AND "
+                    keyFilter &= col & "='" & Replace(row.Item(col) & "", "'", "''") & "'"
+                Next
+                If keyFilter <> "" Then
                     ' Select the rows that match
-                    rowsToCopy = targetTable.Select(col & "='" & Replace(row.Item(col) & "", "'", "''") & "'")
+                    rowsToCopy = targetTable.Select(keyFilter)
                     For Each newRow In rowsToCopy
                         ' Copy the values of the columns shared by both tables
                         For Each s As String In sharedColumnList
                             newRow.Item(s) = row.Item(s)
                         Next
                     Next
-                Next
+                End If
             Next
         Catch ex As Exception
-
+            Throw
         End Try
         Return targetTable
     End Function
@@ -527,7 +536,7 @@ Partial Public Class General
             Dim out As New System.Text.StringBuilder
             out.Append("  <" & row.Table.TableName & ">" & CRLF)
             For Each column As DataColumn In row.Table.Columns
-                out.Append("    <" & column.ColumnName & ">" & row(column) & "</" & column.ColumnName & ">" & CRLF)
+                out.Append("    <" & column.ColumnName & ">" & System.Security.SecurityElement.Escape(row(column) & "") & "</" & column.ColumnName & ">" & CRLF)
             Next
             out.Append("  </" & row.Table.TableName & ">" & CRLF)
             getRowXML = out.ToString
@@ -744,8 +753,12 @@ Partial Public Class General
             sqlConn = New SqlClient.SqlConnection("data source=" & ServerName & ";initial catalog=" & DBName & _
        ";Integrated Security=TRUE;")
         Else
-            sqlConn = New SqlClient.SqlConnection("data source=" & ServerName & ";initial catalog=" & DBName & _
-                    ";uid=" & UID & ";password=" & PASS & ";")
+            Dim csb As New SqlClient.SqlConnectionStringBuilder()
+            csb.DataSource = ServerName
+            csb.InitialCatalog = DBName
+            csb.UserID = UID
+            csb.Password = PASS
+            sqlConn = New SqlClient.SqlConnection(csb.ConnectionString)
         End If
         ' The connection is returned already open, and the caller owns it and must close it. Open
         ' failures propagate to the caller.

@@ -12,6 +12,8 @@ Public Class DataConversionTests
         Assert.Equal(New Byte() {0, 0, &H20, &HC0}, b)
         General.NumberToieee(0F, b)
         Assert.Equal(New Byte() {0, 0, 0, 0}, b)
+        General.NumberToieee(Single.PositiveInfinity, b)
+        Assert.Equal(New Byte() {0, 0, &H80, &H7F}, b)
         Dim ints() As Integer = Nothing
         General.BinarytoIEEEInt32(New Byte() {0, 0, &H20, &HC0, 0, 0, &H40, &H40}, ints)
         Assert.Equal(New Integer() {-2, 3}, ints)
@@ -96,6 +98,10 @@ Public Class DataConversionTests
         Dim names As DataTable = KitTable("n", "ID,name", {"3", "mill-renamed"})
         General.copyToTableWhereColumnsMatch(New String() {"id"}, names, target)
         Assert.Equal(New String() {"mill-renamed", "north"}, New String() {CStr(target.Rows.Find(3)("name")), CStr(target.Rows.Find(3)("site"))})
+        ' With two key columns only the row matching both is updated.
+        Dim lines As DataTable = KitTable("l", "site,line,name", {"north", "1", "fan-A"}, {"north", "2", "fan-old"}, {"south", "2", "kiln"})
+        General.copyToTableWhereColumnsMatch(New String() {"site", "line"}, KitTable("n", "site,line,name", {"north", "2", "fan-B"}), lines)
+        Assert.Equal(New String() {"fan-A", "fan-B", "kiln"}, KitColumn(lines, "name"))
     End Sub
 
     <Fact>
