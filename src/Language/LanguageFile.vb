@@ -28,21 +28,24 @@ Public Class LanguageFile
   End Function
 
   ''' <summary>
-  ''' The old file is deleted before writing, so if WriteXml fails no file remains and the exception
-  ''' reaches the caller. True only means that a file exists afterwards.
+  ''' The data is written to a temporary file that then replaces the old one, so if WriteXml fails the
+  ''' old file remains and the exception reaches the caller. True only means that a file exists afterwards.
   ''' </summary>
   Public Function SaveLanguageFile(ByVal ds As DataSet, ByVal rootLocation As String) As Boolean
     Dim fileLocation As String = Path.Combine(rootLocation, "Req", fileName)
 
-    'Delete the file if it exists
-    If File.Exists(fileLocation) Then
-      Debug.WriteLine("About to DELETE the AvailableLanguages.xml File from: " & fileLocation)
-      File.Delete(fileLocation)
-    End If
-
-    'Write the xml file
+    'Write the xml file to a temporary file first
+    Dim tempLocation As String = fileLocation & ".tmp"
     Debug.WriteLine("About to WRITE the AvailableLanguages.xml File to: " & fileLocation)
-    ds.WriteXml(fileLocation)
+    ds.WriteXml(tempLocation)
+
+    'Replace the file if it exists
+    If File.Exists(fileLocation) Then
+      Debug.WriteLine("About to REPLACE the AvailableLanguages.xml File at: " & fileLocation)
+      File.Replace(tempLocation, fileLocation, Nothing)
+    Else
+      File.Move(tempLocation, fileLocation)
+    End If
 
     If File.Exists(fileLocation) Then
       Return True
