@@ -54,6 +54,10 @@ Public Class NodeTagData
         NewTagData.Placeholder = Placeholder
         NewTagData.deletePending = deletePending
         NewTagData.currentSite = currentSite
+        NewTagData.XMLNodeID = XMLNodeID
+        NewTagData.lc_model_id = lc_model_id
+        NewTagData.isDeleted = isDeleted
+        NewTagData.errorAsset = errorAsset
         Return NewTagData
     End Function
     Property Placeholder As Boolean
