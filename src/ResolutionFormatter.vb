@@ -55,8 +55,9 @@ Public Class ResolutionFormatter
 
         Catch ex As Exception
             Debug.DisplayError(ex)
-            ' Returns the raw value, converted to text, without any formatting.
-            Return dataValue
+            ' Falls back to the default resolution, as FormatValueForResolution does.
+            numberOfDecimalsPlacesUsed = defaultResolution
+            Return DecimalFormat(dataValue, defaultResolution)
         End Try
     End Function
 
@@ -67,8 +68,8 @@ Public Class ResolutionFormatter
             'If the ref_value is null on a row still grab it or if the row ref_value matches the one provided grab those.  Later preference will be given to the specific rows. 
             'This way we can honor EU override logic at the report formatting level.
             If ref_value <> -1 Then
-                ' Rows with a NULL ref_value pass this filter too. The loop below keeps the first
-                ' row, in Select order, whose range contains the value.
+                ' Rows with a NULL ref_value pass this filter too. The loop below prefers a row
+                ' with that ref_value over a NULL one when both ranges contain the value.
                 selectFilterBuilder = String.Format("belmemex_mloc_type_id='{0}' AND (ref_value='{1}' OR ref_value is NULL)", belmemex_mloc_type_id, ref_value)
             End If
 
@@ -97,14 +98,18 @@ Public Class ResolutionFormatter
                     End If
                     ' Both bounds are inclusive, and a NULL bound leaves that side open.
                     If dataValue >= minRange And dataValue <= maxRange Then
-                        rangeRow = row
-                        Exit For
+                        If rangeRow Is Nothing Then rangeRow = row
+                        If ref_value = -1 OrElse row.Item("ref_value") IsNot DBNull.Value Then
+                            rangeRow = row
+                            Exit For
+                        End If
                     End If
                 Next
 
                 ' Used only when rows exist but no range matches. numberOfDecimalsPlacesUsed then
-                ' keeps whatever value the caller passed in.
+                ' is set to defaultResolution.
                 Dim formatter As String = String.Format("F{0}", defaultResolution)
+                numberOfDecimalsPlacesUsed = defaultResolution
 
                 '(Resolution should always be a power of 10, 
                 'lower bounds minValue aren't 0 but instead X  
