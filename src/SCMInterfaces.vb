@@ -175,8 +175,8 @@ Public Class SCMInterfaces
     ''' <summary>
     ''' Rebuilds correction records when the set of attached modules no longer matches them.
     ''' Matching is on serial number, physical type and slot, checked in both directions. Returns
-    ''' False only when existing records match exactly. Otherwise it returns the create result,
-    ''' including when there were no records at all.
+    ''' False when existing records match exactly or the rebuild fails. Otherwise it returns the
+    ''' create result, including when there were no records at all.
     ''' </summary>
     Public Function SCMCorrectionChangeRoutine(ByVal eam_uuid As String) As Boolean
         Dim return_bool As Boolean = True
@@ -213,17 +213,20 @@ Public Class SCMInterfaces
                     End If
                 Next
             End If
-            If return_bool = True Then
-                ' Removal is requested before the rebuild, so the old records are gone even if the
-                ' rebuild below fails.
-                _pdo.removeSCMCorrections(scm_correction_dataset)
-            End If
         End If
         If return_bool = True Then
+            Dim old_correction_dataset As DataSet = scm_correction_dataset
             scm_correction_dataset = New DataSet()
-            ' This can be Nothing if building fails, and it is passed on to the create call as it
-            ' is.
+            ' This can be Nothing if building fails; the old records are then kept and False is
+            ' returned.
             scm_correction_dataset = buildSCMCorrectionInfo(eam_uuid)
+            If scm_correction_dataset Is Nothing Then
+                Return False
+            End If
+            ' Removal waits until the rebuild has succeeded.
+            If old_correction_dataset.Tables(0).Rows.Count > 0 Then
+                _pdo.removeSCMCorrections(old_correction_dataset)
+            End If
             return_bool = _pdo.createSCMCorrectionInfo(scm_correction_dataset)
         End If
 
@@ -450,11 +453,9 @@ Public Class SCMInterfaces
                             For Each zero_ts_row As DataRow In pressure_chn_num_data_set.Tables("q_belmemex_ts_channel_num_data_by_channel").Rows
                                 current_slot = app_type_1_chn_row("slot").ToString().Trim()
                                 If (previous_overrage_slot_array.Contains(current_slot) = False) Then
-                                    ' Items with a DBNull factor or a magnelab_ratio of "0" are
-                                    ' skipped. A sensor_ratio of 0 makes the Double division
-                                    ' infinite; that counts as over range unless the factor is
-                                    ' also 0, which gives NaN and is not flagged.
-                                    If (app_type_1_chn_row("fixed_conversion_factor") Is DBNull.Value = False And Not (app_type_1_chn_row("magnelab_ratio").ToString() = "0" Or app_type_1_chn_row("magnelab_ratio").ToString() = "0")) Then
+                                    ' Items with a DBNull factor, or a magnelab_ratio or
+                                    ' sensor_ratio of "0", are skipped.
+                                    If (app_type_1_chn_row("fixed_conversion_factor") Is DBNull.Value = False And Not (app_type_1_chn_row("magnelab_ratio").ToString() = "0" Or app_type_1_chn_row("sensor_ratio").ToString() = "0")) Then
                                         ' With factor 2, magnelab_ratio 1000 and sensor_ratio 1,
                                         ' alt_a is 0.002. With a calibration value of 10 and a
                                         ' data value of 500, the engineering value is 5000 and the
