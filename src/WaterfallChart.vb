@@ -80,28 +80,28 @@ Public Class WaterfallChart
     ''' </summary>
     Private Sub SetYMaxMinValues()
         Dim maxY = 0.0
-        Dim minY = 0.0
+        Dim minY = Double.MaxValue
 
         Dim maxX = 0.0
-        Dim minX = 0.0
+        Dim minX = Double.MaxValue
 
         For Each series As Series In ActiveSeries
             If (series.Points.Count > 0) Then
                 maxY = Math.Max(maxY, series.Points.FindMaxByValue.YValues(0))
-                minY = Math.Min(maxY - 0.0001, series.Points.FindMinByValue.YValues(0))
+                minY = Math.Min(minY, Math.Min(maxY - 0.0001, series.Points.FindMinByValue.YValues(0)))
 
                 Dim maxPoint = series.Points.FindMaxByValue
                 Dim minPoint = series.Points.FindMinByValue
 
                 maxX = Math.Max(maxX, GetMaxXValue(series))
-                minX = Math.Min(maxX - 0.0001, GetMinXvalue(series))
+                minX = Math.Min(minX, Math.Min(maxX - 0.0001, GetMinXvalue(series)))
 
             End If
         Next
 
         If maxY > minY Then
             CurrentYMax = maxY * 1.1
-            CurrentYMin = minY * 0.9
+            CurrentYMin = minY - Math.Abs(minY) * 0.1
             currentYMaxBound = CurrentYMax
             currentYMinBound = CurrentYMin
         End If
@@ -515,6 +515,7 @@ Public Class WaterfallChart
 
         Dim drawFont As New System.Drawing.Font("MS Sans Serif", 9, FontStyle.Regular, GraphicsUnit.Point)
         Dim drawFormat As New StringFormat()
+        Dim drawBrush As New SolidBrush(Color.DarkSlateGray)
         drawFormat.LineAlignment = StringAlignment.Center
 
         For Each Series As Series In ActiveSeries
@@ -560,11 +561,16 @@ Public Class WaterfallChart
             e.ChartGraphics.Graphics.Transform = r
 
             e.ChartGraphics.Graphics.DrawString(Series.LegendText, drawFont, _
-                New SolidBrush(Color.DarkSlateGray), secondPoint, drawFormat)
+                drawBrush, secondPoint, drawFormat)
 
             e.ChartGraphics.Graphics.Transform = t
+            r.Dispose()
+            t.Dispose()
         Next
 
+        drawBrush.Dispose()
+        drawFormat.Dispose()
+        drawFont.Dispose()
         SetMaxesIfUndefined()
     End Sub
 
@@ -857,8 +863,8 @@ Public Class WaterfallChart
 
     ''' <summary>
     ''' This scans points in stored order, so it assumes X values rise with index. An exact match
-    ''' returns its own index. Otherwise it returns the index just before the first larger X, or 0
-    ''' if every X is smaller than xValue.
+    ''' returns its own index. Otherwise it returns the index just before the first larger X, or the
+    ''' last index if every X is smaller than xValue.
     ''' </summary>
     Private Function GetNearestPreceedingPoint(ByVal xValue As Double) As Integer
         If CurrentlySelectedSeries IsNot Nothing Then
@@ -868,6 +874,7 @@ Public Class WaterfallChart
                 If differenceSign = 0 Then Return pointIndex
                 If differenceSign < 0 Then Return pointIndex - 1
             Next
+            Return CurrentlySelectedSeries.Points.Count - 1
         End If
         Return 0
     End Function
