@@ -14,16 +14,17 @@ Public Class activeDirectory
     Public Shared Sub getCurrentUser(ByRef return_user_name As String, ByRef return_user_guid As String, ByVal get_info_from_exception As Boolean)
         Try
             Dim user_SID As System.Security.Principal.SecurityIdentifier = System.Security.Principal.WindowsIdentity.GetCurrent.User
-            Dim de As New DirectoryEntry("LDAP://<SID=" & user_SID.Value & ">")
-            ' DirectoryEntry contacts the directory only on first property access, so bind errors
-            ' are raised at the next two lines and land in the Catch.
-            If Not de Is Nothing Then
-                return_user_name = de.Properties("samAccountName").Value
-                return_user_guid = de.Guid.ToString
-            Else
-                return_user_name = ""
-                return_user_guid = ""
-            End If
+            Using de As New DirectoryEntry("LDAP://<SID=" & user_SID.Value & ">")
+                ' DirectoryEntry contacts the directory only on first property access, so bind errors
+                ' are raised at the next two lines and land in the Catch.
+                If Not de Is Nothing Then
+                    return_user_name = de.Properties("samAccountName").Value
+                    return_user_guid = de.Guid.ToString
+                Else
+                    return_user_name = ""
+                    return_user_guid = ""
+                End If
+            End Using
         Catch ex As Exception
             return_user_name = ""
             return_user_guid = ""
@@ -44,17 +45,17 @@ Public Class activeDirectory
     Public Shared Function findUser(ByVal user_name As String, ByRef return_user_guid As String) As Boolean
         Dim b As Boolean = False 'return value
         Try
-            Dim currentDomain As Domain = Domain.GetCurrentDomain
-            Dim ctx As New PrincipalContext(ContextType.Domain, currentDomain.Name)
-            Dim up As New UserPrincipal(ctx)
-            up.SamAccountName = user_name.Trim
+            Using currentDomain As Domain = Domain.GetCurrentDomain, ctx As New PrincipalContext(ContextType.Domain, currentDomain.Name), up As New UserPrincipal(ctx)
+                up.SamAccountName = user_name.Trim
 
-            Dim src As New PrincipalSearcher(up)
-            For Each result As Object In src.FindAll()
-                return_user_guid = result.GUID.ToString
-                b = True
-                Exit For
-            Next
+                Using src As New PrincipalSearcher(up), results As PrincipalSearchResult(Of Principal) = src.FindAll()
+                    For Each result As Object In results
+                        return_user_guid = result.GUID.ToString
+                        b = True
+                        Exit For
+                    Next
+                End Using
+            End Using
 
         Catch ex As Exception
             b = False
@@ -69,16 +70,16 @@ Public Class activeDirectory
     Public Shared Function doesUserExist(ByVal user_name As String) As Boolean
         Dim b As Boolean = False 'return value
         Try
-            Dim currentDomain As Domain = Domain.GetCurrentDomain
-            Dim ctx As New PrincipalContext(ContextType.Domain, currentDomain.Name)
-            Dim up As New UserPrincipal(ctx)
-            up.SamAccountName = user_name.Trim
+            Using currentDomain As Domain = Domain.GetCurrentDomain, ctx As New PrincipalContext(ContextType.Domain, currentDomain.Name), up As New UserPrincipal(ctx)
+                up.SamAccountName = user_name.Trim
 
-            Dim src As New PrincipalSearcher(up)
-            For Each result As Object In src.FindAll()
-                b = True
-                Exit For
-            Next
+                Using src As New PrincipalSearcher(up), results As PrincipalSearchResult(Of Principal) = src.FindAll()
+                    For Each result As Object In results
+                        b = True
+                        Exit For
+                    Next
+                End Using
+            End Using
 
         Catch ex As Exception
             b = False
