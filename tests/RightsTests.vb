@@ -63,13 +63,13 @@ Public Class RightsTests
 
     <Fact>
     Public Sub SpecialRightsFollowRightsTwentyOneAndTen()
-        ' Without right 21, normal viewing (22) is switched on; right 10 brings right 23.
+        ' Without right 21, normal viewing (22) is not given; right 10 brings right 23.
         Dim rights As AgentRights = NewRights(AppMode.NetworkDesktop, {"10", "Add Asset", "1"})
-        Assert.True(rights.checkRights(22, "S1"))
-        Assert.True(rights.checkRights(23, "S1"))
-        ' With right 21 allowed, 22 stays as defined; without right 10, no 23.
-        rights = NewRights(AppMode.NetworkDesktop, {"21", "Restricted", "1"}, {"22", "Normal Viewing", "0"})
         Assert.False(rights.checkRights(22, "S1"))
+        Assert.True(rights.checkRights(23, "S1"))
+        ' With right 21 allowed, 22 is switched on; without right 10, no 23.
+        rights = NewRights(AppMode.NetworkDesktop, {"21", "View All", "1"}, {"22", "Normal Viewing", "0"})
+        Assert.True(rights.checkRights(22, "S1"))
         Assert.False(rights.checkRights(23, "S1"))
     End Sub
 

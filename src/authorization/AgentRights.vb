@@ -196,11 +196,11 @@ Public Partial Class AgentRights
             '   add Normal Viewing right
             '   if right 21 is on, then give normal view to all
             Dim right_table As DataTable = _dsRights.Tables("rights")
-            ' Right 22 is forced on only when no allowed row for right 21 exists. When 21 is
-            ' allowed, 22 stays as it is.
+            ' Right 22 is forced on only when an allowed row for right 21 exists. When 21 is
+            ' not allowed, 22 stays as it is.
             Dim dest_row() As DataRow = right_table.Select("right_id='21' and isAllowed='1'")
             Dim row As DataRow
-            If dest_row.Length = 0 Then
+            If dest_row.Length > 0 Then
                 ' These searches ignore site_code, so a right 22 row for any site counts as
                 ' present and is the one switched on.
                 dest_row = right_table.Select("right_id='22'")
