@@ -115,8 +115,8 @@ Partial Public Class clsDBUpdate
 			ds = New DataSet
 			sql = "SELECT count(*) from drive_on_asset where asset_UUID='" & asset_uuid & "'"
 			ds = ExecuteSelectQuery(sql, "", log_string)
-			' The drive count is used as it stands in the has_drive filter below.
-			has_drive = ds.Tables(0).Rows(0).Item(0)
+			' Any drive count above zero becomes 1 for the has_drive filter below.
+			has_drive = If(CInt(ds.Tables(0).Rows(0).Item(0)) > 0, 1, 0)
 			Application.DoEvents()
 
 			ds = New DataSet
@@ -306,10 +306,11 @@ Partial Public Class clsDBUpdate
 		Dim sql As String = ""
 
 		Try
-			sql = "select channel.UUID as channel_uuid, IIF(drive_on_asset.asset_UUID is NULL,0,1) as has_drive from channel " &
+			sql = "select channel.UUID as channel_uuid, MAX(IIF(drive_on_asset.asset_UUID is NULL,0,1)) as has_drive from channel " &
 						 "left join channel_on_segment on channel_on_segment.channel_UUID=channel.UUID " &
 						 "left join asset_on_segment on asset_on_segment.segment_uuid=channel_on_segment.segment_uuid " &
-						 "left join drive_on_asset on drive_on_asset.asset_UUID=asset_on_segment.asset_UUID "
+						 "left join drive_on_asset on drive_on_asset.asset_UUID=asset_on_segment.asset_UUID " &
+						 "group by channel.UUID"
 			ds = ExecuteSelectQuery(sql, "", log_string)
 			Application.DoEvents()
 
