@@ -82,7 +82,7 @@ Partial Public Class clsDBUpdate
         'following are BelmeMex Asset Sections
         Dim Rus_pipe_sections() As Integer = {1}
         Dim Copper_cable_sections() As Integer = {2, 3}
-        Dim Pole_sections() As Integer = {4, 5, 25, 26}
+        Dim Pole_sections() As Integer = {4, 5, 25, 27}
         Dim Electrical_sections() As Integer = {20, 21, 26, 28}
         Dim selected_sections() As Integer = Nothing
 
@@ -310,6 +310,7 @@ Partial Public Class clsDBUpdate
 
             If log_string <> "" Then
                 log_string = log_string & "     - RUNNING Asset Test Location Catchup" & Environment.NewLine
+                class_params.ed = log_string
             End If
 
             class_params.ec = DS_test_location.Tables(0).Rows.Count
@@ -331,6 +332,7 @@ Partial Public Class clsDBUpdate
                                     }, AddressOf class_params.eg).IsCompleted Then
                 Dim is_completed As String = ""
             End If
+            log_string = class_params.ed
 
             If log_string <> "" Then
                 log_string = log_string & "     - " & getTimeLapse(time_stamp) & Environment.NewLine
