@@ -100,7 +100,7 @@ Partial Public Class clsDBUpdate
                             dr("data_value_temp") = ds.GetXml()
 
                         Else
-                            dr("data_value_temp") = Asset_AA_Mlocs
+                            dr("data_value_temp") = New System.Text.ASCIIEncoding().GetString(dr("data_value"))
                         End If
 
 
@@ -164,6 +164,7 @@ Partial Public Class clsDBUpdate
                 filter_meas_loc_uuid &= ")"
             Else
                 log_string &= "asset_uuid='" & asset_uuid & "' and gmt_event='" & gmt_event & "' and test_type_id='" & test_type_id & "' NEEDS TO BE DELETED/Bad data " & Environment.NewLine
+                filter_meas_loc_uuid = " and 1=0"
             End If
 
 
@@ -208,7 +209,7 @@ Partial Public Class clsDBUpdate
             ds_location = ExecuteSelectQuery(sql, "meas_location")
 
         Catch ex As Exception
-
+            Throw
         End Try
         Return ds_location
 
@@ -260,7 +261,7 @@ Partial Public Class clsDBUpdate
                 Application.DoEvents()
             Next
         Catch ex As Exception
-
+            Throw
         End Try
         Return return_dataset
     End Function
@@ -284,7 +285,7 @@ Partial Public Class clsDBUpdate
             rows = ds.Tables(0).Select("test_loc_type_id=0")
 
             For Each dr As DataRow In rows
-                status_label.Text = "Running Test location catchup [1 of 2] - sequence " & iLoop & " of " & rows.Length
+                If status_label IsNot Nothing Then status_label.Text = "Running Test location catchup [1 of 2] - sequence " & iLoop & " of " & rows.Length
                 sql_update = "update BelmeMex_test_event set test_loc_item_id='" & dr("test_loc_item_id").ToString & "', gmt_last_updated='" & gmt_last_updated & "' where belmemex_as_sect_id='" & dr("belmemex_as_sect_id").ToString & "' and test_loc_item_id='62' and belmemex_tech_class_id='" & dr("belmemex_tech_class_id").ToString & "' and gmt_last_updated <'" & gmt_last_updated & "'"
                 ExecuteNonQuery(sql_update, log_string)
                 Application.DoEvents()
@@ -305,7 +306,7 @@ Partial Public Class clsDBUpdate
                     test_loc_ids = dr("old_test_loc_item_id").ToString.Split(","c)
 
                     For Each id As String In test_loc_ids
-                        status_label.Text = "Running Test location catchup [2 of 2] - sequence " & iLoop & " of " & rows.Length
+                        If status_label IsNot Nothing Then status_label.Text = "Running Test location catchup [2 of 2] - sequence " & iLoop & " of " & rows.Length
                         sql_update = "update BelmeMex_test_event set test_loc_item_id='" & dr("test_loc_item_id").ToString & "', gmt_last_updated='" & gmt_last_updated & "' where belmemex_as_sect_id='" & dr("belmemex_as_sect_id").ToString & "' and test_loc_item_id='" & id & "' and belmemex_tech_class_id='" & dr("belmemex_tech_class_id").ToString & "' and gmt_last_updated <'" & gmt_last_updated & "'"
                         ExecuteNonQuery(sql_update, log_string)
                         Application.DoEvents()
