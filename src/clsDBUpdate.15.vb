@@ -249,7 +249,9 @@ Partial Public Class clsDBUpdate
             deleteBackUpDB(_localMDFPath, log_string) 'delete the backup db
 
         Catch ex As Exception
+            log_string += "ERROR: runBackupDBRecoverySequence - " & ex.Message & Environment.NewLine
             If IsMCEGoldMode Or IsUtilityMode Then Debug.DisplayError(ex, "")
+            Throw
         End Try
     End Sub
 
@@ -269,12 +271,12 @@ Partial Public Class clsDBUpdate
             End If
 
             returnValue = server_smo.attachDB(database_name, mdf, ldf)
-            ' A false result from attachDB is not raised as an exception. Only the cursor is
-            ' reset, through a late-bound call, so _parentForm must expose a Cursor property.
+            ' A false result from attachDB is raised as an exception after the cursor is reset,
+            ' through a late-bound call, so _parentForm must expose a Cursor property.
             If Not returnValue Then
                 'fault
                 _parentForm.Cursor = Cursors.Default
-                Exit Sub
+                Throw New Exception("Database " & database_name & " could not be attached")
             Else
                 log_string += "Database has been Attached Successfully" & Environment.NewLine
             End If
@@ -564,8 +566,8 @@ Partial Public Class clsDBUpdate
         Dim ok As Boolean = False
         Dim sQuery As String = ""
         Dim dtPKs As New DataTable
-        Dim tran As SqlTransaction
-        Dim SQLServerConnection As SqlConnection
+        Dim tran As SqlTransaction = Nothing
+        Dim SQLServerConnection As SqlConnection = Nothing
         Try
             If delete_datatable.Rows.Count > 0 Then
                 dtPKs = getTablePrimaryKeys(delete_datatable.TableName)
@@ -600,7 +602,10 @@ Partial Public Class clsDBUpdate
             End If
             ok = True
         Catch ex As Exception
+            If tran IsNot Nothing AndAlso tran.Connection IsNot Nothing Then tran.Rollback()
             Throw ex
+        Finally
+            If SQLServerConnection IsNot Nothing Then SQLServerConnection.Close()
         End Try
 
         Return ok
