@@ -13,7 +13,7 @@ Partial Public Class clsDBUpdate
                                     Optional ByVal data_encoding As String = "") As Boolean
 
         Dim cmd As New SqlCommand
-        Dim connection As SqlConnection
+        Dim connection As SqlConnection = Nothing
         Dim transaction As SqlTransaction
 
         Dim retbool As Boolean = False
@@ -156,11 +156,11 @@ Partial Public Class clsDBUpdate
                                             End If
                                         End If
 
-                                    ' "time" values are sent as text, up to 2048 characters like
+                                    ' "time" values are sent as text, like
                                     ' the other string types.
                                     Case "character", "char", "nvarchar", "varchar", "time" 'strings
 
-                                        cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.NVarChar, 2048).Value = datarow.Item(col.ColumnName)
+                                        cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.NVarChar, -1).Value = datarow.Item(col.ColumnName)
                                     Case "guid", "uniqueidentifier"
                                         If datarow(col.ColumnName) Is DBNull.Value Then
                                             cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.UniqueIdentifier).Value = DBNull.Value
@@ -177,6 +177,7 @@ Partial Public Class clsDBUpdate
 
                                         End If
                                     Case "image", "varbinary"
+                                        byteimage = Nothing
                                         If TypeOf datarow.Item(col.ColumnName) Is Byte() Then
                                             byteimage = CType(datarow.Item(col.ColumnName), Byte())
                                         ElseIf TypeOf datarow.Item(col.ColumnName) Is String Then
@@ -201,7 +202,11 @@ Partial Public Class clsDBUpdate
                                             End Select
                                         End If
                                         ' The parameter size is the exact byte count of the value.
-                                        cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.Image, byteimage.Length).Value = byteimage
+                                        If byteimage Is Nothing Then
+                                            cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.Image).Value = DBNull.Value
+                                        Else
+                                            cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.Image, byteimage.Length).Value = byteimage
+                                        End If
 
                                     Case Else
                                         'default to a NVarchar - probaly not the best approach, but lets see.. 
@@ -231,6 +236,8 @@ Partial Public Class clsDBUpdate
             retbool = True
         Catch ex As Exception
             Throw ex
+        Finally
+            If connection IsNot Nothing Then connection.Dispose()
         End Try
         Return retbool
     End Function
@@ -244,7 +251,7 @@ Partial Public Class clsDBUpdate
                                     Optional ByVal data_encoding As String = "") As Boolean
 
         Dim cmd As New SqlCommand
-        Dim connection As SqlConnection
+        Dim connection As SqlConnection = Nothing
         Dim transaction As SqlTransaction
         Dim struc_table As DataTable
         Dim retbool As Boolean = False
@@ -342,7 +349,7 @@ Partial Public Class clsDBUpdate
 
                                 Case "character", "char", "nvarchar", "varchar", "time" 'strings
 
-                                    cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.NVarChar, 2048).Value = datarow.Item(col.ColumnName)
+                                    cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.NVarChar, -1).Value = datarow.Item(col.ColumnName)
                                 Case "guid", "uniqueidentifier"
                                     If datarow(col.ColumnName) Is DBNull.Value Then
                                         cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.UniqueIdentifier).Value = DBNull.Value
@@ -358,6 +365,7 @@ Partial Public Class clsDBUpdate
 
                                     End If
                                 Case "image", "varbinary"
+                                    byteimage = Nothing
                                     If TypeOf datarow.Item(col.ColumnName) Is Byte() Then
                                         byteimage = CType(datarow.Item(col.ColumnName), Byte())
                                     ElseIf TypeOf datarow.Item(col.ColumnName) Is String Then
@@ -374,7 +382,11 @@ Partial Public Class clsDBUpdate
                                                 byteimage = System.Text.Encoding.Unicode.GetBytes(str)
                                         End Select
                                     End If
-                                    cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.Image, byteimage.Length).Value = byteimage
+                                    If byteimage Is Nothing Then
+                                        cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.Image).Value = DBNull.Value
+                                    Else
+                                        cmd.Parameters.Add("@" & col.ColumnName, SqlDbType.Image, byteimage.Length).Value = byteimage
+                                    End If
 
                                 Case Else
                                     'default to a NVarchar - probaly not the best approach, but lets see.. 
@@ -407,6 +419,8 @@ Partial Public Class clsDBUpdate
             retbool = True
         Catch ex As Exception
             Throw ex
+        Finally
+            If connection IsNot Nothing Then connection.Dispose()
         End Try
 
         Return retbool
@@ -417,7 +431,7 @@ Partial Public Class clsDBUpdate
     ''' </summary>
     Public Function ExecuteInsertQuery(ByVal table_name As String, ByVal col_names() As String, ByVal col_type() As String, ByVal col_content() As Object) As Boolean
         Dim cmd As New SqlCommand
-        Dim connection As SqlConnection
+        Dim connection As SqlConnection = Nothing
         Dim transaction As SqlTransaction
         Dim retbool As Boolean = False
         Dim sqlstring As String = "insert into " & table_name & "("
@@ -469,6 +483,8 @@ Partial Public Class clsDBUpdate
             retbool = True
         Catch ex As Exception
             Throw ex
+        Finally
+            If connection IsNot Nothing Then connection.Dispose()
         End Try
         Return retbool
     End Function
