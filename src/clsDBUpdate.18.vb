@@ -25,8 +25,10 @@ Partial Public Class clsDBUpdate
             ' eb is read before this row's own increment, so the count shown excludes the
             ' current row. With eb = 1 and ec = 3, this gives 33.33. If ec is 0, the division
             ' yields Infinity or NaN rather than throwing.
-            ea = Math.Round(eb / ec * 100, 2, MidpointRounding.AwayFromZero)
-            ef.updateDetailStatusLabel("Updating Asset References (" & CStr(eb) & " of " & CStr(ec) & ") Progress : " & CStr(ea) & " % Complete")
+            Dim doneCount As Integer = eb
+            Dim progress As Double = Math.Round(doneCount / ec * 100, 2, MidpointRounding.AwayFromZero)
+            ea = progress
+            ef.updateDetailStatusLabel("Updating Asset References (" & CStr(doneCount) & " of " & CStr(ec) & ") Progress : " & CStr(progress) & " % Complete")
             ef.driveMeasLocationCatchupOnAsset(assetRow("asset_org_site").ToString(), assetRow("UUID").ToString(), assetRow("as_type_code").ToString(), dz, ed, ee)
             Application.DoEvents()
             ef.measLocationCatchupOnAsset(assetRow("asset_org_site").ToString(), assetRow("UUID").ToString(), assetRow("as_type_code").ToString(), dz, ed, ee)
