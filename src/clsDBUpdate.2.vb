@@ -222,6 +222,7 @@ Partial Public Class clsDBUpdate
 		Dim active_db_struct_version As Integer 'Dealing with Structure
 
 		Dim localSRV As New SQLSMO_Interface
+		Dim srv_open As Boolean = False
 		Try
 			changes_made_to_db_info = False
 
@@ -282,6 +283,7 @@ Partial Public Class clsDBUpdate
 				Dim checkmaine_required_edit As Boolean
 
 				localSRV.initialize(Me._connectToken, False, "-1")
+				srv_open = True
 
 				Dim database_name As String = Me._connectToken.Database
 
@@ -316,6 +318,7 @@ Partial Public Class clsDBUpdate
 				'''For every update missed, there is an update
 				result = updateDBStructure(localSRV, application_mode, db_info_dataset,
 									changes_made_to_db_info, update_to_1004, active_db_version, status_label, current_structure_label)
+				srv_open = False
 				localSRV.closeConnection()
 			End If
 
@@ -325,6 +328,10 @@ Partial Public Class clsDBUpdate
 			End If
 
 			result = -1
+
+			If srv_open Then
+				localSRV.closeConnection()
+			End If
 
 		End Try
 
