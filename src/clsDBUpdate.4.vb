@@ -43,7 +43,7 @@ Partial Public Class clsDBUpdate
                         Dim id_value As String = local_db_info_dataset.Tables(table_name).Rows(row_idx).Item(0)
 
                         'check to see if the primary key value is in the mcc database
-                        mcc_search_result = net_db_info_dataset.Tables(table_name).Select(id_column + "='" + id_value + "'")
+                        mcc_search_result = net_db_info_dataset.Tables(table_name).Select(id_column + "='" + id_value.Replace("'", "''") + "'")
                         If mcc_search_result.Length <= 0 Then
                             'the net db row with primary key value is not in
                             'the mcc database... enterprise data is different
@@ -285,8 +285,8 @@ finished:
 
         ' For each asset at the site and each interface, builds the rows missing from the matching
         ' table and inserts them. _specialCaseTemplates must already hold an empty table under
-        ' each name in db_table_to_edit. success is reset for every asset, so the result reflects
-        ' the last asset's inserts, an exception, or a stop request.
+        ' each name in db_table_to_edit. The result is False when any asset's insert fails, on an
+        ' exception, or on a stop request.
         Dim dummy_asset_order As Integer = -1
         Try
             'get the assets
@@ -310,7 +310,6 @@ finished:
             For Each asset_row As DataRow In assets_ds.Tables(0).Rows
                 Dim ID_TS_NC As String
                 Dim test_type As Integer
-                success = True
                 ' Example: asset 3 of 8 gives CInt(37.5) = 38. With no assets the loop never runs,
                 ' so total_assets is never a zero divisor here.
                 Dim progress_value As Integer = CInt(((asset_counter) / total_assets) * 100)
@@ -432,11 +431,8 @@ finished:
                                 Dim search_result As DataRow()
                                 For table_idx = 0 To new_table_dataset1.Tables(0).Rows.Count - 1
                                     search_result = new_table_dataset1.Tables(0).Select("ts_id=" & new_table_dataset1.Tables(0).Rows(table_idx).Item("ts_id"))
-                                    If search_result.Length > 1 Then
-                                        For i = 1 To search_result.Length - 1
-                                            duplicate_test_row_numbers.Add(table_idx)
-                                            table_idx += 1
-                                        Next
+                                    If search_result.Length > 1 AndAlso search_result(0) IsNot new_table_dataset1.Tables(0).Rows(table_idx) Then
+                                        duplicate_test_row_numbers.Add(table_idx)
                                     End If
                                 Next
 
@@ -514,14 +510,17 @@ finished:
                                             ' needed reads the current max once, and later ids are
                                             ' counted up in memory for every asset in this call.
                                             ' Example: max 500 gives 501, then 502. An empty
-                                            ' meas_location table returns a null max, which cannot
-                                            ' be assigned to an Integer and ends the call with
-                                            ' False.
+                                            ' meas_location table returns a null max, which is
+                                            ' counted as 0.
                                             If dummy_asset_order = -1 Then
                                                 Dim max_asset_order_ds As New DataSet
                                                 sql_command = "select max(meas_loc_id) from meas_location"
                                                 max_asset_order_ds = ExecuteSelectQuery(sql_command, "meas_location", "")
-                                                dummy_asset_order = max_asset_order_ds.Tables(0).Rows(0)(0)
+                                                If IsDBNull(max_asset_order_ds.Tables(0).Rows(0)(0)) Then
+                                                    dummy_asset_order = 0
+                                                Else
+                                                    dummy_asset_order = max_asset_order_ds.Tables(0).Rows(0)(0)
+                                                End If
 
                                             End If
 
