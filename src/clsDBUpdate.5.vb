@@ -102,7 +102,6 @@ Partial Public Class clsDBUpdate
                     ' the sequence and the template table whose columns shape the rows to insert,
                     ' so db_table_to_edit needs at least as many entries as interface_name.
                     navedb_DataSet = General.copyTableToNewDataset(_specialCaseTemplates.Tables(db_table_to_edit(i)), "NewDataSet")
-                    success = True
 
                     ' For example, model 3 of 8 gives 3 / 8 * 100 = 37.5, and CInt rounds half to
                     ' even, giving 38. The value is the same for every sequence of one model.
@@ -344,7 +343,7 @@ Partial Public Class clsDBUpdate
     End Sub
     Public Sub setDBInfoDBVersion(db_version As String)
         Dim lc_transaction As SqlClient.SqlTransaction
-        Dim sqlConnection1 As SqlClient.SqlConnection
+        Dim sqlConnection1 As SqlClient.SqlConnection = Nothing
         Dim command As New SqlClient.SqlCommand
         ' There is no WHERE clause, so every row in db_info gets the version.
         Dim commandparam As String = "update db_info set db_version=@db_version"
@@ -373,6 +372,9 @@ Partial Public Class clsDBUpdate
 
         Catch ex As Exception
 
+        Finally
+            ' Closing the connection also rolls back any transaction left uncommitted.
+            If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()
         End Try
 
     End Sub
