@@ -204,13 +204,13 @@ Partial Public Class clsDBUpdate
                                 "and t.name='" & dr("table_name").ToString.Replace("'", "''") & "' " &
                                 "ORDER BY c.[type]; " &
                                 "EXEC sys.sp_executesql @sql;"
-                                ExecuteNonQuery(sql, "")
+                                If Not ExecuteNonQuery(sql, "") Then Return False
                                 Application.DoEvents()
                             Case "drop_single_key"
                                 Dim sql As String
                                 sql = "IF OBJECT_ID('dbo.[" & dr("interface").ToString & "]') IS NOT NULL " &
                                         "ALTER TABLE " & dr("table_name").ToString & " DROP CONSTRAINT " & dr("interface").ToString
-                                ExecuteNonQuery(sql, "")
+                                If Not ExecuteNonQuery(sql, "") Then Return False
                                 Application.DoEvents()
                             Case "watchlist_catchup"
                                 If site_rows.Length > 0 Then
