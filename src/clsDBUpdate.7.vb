@@ -315,6 +315,7 @@ Partial Public Class clsDBUpdate
                                 watchlist_ds.Tables(0).Rows(0).Item("data_value") = watchlist_data_ds.GetXml
                                 convertStrColToAscii(watchlist_ds.Tables(0), "data_value")
                                 If Not UpdateDatatable(watchlist_ds.Tables(0), Nothing, "") Then
+                                    success = False
                                     Exit For
                                 End If
                                 If IsNetworkMode Or IsUtilityMode Then 'Check if a parent form has sent the stop process flag
@@ -348,9 +349,9 @@ Partial Public Class clsDBUpdate
     Private Sub deleteWatchListFromList(watchList_id_list As List(Of String), Optional ByRef log_string As String = "")
         Dim UUID2Delete As String
         Dim query As String
-        Dim sqlConnectionCurrentSite As SqlClient.SqlConnection
+        Dim sqlConnectionCurrentSite As SqlClient.SqlConnection = Nothing
         Dim sFileDestinationMySQLCmd As New SqlClient.SqlCommand
-        Dim sqlDepartTrans As SqlClient.SqlTransaction
+        Dim sqlDepartTrans As SqlClient.SqlTransaction = Nothing
 
         Try
             sqlConnectionCurrentSite = New SqlClient.SqlConnection
@@ -374,6 +375,17 @@ Partial Public Class clsDBUpdate
         Catch ex As Exception
             If log_string <> "" Then
                 log_string &= "  ERROR deleting watchlist - " & ex.Message & Environment.NewLine
+            End If
+            If sqlDepartTrans IsNot Nothing AndAlso sqlDepartTrans.Connection IsNot Nothing Then
+                Try
+                    sqlDepartTrans.Rollback()
+                Catch
+                End Try
+            End If
+            Throw
+        Finally
+            If sqlConnectionCurrentSite IsNot Nothing Then
+                sqlConnectionCurrentSite.Close()
             End If
         End Try
     End Sub
