@@ -552,8 +552,8 @@ Partial Public Class clsDBUpdate
 
                 'build the where portion of the update command
                 For idx As Integer = 0 To pk_list.Count - 1
-                    ' Key columns with a blank value are left out of the WHERE clause.
-                    If Not String.IsNullOrWhiteSpace(data_row(pk_list(idx)).ToString) Then
+                    ' Key columns holding a database null are left out of the WHERE clause.
+                    If Not IsDBNull(data_row(pk_list(idx))) Then
 
                         ' Single quotes in key values are doubled so the value stays inside
                         ' its literal. For example, a key column site holding O'Neil becomes
