@@ -118,8 +118,9 @@ Partial Public Class clsDBUpdate
 
 
                             ' A failed save leaves the loop and skips the remaining watchlists.
-                            ' The return value is not changed here.
+                            ' The function then returns False.
                             If UpdateDatatable(info_dst.Tables(0), Nothing, "") = False Then
+                                temp_bln = False
                                 Exit For
                             End If
 
@@ -315,7 +316,7 @@ Partial Public Class clsDBUpdate
                 End If
                 '!=== End Update Status
 
-                sqlstr = ("update asset_num_data set data_value=" & row("data_value").ToString() & " where an_type_code=5 and data_value is null and asset_UUID='" & row("asset_UUID").ToString.Replace("'", "''") & "'")
+                sqlstr = ("update asset_num_data set data_value=" & If(row("data_value") Is DBNull.Value, "null", Convert.ToString(row("data_value"), System.Globalization.CultureInfo.InvariantCulture)) & " where an_type_code=5 and data_value is null and asset_UUID='" & row("asset_UUID").ToString.Replace("'", "''") & "'")
                 ExecuteNonQuery(sqlstr, log_string)
                 If IsNetworkMode Or IsUtilityMode Then
                     If checkIfParentWantsToStopProcess() Then
@@ -405,7 +406,7 @@ Partial Public Class clsDBUpdate
         Catch ex As Exception
 
             If backup_string <> "" Then
-                backup_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
+                log_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
             End If
             temp_bln = False
         End Try
@@ -498,7 +499,7 @@ Partial Public Class clsDBUpdate
         Catch ex As Exception
 
             If backup_string <> "" Then
-                backup_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
+                log_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
             End If
             temp_bln = False
         End Try
@@ -566,7 +567,7 @@ Partial Public Class clsDBUpdate
         Catch ex As Exception
 
             If backup_string <> "" Then
-                backup_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
+                log_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
             End If
             temp_bln = False
         End Try
@@ -629,7 +630,7 @@ Partial Public Class clsDBUpdate
         Catch ex As Exception
 
             If backup_string <> "" Then
-                backup_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
+                log_string = backup_string & "  ERROR - " & ex.Message & Environment.NewLine
             End If
             temp_bln = False
         End Try
