@@ -120,7 +120,12 @@ Partial Public Class clsDBUpdate
                 ElseIf this_folder.Name.ToLower = "bin" Then
                     bin_folder_found = True
                 End If
-                _userRightsDefFilePath = System.IO.Directory.GetParent(_userRightsDefFilePath).FullName
+                Dim parent_folder As System.IO.DirectoryInfo = System.IO.Directory.GetParent(_userRightsDefFilePath)
+                If parent_folder Is Nothing Then
+                    _userRightsDefFilePath = ""
+                Else
+                    _userRightsDefFilePath = parent_folder.FullName
+                End If
                 If _userRightsDefFilePath = "" Then
                     _userRightsDefFilePath = script_folder_full_path
                     found_folder = False
@@ -296,7 +301,7 @@ Partial Public Class clsDBUpdate
                             Next
                         Else
                             For Each gr As DataRow In found_nc_type_rows
-                                If Not gr.Item(column_name) = col_value Then
+                                If Not IsDBNull(gr.Item(column_name)) AndAlso Not gr.Item(column_name) = col_value Then
                                     gr.Item(column_name) = MultiLang.ParseNumberToInvariantCulture(col_value)
                                     gr.Item("gmt_last_updated") = gmt_last_updated
                                 End If
@@ -493,10 +498,11 @@ Partial Public Class clsDBUpdate
                                     current_insert_label.Text = current_insert_version.ToString("000")
                                     Application.DoEvents()
                                 End If
-                                ' status_label and detail_status_label are used here without a
-                                ' Nothing check, so callers must pass both whenever an insert
-                                ' version will run.
-                                status_label.Text = "Running insert routine " & no_updates_to_run & " of " & total_updates_to_run
+                                ' status_label and detail_status_label are updated only when
+                                ' they are passed.
+                                If Not status_label Is Nothing Then
+                                    status_label.Text = "Running insert routine " & no_updates_to_run & " of " & total_updates_to_run
+                                End If
 
                                 Application.DoEvents()
 
@@ -522,7 +528,9 @@ Partial Public Class clsDBUpdate
                                     End If
 
                                     log_string = log_string & " - Insert table - " & (tableIndex + 1) & " of " & tablesCount & " : " & updateTable.TableName & Environment.NewLine
-                                    detail_status_label.Text = " - Inserting table - " & (tableIndex + 1) & " of " & tablesCount
+                                    If Not detail_status_label Is Nothing Then
+                                        detail_status_label.Text = " - Inserting table - " & (tableIndex + 1) & " of " & tablesCount
+                                    End If
                                     Application.DoEvents()
 
                                     ' A "delete_" table empties the table named without the
@@ -604,7 +612,7 @@ Partial Public Class clsDBUpdate
                                             Application.DoEvents()
                                             Dim filter_string As String = ""
                                             For index = 0 To primary_key_dt.Rows.Count - 1 Step 1
-                                                filter_string = filter_string & primary_key_dt.Rows(index).Item("primarykeycolumn") & " = '" & cur_row.Item(primary_key_dt.Rows(index).Item("primarykeycolumn")).ToString & "'"
+                                                filter_string = filter_string & primary_key_dt.Rows(index).Item("primarykeycolumn") & " = '" & cur_row.Item(primary_key_dt.Rows(index).Item("primarykeycolumn")).ToString.Replace("'", "''") & "'"
                                                 If Not index = primary_key_dt.Rows.Count - 1 Then filter_string = filter_string & " and "
                                                 If IsNetworkMode Or IsUtilityMode Then
                                                     If checkIfParentWantsToStopProcess() Then
