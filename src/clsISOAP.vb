@@ -148,8 +148,8 @@ Public Class clsISOAP
     ''' <summary>
     ''' Returns a copy of the container with the interface element in its Body. The element
     ''' comes from Req\properties.xml under the given folder, or from a generic fallback.
-    ''' Exceptions are swallowed: if properties.xml cannot be loaded, the copy comes back with
-    ''' an empty Body, and later lookups by tag name find nothing to fill.
+    ''' Exceptions, for example when properties.xml cannot be loaded, are rethrown to the
+    ''' caller.
     ''' </summary>
     Private Function getSoapRequestXML(ByVal interface_name As String, ByVal xml_container_parent_path As String) As XmlDocument
         Dim request_xml_doc As New XmlDocument
@@ -185,7 +185,7 @@ Public Class clsISOAP
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return template_xml_doc
@@ -298,7 +298,7 @@ Public Class clsISOAP
             End Select
 
         Catch ex As Exception
-            encoded_xml = xml_content
+            Throw
         End Try
 
         Return encoded_xml
@@ -365,9 +365,7 @@ Public Class clsISOAP
     End Function
 
     ''' <summary>
-    ''' Encrypts the document's second child node in place. For a document that starts with an
-    ''' XML declaration, that node is the root element. If that child is not an element, the
-    ''' CType cast throws.
+    ''' Encrypts, in place, the first element whose tag name matches element_to_encrypt_name.
     ''' </summary>
     Public Sub Encrypt(ByVal xml_document As XmlDocument, ByVal element_to_encrypt_name As String, ByVal x509_cert As X509Certificate2)
         'Check the arguments.  
@@ -384,9 +382,9 @@ Public Class clsISOAP
             Throw New ArgumentNullException("Cert")
         End If
 
-        ' The XmlNodeList indexer returns Nothing when the document has fewer than two
-        ' children, which leads to the XmlException below.
-        Dim element_to_encrypt As XmlElement = CType(xml_document.ChildNodes(1), XmlElement)
+        ' The XmlNodeList indexer returns Nothing when no element has that name, which leads
+        ' to the XmlException below.
+        Dim element_to_encrypt As XmlElement = CType(xml_document.GetElementsByTagName(element_to_encrypt_name)(0), XmlElement)
 
         If (element_to_encrypt Is Nothing) Then
             Throw New XmlException("The specified element was not found")
@@ -538,7 +536,7 @@ Public Class clsISOAP
 
             ds.Close()
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return memoryStream.ToArray()
