@@ -360,7 +360,7 @@ Public Class frmProgressBar
 
     ''' <summary>
     ''' If no method is found, the click does nothing. Any exception from lookup or invocation is
-    ''' swallowed.
+    ''' shown in a message box.
     ''' </summary>
     Private Sub button_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
@@ -372,6 +372,7 @@ Public Class frmProgressBar
                 myMethod.Invoke(_objbutton1(1), _objbutton1(3))
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.GetBaseException().Message)
         End Try
     End Sub
     ''' <summary>
