@@ -22,6 +22,10 @@ Public Class healthLevelControl
         AddHandler BackgroundWorker1.RunWorkerCompleted, AddressOf BackgroundWorker_WorkCompleted
     End Sub
 
+    Private Sub healthLevelControl_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler UpdateAssetHealthEvents.AssetHealthChanged, AddressOf UpdateAssetHealthHandler
+    End Sub
+
 
 
     ''' <summary>
@@ -128,7 +132,7 @@ Public Class healthLevelControl
     End Function
 
     Private Sub UpdateAssetHealthHandler(asset_health_args As UpdateAssetHealthEvents.UpdateAssetHealthArgs)
-        If asset_health_args.AssetUUID = SelectedAsset.asset_UUID Then
+        If SelectedAsset IsNot Nothing AndAlso asset_health_args.AssetUUID = SelectedAsset.asset_UUID Then
             '2) Set Local Color and Rank
             HealthColor = ConvertStringToColor(asset_health_args.HealthRGBColor)
             '3) Set Local HealthName
@@ -220,16 +224,16 @@ Public Class healthLevelControl
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetCorrectForecolor(background_color As Color) As Color
-        ' Select Case uses Color equality, which compares name and known-colour state as well as
-        ' ARGB. Any colour not listed gets black text.
-        Select Case background_color
-            Case Color.Yellow
+        ' Select Case compares ARGB values only, so named and non-named colours match alike.
+        ' Any colour not listed gets black text.
+        Select Case background_color.ToArgb()
+            Case Color.Yellow.ToArgb()
                 Return Color.Black
-            Case Color.Lime
+            Case Color.Lime.ToArgb()
                 Return Color.Black
-            Case Color.Red
+            Case Color.Red.ToArgb()
                 Return Color.White
-            Case Color.FromArgb(0, 128, 255)
+            Case Color.FromArgb(0, 128, 255).ToArgb()
                 Return Color.White
         End Select
 
