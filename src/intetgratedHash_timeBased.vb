@@ -32,7 +32,7 @@ Public Class intetgratedHash_timeBased
             Dim to_check As String = generatePassword(user_name, gmt_time)
             to_check = HashPasswordWithSalt(user_name, to_check, salt)
 
-            is_verified = to_check.Equals(hash_password)
+            is_verified = to_check <> "" AndAlso to_check.Equals(hash_password)
 
         Catch ex As Exception
             is_verified = False
@@ -69,6 +69,7 @@ Public Class intetgratedHash_timeBased
             End Using
         Catch ex As Exception
             returnString = ""
+            Throw
         End Try
         Return returnString
     End Function

@@ -80,6 +80,7 @@ Public Class SecurityTests
         Assert.NotEqual("", token(1))
         Assert.True(intetgratedHash_timeBased.verifypassword("jsmith", token(0), token(1), token(2)))
         Assert.False(intetgratedHash_timeBased.verifypassword("jdoe", token(0), token(1), token(2)))
+        Assert.False(intetgratedHash_timeBased.verifypassword("jsmith", token(0), "", ""))
         Assert.False(intetgratedHash_timeBased.verifypassword("jsmith", (CLng(token(0)) + 1).ToString(), token(1), token(2)))
     End Sub
 
