@@ -68,7 +68,7 @@ Public Class oAuthClass
                 Case 1
 
                 Case 2
-                    _clientURI &= "/v2.0"
+                    _clientURI &= "v2.0"
 
             End Select
         Else
@@ -820,8 +820,8 @@ Public Class oAuthClass
             ' validation ends in the catch with False.
             discovery_nethost = Await GetDiscoveryKeys()
 
-            ' Enable logging
-            IdentityModelEventSource.ShowPII = True
+            ' Keep personal data out of identity log messages
+            IdentityModelEventSource.ShowPII = False
 
             ' Prepare JwtSecurityTokenHandler for validation
             Dim tokenHandler As New JwtSecurityTokenHandler()
@@ -886,12 +886,14 @@ Public Class oAuthClass
                     discovery_keys_endpoint = "https://login.microsoftonline.com/" & _tenantID & "/discovery/v2.0/keys"
             End Select
 
-            Dim client = New HttpClient()
-            Dim response = Await client.GetAsync(discovery_keys_endpoint)
-            If response.IsSuccessStatusCode Then
-                Dim content As String = Await response.Content.ReadAsStringAsync()
-                result = JObject.Parse(content)
-            End If
+            Using client As New HttpClient()
+                Using response = Await client.GetAsync(discovery_keys_endpoint)
+                    If response.IsSuccessStatusCode Then
+                        Dim content As String = Await response.Content.ReadAsStringAsync()
+                        result = JObject.Parse(content)
+                    End If
+                End Using
+            End Using
 
 
         Catch ex As Exception
