@@ -10,7 +10,7 @@ Public Class webAPIInterfaces
       Dim new_tkn As String = ""
       Dim http_status_code As String = ""
       Dim sections As String = ""
-      Dim responseToken As Net.Http.HttpClient
+      Dim responseToken As Net.Http.HttpClient = Nothing
       Dim values As IEnumerable(Of String)
       Dim api_name As String
       Dim convertedURIAPI_string As String = ""
@@ -39,18 +39,23 @@ Public Class webAPIInterfaces
          End If
          responseToken.DefaultRequestHeaders.Add("isCompressed", compressed.ToString())
          responseToken.DefaultRequestHeaders.Add("sections", sections)
-         Dim response3 As Net.Http.HttpResponseMessage = responseToken.GetAsync(api_name).Result
-         If (response3.IsSuccessStatusCode = True) Then
-            values = (CType(response3.Headers, System.Net.Http.Headers.HttpResponseHeaders)).GetValues("new_token")
-            new_tkn = values.FirstOrDefault
-            xmlCompressionAndEncoding.decryptWithAES(new_tkn, pdl.getAESKey, pdl.connectToken.securityType, "")
-            pdl.connectToken.logOnToken = new_tkn
-            Dim xmlString As String = response3.Content.ReadAsStringAsync().Result
-            'Run decompressXML On the found value
-            returnXML = xmlCompressionAndEncoding.decodeAndDecompressFromBase64AsString(xmlString, pdl.getAESKey, pdl.connectToken.securityType, compressed, False, http_status_code)
-         End If
+         Using response3 As Net.Http.HttpResponseMessage = responseToken.GetAsync(api_name).Result
+            If (response3.IsSuccessStatusCode = True) Then
+               values = (CType(response3.Headers, System.Net.Http.Headers.HttpResponseHeaders)).GetValues("new_token")
+               new_tkn = values.FirstOrDefault
+               xmlCompressionAndEncoding.decryptWithAES(new_tkn, pdl.getAESKey, pdl.connectToken.securityType, "")
+               pdl.connectToken.logOnToken = new_tkn
+               Dim xmlString As String = response3.Content.ReadAsStringAsync().Result
+               'Run decompressXML On the found value
+               returnXML = xmlCompressionAndEncoding.decodeAndDecompressFromBase64AsString(xmlString, pdl.getAESKey, pdl.connectToken.securityType, compressed, False, http_status_code)
+            End If
+         End Using
       Catch ex As Exception
          returnXML = ""
+      Finally
+         If responseToken IsNot Nothing Then
+            responseToken.Dispose()
+         End If
       End Try
       Return returnXML
    End Function
