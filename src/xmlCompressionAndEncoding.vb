@@ -118,6 +118,7 @@ Public Class xmlCompressionAndEncoding
             Loop
             s2.Close()
         Catch ex As Exception
+            Throw
         End Try
         Return ims.ToArray()
     End Function
@@ -130,6 +131,7 @@ Public Class xmlCompressionAndEncoding
         str = xParameterXML.InnerXml
         If securityMode = ConnectionToken.security_mode.x509_encryption Then
             encryptSucceeded = encryptWithAES(str, clientAESKey, securityMode)
+            If Not encryptSucceeded Then Throw New System.Security.Cryptography.CryptographicException("encodeAndCompressToBase64 ERROR = encryption failed")
         End If
         encryptedLength = str.Length
         If isCompressed = "0" Then
@@ -150,6 +152,7 @@ Public Class xmlCompressionAndEncoding
         str = content
         If securityMode = ConnectionToken.security_mode.x509_encryption Then
             encryptSucceeded = encryptWithAES(str, clientAESKey, securityMode)
+            If Not encryptSucceeded Then Throw New System.Security.Cryptography.CryptographicException("encodeAndCompressToBase64 ERROR = encryption failed")
         End If
         encryptedLength = str.Length
         If isCompressed = "0" Then
