@@ -374,7 +374,7 @@ Partial Public Class General
             ' This expects at least four colon-separated parts in the order
             ' uid:password:server:catalog, and any extra parts are ignored. A part that contains a
             ' colon shifts every later field.
-            Return "data source=" & sql_token_array(2) & ";initial catalog=" & sql_token_array(3) & ";uid=" & sql_token_array(0) & ";password=" & sql_token_array(1) & ";"
+            Return "data source=" & sql_token_array(2) & ";initial catalog=" & sql_token_array(3) & ";uid=" & sql_token_array(0) & ";password=" & ConnectionToken.QuoteConnectionValue(sql_token_array(1)) & ";"
         Catch ex As Exception
             Return ""
         End Try
