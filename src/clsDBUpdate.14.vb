@@ -404,9 +404,7 @@ WriteTime:
             Application.DoEvents()
 
             For Each dr As DataRow In ds.Tables(0).Rows
-                ' status_label has no Nothing check. With the default Nothing, the first row sends
-                ' control to the Catch and the function returns False.
-                status_label.Text = "Running Segment Drive catchup - sequence " & loop_var & " of " & ds.Tables(0).Rows.Count
+                If status_label IsNot Nothing Then status_label.Text = "Running Segment Drive catchup - sequence " & loop_var & " of " & ds.Tables(0).Rows.Count
                 Application.DoEvents()
 
                 sql = "insert into drive_on_segment (segment_uuid, gmt_last_updated,last_upd_db_site,last_upd_db_id,rstat_type_code,lc_ispending"
@@ -499,7 +497,7 @@ WriteTime:
             Application.DoEvents()
 
             For Each dr As DataRow In ds.Tables(0).Rows
-                status_label.Text = "Running Segment Drive catchup - sequence " & loop_var & " of " & ds.Tables(0).Rows.Count
+                If status_label IsNot Nothing Then status_label.Text = "Running Segment Drive catchup - sequence " & loop_var & " of " & ds.Tables(0).Rows.Count
                 Application.DoEvents()
 
                 sql = "insert into drive_on_segment (segment_uuid, gmt_last_updated,last_upd_db_site,last_upd_db_id,rstat_type_code,lc_ispending"
@@ -576,7 +574,7 @@ WriteTime:
             Application.DoEvents()
 
             For Each dr As DataRow In ds.Tables(0).Rows
-                status_label.Text = "Running EAM Schedule catchup - sequence " & loop_var & " of " & ds.Tables(0).Rows.Count
+                If status_label IsNot Nothing Then status_label.Text = "Running EAM Schedule catchup - sequence " & loop_var & " of " & ds.Tables(0).Rows.Count
                 Application.DoEvents()
 
                 Dim tmp_belmemex_as_type_id As String = ""
