@@ -280,14 +280,14 @@ Partial Public Class clsDBUpdate
     End Function
 
     Public Function runAssetTSTestLocationCatchupCase_parallel_loop(Optional ByRef status_label As Label = Nothing, Optional ByVal site_status As String = "", Optional ByRef log_string As String = "") As Boolean
-        Dim class_params As New v
-        class_params.ef = Me
+        Dim class_params As New AssetCatchupLoop
+        class_params.db_update = Me
         Dim DS_test_location As New DataSet
-        class_params.dz = New DataSet
+        class_params.sections_dataset = New DataSet
         Dim ret_val As Boolean = True
-        class_params.eb = 1
-        class_params.ed = log_string
-        class_params.ee = "2023-03-13T00:00:00.000000000"
+        class_params.asset_counter = 1
+        class_params.log_string = log_string
+        class_params.gmt_last_updated = "2023-03-13T00:00:00.000000000"
 
         Dim time_stamp As DateTime = DateTime.Now
         Try
@@ -306,14 +306,14 @@ Partial Public Class clsDBUpdate
             exclude_uuid = ""
             message = ""
 
-            class_params.dz = ExecuteSelectQuery(select_qry, exclude_uuid, message)
+            class_params.sections_dataset = ExecuteSelectQuery(select_qry, exclude_uuid, message)
 
             If log_string <> "" Then
                 log_string = log_string & "     - RUNNING Asset Test Location Catchup" & Environment.NewLine
-                class_params.ed = log_string
+                class_params.log_string = log_string
             End If
 
-            class_params.ec = DS_test_location.Tables(0).Rows.Count
+            class_params.total_assets = DS_test_location.Tables(0).Rows.Count
 
             ' With no assets the label is set once here.
             If DS_test_location.Tables(0).Rows.Count = 0 Then
@@ -329,10 +329,10 @@ Partial Public Class clsDBUpdate
             ' arrive as one AggregateException caught below.
             If Parallel.ForEach(DS_test_location.Tables(0).Select(), New ParallelOptions With {
                                     .MaxDegreeOfParallelism = Environment.ProcessorCount * 2
-                                    }, AddressOf class_params.eg).IsCompleted Then
+                                    }, AddressOf class_params.runAssetCatchup).IsCompleted Then
                 Dim is_completed As String = ""
             End If
-            log_string = class_params.ed
+            log_string = class_params.log_string
 
             If log_string <> "" Then
                 log_string = log_string & "     - " & getTimeLapse(time_stamp) & Environment.NewLine
@@ -340,7 +340,7 @@ Partial Public Class clsDBUpdate
 
         Catch ex As Exception
             If log_string <> "" Then
-                log_string = class_params.ed & "  ERROR - " & ex.Message & Environment.NewLine
+                log_string = class_params.log_string & "  ERROR - " & ex.Message & Environment.NewLine
             End If
             ret_val = False
         End Try
