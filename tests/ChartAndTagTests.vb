@@ -1,4 +1,4 @@
-' Jobs 45 and 48: the waterfall chart filled as a caller fills it, the date-time picker that takes
+' The waterfall chart filled as a caller fills it, the date-time picker that takes
 ' DBNull, tree-node tags and the control-panel button state. Forms run on the shared UI thread.
 Public Class ChartAndTagTests
 
@@ -6,7 +6,7 @@ Public Class ChartAndTagTests
     ''' Mono's System.Windows.Forms.DataVisualization is an empty shell (Chart.BeginInit and
     ''' ChartAreas.Add throw NotImplementedException), so the chart tests run on .NET Framework only.
     ''' </summary>
-    Public Class Jobs3ChartFactAttribute
+    Public Class ChartFactAttribute
         Inherits FactAttribute
         Public Sub New()
             If Type.GetType("Mono.Runtime") IsNot Nothing Then Skip = "Mono's DataVisualization Chart is not implemented"
@@ -21,9 +21,9 @@ Public Class ChartAndTagTests
         Return s
     End Function
 
-    ' Job 45: the axes are padded 10% around the caller's data, the selection highlights one
+    ' The axes are padded 10% around the caller's data, the selection highlights one
     ' series in red, and the chart draws it into an image.
-    <Jobs3ChartFact>
+    <ChartFact>
     Public Sub WaterfallChartBoundsHighlightsAndDrawsSeries()
         UiThread.Run(Sub()
                          Using chart As New WaterfallChart With {.Size = New Drawing.Size(400, 300)}
@@ -48,7 +48,7 @@ Public Class ChartAndTagTests
     End Sub
 
     ' The bounds follow the enabled series only, and selection steps wrap over them both ways.
-    <Jobs3ChartFact>
+    <ChartFact>
     Public Sub WaterfallChartFollowsEnabledSeries()
         UiThread.Run(Sub()
                          Using chart As New WaterfallChart
@@ -75,7 +75,7 @@ Public Class ChartAndTagTests
                      End Sub)
     End Sub
 
-    ' Job 48: a bound DBNull shows a blank picker and reads back as DBNull; a date brings the
+    ' A bound DBNull shows a blank picker and reads back as DBNull; a date brings the
     ' caller's format back.
     <Fact>
     Public Sub DateTimePickerTakesDBNull()
@@ -106,7 +106,7 @@ Public Class ChartAndTagTests
                      End Sub)
     End Sub
 
-    ' Job 48: a tree tagged with NodeTagData finds its node by the id a data row holds, as text
+    ' A tree tagged with NodeTagData finds its node by the id a data row holds, as text
     ' or as a number, and a cloned tag is a separate copy.
     <Fact>
     Public Sub TreeTagsMatchIdsAndClone()
@@ -129,7 +129,7 @@ Public Class ChartAndTagTests
                      End Sub)
     End Sub
 
-    ' Job 48: the control panel state sets all six buttons at once, keeps them visible, and keeps
+    ' The control panel state sets all six buttons at once, keeps them visible, and keeps
     ' a single button's change.
     <Fact>
     Public Sub ControlPanelButtonStateSetsAllSix()

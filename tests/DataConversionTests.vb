@@ -1,9 +1,8 @@
-' Jobs 1-3, 5-9, 12, 16 and 17 of JOBS.md, called as a calling program calls General and its kin.
+' General and its kin, called as a calling program calls them.
 Public Class DataConversionTests
 
-    ' job 1
     <Fact>
-    Public Sub Job1_NumberToieeeWritesLittleEndianSingleLayout()
+    Public Sub NumberToieeeWritesLittleEndianSingleLayout()
         ' 0.1 = 0x3DCCCCCD (halving loop), -2.5 = 0xC0200000 (sign, doubling loop), 0 the zero path.
         Dim b(3) As Byte
         General.NumberToieee(0.1F, b)
@@ -19,9 +18,8 @@ Public Class DataConversionTests
         Assert.Equal(New Integer() {-2, 3}, ints)
     End Sub
 
-    ' job 2
     <Fact>
-    Public Sub Job2_FileBytesParentFolderAndNames()
+    Public Sub FileBytesParentFolderAndNames()
         Dim folder As String = KitFolder()
         Dim file As String = Path.Combine(folder, "cal.bin")
         IO.File.WriteAllBytes(file, New Byte() {1, 2, 3, 250})
@@ -33,7 +31,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job2_EmptyAndMissingFilesAndBadNames()
+    Public Sub EmptyAndMissingFilesAndBadNames()
         Dim folder As String = KitFolder()
         Dim empty As String = Path.Combine(folder, "empty.bin")
         IO.File.WriteAllBytes(empty, New Byte() {})
@@ -46,7 +44,6 @@ Public Class DataConversionTests
         Next
     End Sub
 
-    ' job 3
     Private Shared Function Motors() As DataTable
         Dim t As New DataTable("motor")
         t.Columns.Add("id", GetType(Integer))
@@ -61,7 +58,7 @@ Public Class DataConversionTests
     End Function
 
     <Fact>
-    Public Sub Job3_CopySelectReverseStripAndDistinct()
+    Public Sub CopySelectReverseStripAndDistinct()
         Dim t As DataTable = Motors()
         Assert.Equal(3, General.copyTableToNewDataset(t, "copy").Tables("motor").Rows.Count)
         t.Rows(2)("site") = "south"
@@ -78,7 +75,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ChangesSelectionsAndMatchedCopiesFollowTheirRules()
+    Public Sub ChangesSelectionsAndMatchedCopiesFollowTheirRules()
         Dim t As DataTable = Motors()
         ' No changes: an empty dataset that keeps its name; a bad filter: the default name.
         Dim none As DataSet = General.copyTableChangesToNewDataset(t, "chg")
@@ -105,7 +102,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job3_FillHelperFillsNullsByPositionAndKeepsWhatIsAbsent()
+    Public Sub FillHelperFillsNullsByPositionAndKeepsWhatIsAbsent()
         Dim u As DataTable = Motors()
         u.Rows(1)("name") = DBNull.Value
         u.Rows(0)("site") = "east"
@@ -117,9 +114,8 @@ Public Class DataConversionTests
         Assert.Equal("keep", kept)
     End Sub
 
-    ' job 5
     <Fact>
-    Public Sub Job5_XmlViewsTransformReadFileAndInnerDataSet()
+    Public Sub XmlViewsTransformReadFileAndInnerDataSet()
         Dim ds As New BelmemexDataset("plant")
         Dim t As DataTable = KitTable("motor", "id,kw", {"7", "55"})
         ds.Tables.Add(t)
@@ -141,7 +137,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job5_XmlRulesAndErrorPaths()
+    Public Sub XmlRulesAndErrorPaths()
         ' An empty table also gets a self-closing element after its structure.
         Assert.Equal("  <empty>|    <a />|  </empty>| <empty />|".Replace("|", vbCrLf), General.getTableXML(KitTable("empty", "a"), True))
         ' The tabledef names the result and, with keep_extra_columns false, drops unmapped columns.
@@ -157,9 +153,8 @@ Public Class DataConversionTests
         Assert.Throws(Of FileNotFoundException)(Function() General.ReadFileToDS(Path.Combine(KitFolder(), "none.xml")))
     End Sub
 
-    ' job 6 (round trip only)
     <Fact>
-    Public Sub Job6_EncodedXmlRoundTrips()
+    Public Sub EncodedXmlRoundTrips()
         Dim xml As String = KitDataSet(KitTable("opt", "k", {"v1"})).GetXml()
         Dim folder As String = KitFolder()
         Dim asciiFile As String = Path.Combine(folder, "a.enc")
@@ -183,7 +178,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job6_InputNotMadeByTheEncoderIsRefused()
+    Public Sub InputNotMadeByTheEncoderIsRefused()
         Dim s As String = Nothing
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, s))
         Assert.False(General.getEncodedXMLFile(New Byte() {10, 20, 30}, New MemoryStream))
@@ -193,9 +188,8 @@ Public Class DataConversionTests
         Assert.Null(General.getEncodedXMLFileWithUnknownEncoding(plain & ".none"))
     End Sub
 
-    ' job 7
     <Fact>
-    Public Sub Job7_SinglesToBase64AndBackToRaw()
+    Public Sub SinglesToBase64AndBackToRaw()
         Dim t As New DataTable("belmemex_sp_raw_data")
         t.Columns.Add("id", GetType(Integer))
         t.Columns.Add("raw_data", GetType(Single()))
@@ -223,7 +217,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job7_NullsEmptyTablesAndBadText()
+    Public Sub NullsEmptyTablesAndBadText()
         Dim t As New DataTable("belmemex_sp_raw_data")
         t.Columns.Add("raw_data", GetType(Byte()))
         t.Rows.Add(DBNull.Value)
@@ -239,9 +233,9 @@ Public Class DataConversionTests
         Assert.Throws(Of FormatException)(Sub() General.fromBase64String(ds))
     End Sub
 
-    ' job 8 (connecting: no SQL Server here)
+    ' No SQL Server here, so only the connection text and the failures are checked.
     <Fact>
-    Public Sub Job8_ConnectionTextFromTokenAndConnectionToken()
+    Public Sub ConnectionTextFromTokenAndConnectionToken()
         Assert.Equal("data source=srv;initial catalog=plant;uid=ann;password=pw;", General.PDOtoSQLToken("ann:pw:srv:plant"))
         Dim sqlTok As New ConnectionToken(ConnectionToken.connectionType.sqlAuthentication, "ann", "pw", "srv", "plant", False, "1433")
         Assert.Equal("data source=srv,1433;initial catalog=plant;uid=ann;password=pw;Trusted_Connection=False;Connection Timeout=15", sqlTok.GetSqlAuthenticationConnectionString())
@@ -258,16 +252,15 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job8_ShortTokensAndUnreachableServersFail()
+    Public Sub ShortTokensAndUnreachableServersFail()
         Assert.Equal("", General.PDOtoSQLToken("ann:pw"))
         Assert.Throws(Of IndexOutOfRangeException)(Function() General.createConnection("ann:pw"))
         ' A closed local port (a short timeout rides in the catalog field): the failure reaches the caller.
         Assert.Throws(Of SqlClient.SqlException)(Function() General.createConnection("ann:pw:127.0.0.1,1:plant;Connect Timeout=1"))
     End Sub
 
-    ' job 9
     <Fact>
-    Public Sub Job9_MembersByPathSetAndFind()
+    Public Sub MembersByPathSetAndFind()
         Dim caller As Object = New FakeReflectionCaller
         Assert.Equal("north", General.getMember(caller, {"Plant", "SITENAME"}))
         Assert.Equal(42, General.invokeString(caller, {"answer"}))
@@ -280,7 +273,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job9_MissingMembersWrongTypesAndOverloads()
+    Public Sub MissingMembersWrongTypesAndOverloads()
         Dim caller As Object = New FakeReflectionCaller
         Assert.Null(General.getMember(caller, {"nothing_here"}))
         Assert.Null(General.getMember(Nothing, {"Plant"}))
@@ -291,9 +284,8 @@ Public Class DataConversionTests
         Assert.IsAssignableFrom(Of Reflection.FieldInfo)(General.getMember(caller, {"counter", "ignored"}, True))
     End Sub
 
-    ' job 12
     <Fact>
-    Public Sub Job12_PngControlImageTextWidthAndRtf()
+    Public Sub PngControlImageTextWidthAndRtf()
         UiThread.Run(Sub()
             Dim bmp As New System.Drawing.Bitmap(7, 5)
             Dim png() As Byte = General.imagetoPNGBinary(bmp)
@@ -320,7 +312,6 @@ Public Class DataConversionTests
                      End Sub)
     End Sub
 
-    ' job 16 (General part)
     Private Shared Function Channels(ParamArray rows()() As Object) As DataTable
         Return KitTable("q_belmemex_channel_items", "physical_channel,application_type,belmemex_as_sect_id", rows)
     End Function
@@ -332,7 +323,7 @@ Public Class DataConversionTests
     End Function
 
     <Fact>
-    Public Sub Job16_CaptureListForSectionAndType()
+    Public Sub CaptureListForSectionAndType()
         ' Section 3, type 19: voltage capped at 3 first, then current fills up to 6 in total.
         Dim items As DataTable = Channels({"V1", "1", "3"}, {"V2", "1", "3"}, {"V3", "1", "3"}, {"V4", "1", "3"}, {"C1", "2", "3"},
                                           {"C2", "2", "3"}, {"C3", "2", "3"}, {"C4", "2", "3"}, {"X1", "1", "5"})
@@ -344,7 +335,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job16_InrushTransformerCurrentOnlyAndUnknownBranches()
+    Public Sub InrushTransformerCurrentOnlyAndUnknownBranches()
         Dim items As DataTable = Channels({"V1", "1", "22"}, {"V2", "1", "22"}, {"V3", "1", "22"},
                                           {"I1", "3", "22"}, {"I2", "3", "22"}, {"I3", "3", "22"}, {"C1", "2", "22"})
         ' Inrush transformer: one row, inrush first. Otherwise 3 voltage, inrush up to 6, no room for current.
@@ -360,7 +351,7 @@ Public Class DataConversionTests
     End Sub
 
     <Fact>
-    Public Sub Job16_MigrateSingleChannelAndTrimFromTheEnd()
+    Public Sub MigrateSingleChannelAndTrimFromTheEnd()
         Dim items As DataTable = Channels({"C1", "2", "8"}, {"C2", "2", "8"}, {"V1", "1", "8"})
         Dim target As DataTable = KitTable("t", "channels,application_type,test_section")
         General.migrateData(target, items, 8, ElectricType.Current, True)
@@ -371,9 +362,8 @@ Public Class DataConversionTests
         Assert.Equal(New String() {"C1"}, KitColumn(target, "channels"))
     End Sub
 
-    ' job 17 (Windows parts: what they answer here)
     <Fact>
-    Public Sub Job17_OsInformationAndCopyWithRightsHere()
+    Public Sub OsInformationAndCopyWithRightsHere()
         ' No kernel32 here: the OS description answers its failure value.
         Assert.Equal("-1", General.getOSInformation())
         Dim folder As String = KitFolder()
@@ -415,8 +405,8 @@ Public Class FakeReflectionCaller
     End Sub
 End Class
 
-' Shared by the job tests: a temp folder, a caller's table (comma-separated string columns, then rows), a column's values.
-Friend Module JobTestKit
+' Shared by the tests: a temp folder, a caller's table (comma-separated string columns, then rows), a column's values.
+Friend Module TestKit
 
     Function KitFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "dct_" & Guid.NewGuid().ToString("N"))

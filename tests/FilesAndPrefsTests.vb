@@ -1,10 +1,9 @@
-' Jobs 32 (zip round trip, version comparison, folder limits, free space) and 37 (system preferences).
+' Zip round trip, version comparison, folder limits and free space; system preferences.
 Public Class FilesAndPrefsTests
 
-    ' job 32
 
     <Fact>
-    Public Sub Job32_ZipUnzipRoundTripAndVersionComparison()
+    Public Sub ZipUnzipRoundTripAndVersionComparison()
         Dim src As String = KitFolder()
         IO.File.WriteAllText(Path.Combine(src, "a.txt"), "motor A")
         IO.File.WriteAllBytes(Path.Combine(src, "b.cal"), Enumerable.Range(0, 3000).Select(Function(i) CByte(i Mod 251)).ToArray())
@@ -20,7 +19,7 @@ Public Class FilesAndPrefsTests
     End Sub
 
     <Fact>
-    Public Sub Job32_VersionComparisonRules()
+    Public Sub VersionComparisonRules()
         Assert.Equal(0, FilesControl.compareMCEGoldVersions("4.10.2", "4.10.2"))
         Assert.Equal(-1, FilesControl.compareMCEGoldVersions("4.9.9", "4.10.0"))
         ' Equal shared parts: the longer text is greater; a part that is no number gives 0.
@@ -40,7 +39,7 @@ Public Class FilesAndPrefsTests
     End Sub
 
     <Fact>
-    Public Sub Job32_FolderLimitKeepsTheNewestAndFreeSpaceFindsTheDrive()
+    Public Sub FolderLimitKeepsTheNewestAndFreeSpaceFindsTheDrive()
         Dim folder As String = KitFolder()
         For i As Integer = 1 To 4
             Dim f As String = Path.Combine(folder, "log" & i & ".txt")
@@ -56,14 +55,13 @@ Public Class FilesAndPrefsTests
         Assert.Equal(-1L, FilesControl.getAvailableSpaceInDrives("no-such-drive"))
     End Sub
 
-    ' job 37
 
     Private Shared Sub WriteUserCfg(folder As String)
         KitDataSet(KitTable("station_tester_search_prefs", "id_partial_search,site_code,onscreen_keyboard", {"false", "S-7", "true"})).WriteXml(Path.Combine(folder, "usercfg.xml"))
     End Sub
 
     <Fact>
-    Public Sub Job37_FirstLoadMigratesOldSettingsThenSaveAndReload()
+    Public Sub FirstLoadMigratesOldSettingsThenSaveAndReload()
         Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
         WriteUserCfg(ui.Folder)
         Dim prefs As New SystemPreferences(ui, "org-1")
@@ -83,7 +81,7 @@ Public Class FilesAndPrefsTests
     End Sub
 
     <Fact>
-    Public Sub Job37_SavedFileWinsMissingTablesGetDefaultsAndSaveFailureIsReported()
+    Public Sub SavedFileWinsMissingTablesGetDefaultsAndSaveFailureIsReported()
         Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
         ' A saved file with only the station table: the old file is not migrated again, SystemPrefs gets its defaults.
         Dim saved As New SystemPreferencesDS
@@ -103,7 +101,7 @@ Public Class FilesAndPrefsTests
     End Sub
 
     <Fact>
-    Public Sub Job37_UnreadableFileIsReportedAndResetToDefaults()
+    Public Sub UnreadableFileIsReportedAndResetToDefaults()
         UiThread.Run(Sub()
             Dim ui As New FakePrefsUi With {.Folder = KitFolder()}
             IO.File.WriteAllText(Path.Combine(ui.Folder, "SystemPreferences.spf"), "<SystemPreferencesDS><StationTester>")

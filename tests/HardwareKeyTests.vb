@@ -1,4 +1,4 @@
-' Job 18: the hardware-key licence check finds no key on this machine and stays in force.
+' The hardware-key licence check finds no key on this machine and stays in force.
 Public Class HardwareKeyTests
 
     <Fact>

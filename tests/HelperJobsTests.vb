@@ -2,7 +2,7 @@
 ''' Stands in for the calling program's data-access object (pdo) in the asset and segment lookups:
 ''' it answers from tables the test fills in.
 ''' </summary>
-Public Class Jobs3Pdo
+Public Class LookupCallerPdo
     Public Assets, Models, Connections, AssetTypes, Sites, Parents As DataTable
     Public Drives As New DataTable("drive")
 
@@ -26,7 +26,7 @@ Public Class Jobs3Pdo
         Return Wrap(Models)
     End Function
     Public Function getAssetChrData(site As String, asset_uuid As String, chr_id As Integer) As DataSet
-        Return Wrap(Jobs3Tables.Make("chr", "data_value", If(chr_id = 14, "2", "")))
+        Return Wrap(TextTables.Make("chr", "data_value", If(chr_id = 14, "2", "")))
     End Function
     Public Function getBelmeMexAssetParentsList(site As String, asset_uuid As String) As DataSet
         Return Wrap(Parents)
@@ -46,11 +46,11 @@ Public Class Jobs3Pdo
 End Class
 
 ''' <summary>The calling program's UI object, holding its active selection.</summary>
-Public Class Jobs3UI
+Public Class LookupCallerUI
     Public activeSelection As New selection.ActiveSelection
 End Class
 
-Public Class Jobs3Tables
+Public Class TextTables
     ''' <summary>A table of text columns; each row is given as "a|b|c", "~" standing for DBNull.</summary>
     Public Shared Function Make(name As String, columns As String, ParamArray rows As String()) As DataTable
         Dim t As New DataTable(name)
@@ -64,24 +64,24 @@ Public Class Jobs3Tables
     End Function
 End Class
 
-' Jobs 10, 11 and 13: dates for display, numeric and text helpers, and the asset and segment
+' Dates for display, numeric and text helpers, and the asset and segment
 ' lookups through a caller's pdo.
 Public Class HelperJobsTests
 
     Private Const AssetCols = "asset_UUID,asset_org_site,user_tag_ident,as_db_site,as_db_id,as_type_code,lc_aa_tmp_id,lc_aa_local_as,drive,circuit,lc_user_as_tag,lc_model_created,belmemex_as_type_id,belmemex_as_type_name,lc_health_level_id,belmemex_health_name,lc_color_code"
     Private Const ConnCols = "is_segment,asset_uuid,eam_sched_seg_belmemex_as_type_id,channel_belmemex_as_type_id,segment_drive_belmemex_as_type_id"
 
-    Private Shared Function NewPdo() As Jobs3Pdo
-        Return New Jobs3Pdo With {
-            .Assets = Jobs3Tables.Make("asset", AssetCols, "a1|S1|Pump 1|D|1|M|t|l|~|~|~|~|7|Motor|5|Alert|255,0,0", "a2|S1|Fan|D|2|M|t|l|1|C3|tag|1|7|Motor|0|x|1,2,3"),
-            .Models = Jobs3Tables.Make("query_md_by_asset", "model_id,model_db_id,model_db_site,as_db_site,as_db_id,as_type_code,user_tag_ident", "m1|1|D|D|1|M|Model 1"),
-            .Sites = Jobs3Tables.Make("site", "site_code,user_tag_ident", "S1|Plant"),
-            .Parents = Jobs3Tables.Make("segment", "segment_site,segment_uuid_path,segment_name_path,user_tag_ident,is_virtual", "S1|g1|Area|Area|0", "S1|g1\g2|Line|Line|0"),
-            .Connections = Jobs3Tables.Make("conn", ConnCols, "1|~|7|~|~"),
-            .AssetTypes = Jobs3Tables.Make("type", "id,name", "7|Motor", "8|Generator")}
+    Private Shared Function NewPdo() As LookupCallerPdo
+        Return New LookupCallerPdo With {
+            .Assets = TextTables.Make("asset", AssetCols, "a1|S1|Pump 1|D|1|M|t|l|~|~|~|~|7|Motor|5|Alert|255,0,0", "a2|S1|Fan|D|2|M|t|l|1|C3|tag|1|7|Motor|0|x|1,2,3"),
+            .Models = TextTables.Make("query_md_by_asset", "model_id,model_db_id,model_db_site,as_db_site,as_db_id,as_type_code,user_tag_ident", "m1|1|D|D|1|M|Model 1"),
+            .Sites = TextTables.Make("site", "site_code,user_tag_ident", "S1|Plant"),
+            .Parents = TextTables.Make("segment", "segment_site,segment_uuid_path,segment_name_path,user_tag_ident,is_virtual", "S1|g1|Area|Area|0", "S1|g1\g2|Line|Line|0"),
+            .Connections = TextTables.Make("conn", ConnCols, "1|~|7|~|~"),
+            .AssetTypes = TextTables.Make("type", "id,name", "7|Motor", "8|Generator")}
     End Function
 
-    ' Job 10: a stamp with a test type sorts by type within the second; a table's gmt columns get
+    ' A stamp with a test type sorts by type within the second; a table's gmt columns get
     ' local display columns; a time in a zone converts back to UTC.
     <Fact>
     Public Sub TestDatesConvertForDisplay()
@@ -90,9 +90,9 @@ Public Class HelperJobsTests
         Assert.Equal("2024-03-05T14:07:09.000000000", General.convertTestDateTimeStandardFormat("2024-03-05 14:07:09"))
 
         Dim ds As New DataSet
-        ds.Tables.Add(Jobs3Tables.Make("test", "test_date_GMT,name", "2024-03-05 14:07:09|a", "~|b", "n/a|c"))
-        ds.Tables.Add(Jobs3Tables.Make("note", "gmt_sent", "2024-12-31 23:30:00"))
-        Dim tz = TimeZoneInfo.CreateCustomTimeZone("Jobs3/Plus2", TimeSpan.FromHours(2), "Jobs3", "Jobs3")
+        ds.Tables.Add(TextTables.Make("test", "test_date_GMT,name", "2024-03-05 14:07:09|a", "~|b", "n/a|c"))
+        ds.Tables.Add(TextTables.Make("note", "gmt_sent", "2024-12-31 23:30:00"))
+        Dim tz = TimeZoneInfo.CreateCustomTimeZone("Test/Plus2", TimeSpan.FromHours(2), "Test", "Test")
         General.addDisplayTimes(ds, tz)
 
         Dim shown = ds.Tables("test").AsEnumerable().Select(Function(r) r("display_test_date_GMT")).ToArray()
@@ -111,14 +111,14 @@ Public Class HelperJobsTests
         Assert.Equal("soon", General.convertTestDateTimeStandardFormat("soon"))
     End Sub
 
-    ' Job 10: the chosen zone is written to the settings file as the one zone row, beside the
+    ' The chosen zone is written to the settings file as the one zone row, beside the
     ' caller's other tables.
     <Fact>
     Public Sub TimeZoneHelperWritesOneZoneRow()
         Dim ds As New DataSet("settings")
-        ds.Tables.Add(Jobs3Tables.Make("time_zone_selection", "id", "Old/One", "Old/Two"))
-        ds.Tables.Add(Jobs3Tables.Make("printer", "name", "P1"))
-        Dim tz = TimeZoneInfo.CreateCustomTimeZone("Jobs3/Plus0530", New TimeSpan(5, 30, 0), "Jobs3 India", "Jobs3 IST")
+        ds.Tables.Add(TextTables.Make("time_zone_selection", "id", "Old/One", "Old/Two"))
+        ds.Tables.Add(TextTables.Make("printer", "name", "P1"))
+        Dim tz = TimeZoneInfo.CreateCustomTimeZone("Test/Plus0530", New TimeSpan(5, 30, 0), "Test India", "Test IST")
         Dim file = Path.GetTempFileName()
         Try
             TimeZoneHelper.SaveTimeZoneInformation(ds, file, tz)
@@ -126,14 +126,14 @@ Public Class HelperJobsTests
             back.ReadXml(file)
             Dim rows = back.Tables("time_zone_selection").Rows
             Assert.Equal(1, rows.Count)
-            Assert.Equal({"Jobs3/Plus0530", "Jobs3 IST", "198000000000", "False"}, {rows(0)("id"), rows(0)("standard_name"), rows(0)("base_utc_offset"), rows(0)("supports_daylight_saving_time")})
+            Assert.Equal({"Test/Plus0530", "Test IST", "198000000000", "False"}, {rows(0)("id"), rows(0)("standard_name"), rows(0)("base_utc_offset"), rows(0)("supports_daylight_saving_time")})
             Assert.Equal("P1", back.Tables("printer").Rows(0)("name"))
         Finally
             IO.File.Delete(file)
         End Try
     End Sub
 
-    ' Job 11: a caller scales a picture, reads a nameplate and checks an address.
+    ' A caller scales a picture, reads a nameplate and checks an address.
     <Fact>
     Public Sub NumericAndTextHelpers()
         Dim ratio = General.getRatio(New Drawing.Size(400, 300), New Drawing.Size(200, 100))
@@ -185,7 +185,7 @@ Public Class HelperJobsTests
         Next
     End Sub
 
-    ' Job 13: health level, active selection and segment check, as a caller makes them.
+    ' Health level, active selection and segment check, as a caller makes them.
     <Fact>
     Public Sub AssetLookupsThroughCallerPdo()
         Dim pdo = NewPdo()
@@ -193,7 +193,7 @@ Public Class HelperJobsTests
         Assert.True(General.GetHealthLevel(pdo, "S1", "a1", level, name, rgb, color))
         Assert.Equal({"5", "Alert", "255,0,0", "255"}, {CStr(level), name, rgb, CStr(color)})
 
-        Dim ui As New Jobs3UI
+        Dim ui As New LookupCallerUI
         ui.activeSelection.setMultiSelectMode()
         Assert.True(General.setAssetActiveSelection(ui, pdo, "S1", "a1"))
         With ui.activeSelection
@@ -228,7 +228,7 @@ Public Class HelperJobsTests
     ' set allows any; two connections refuse.
     <Fact>
     Public Sub SegmentAllowsAssetTypeRules()
-        Dim check = Function(rows As String()) General.doesSegmentAllowAssetType(New Jobs3Pdo With {.Connections = Jobs3Tables.Make("c", ConnCols, rows)}, "g", "7")
+        Dim check = Function(rows As String()) General.doesSegmentAllowAssetType(New LookupCallerPdo With {.Connections = TextTables.Make("c", ConnCols, rows)}, "g", "7")
         Assert.True(check({"1|~|7|8|8"}))
         Assert.True(check({"1|~|~|| 7 "}))
         Assert.False(check({"1|~|~|8|7"}))
@@ -236,7 +236,7 @@ Public Class HelperJobsTests
         Assert.True(check({"1|~|~|~|~"}))
         Assert.True(check({}))
         Assert.False(check({"1|~|7|~|~", "1|~|7|~|~"}))
-        Assert.False(General.doesSegmentAllowAssetType(New Jobs3Pdo With {.Connections = Jobs3Tables.Make("c", "is_segment", "1")}, "g", "7"))
+        Assert.False(General.doesSegmentAllowAssetType(New LookupCallerPdo With {.Connections = TextTables.Make("c", "is_segment", "1")}, "g", "7"))
 
         Dim typeName As String = ""
         Assert.False(General.doesSegmentAllowAssetType(NewPdo(), "g", "8", Nothing, True, typeName))
@@ -247,7 +247,7 @@ Public Class HelperJobsTests
     <Fact>
     Public Sub TransferRefusesOccupiedSegment()
         Dim pdo = NewPdo()
-        pdo.Connections = Jobs3Tables.Make("c", ConnCols, "1|a9|7|~|~", "1|~|8|~|~")
+        pdo.Connections = TextTables.Make("c", ConnCols, "1|a9|7|~|~", "1|~|8|~|~")
         Dim message As String = ""
         Assert.False(General.canAssetBeTransferredToSegment(pdo, "g", "7", Nothing, True, message))
         Assert.NotEqual("", message)

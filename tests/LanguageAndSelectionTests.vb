@@ -1,4 +1,4 @@
-' Jobs 38 (active selection state, app-wide events) and 39 (translation and culture selection).
+' Active selection state and app-wide events; translation and culture selection.
 Public Class LanguageAndSelectionTests
 
     ' A caller's assembly with a satellite holding "<name>.Language" strings for one culture folder.
@@ -33,7 +33,6 @@ Public Class LanguageAndSelectionTests
         End Try
     End Sub
 
-    ' job 38
 
     ' Other tests may raise the same shared events meanwhile: only this test's id is recorded.
     Private ReadOnly id As String = Guid.NewGuid().ToString()
@@ -55,7 +54,7 @@ Public Class LanguageAndSelectionTests
     End Sub
 
     <Fact>
-    Public Sub Job38_SelectionStateAndAppWideEvents()
+    Public Sub SelectionStateAndAppWideEvents()
         Dim sel As New selection.ActiveSelection
         Assert.True(sel.isSingleSelectMode)
         sel.setMultiSelectMode()
@@ -80,7 +79,7 @@ Public Class LanguageAndSelectionTests
     End Sub
 
     <Fact>
-    Public Sub Job38_SecurityFlagsAndSubscriptionDays()
+    Public Sub SecurityFlagsAndSubscriptionDays()
         Dim sel As New selection.ActiveSelection
         Assert.ThrowsAny(Of Exception)(Function() sel.IsInternal)
         sel.AppSecurity.Tables.Add(KitTable("app_use", "internal,validation", {"2", "0"}))
@@ -97,10 +96,9 @@ Public Class LanguageAndSelectionTests
         Assert.Equal(New Integer() {0, -1, -30}, New Integer() {d, h, m})
     End Sub
 
-    ' job 39
 
     <Fact>
-    Public Sub Job39_LanguageFileRoundTripAndSatelliteTranslation()
+    Public Sub LanguageFileRoundTripAndSatelliteTranslation()
         Dim root As String = KitFolder()
         Directory.CreateDirectory(Path.Combine(root, "Req"))
         Dim caller As Reflection.Assembly = CallerWithSatellite(KitFolder(), "de-DE", "Motor Name", "Motorname")
@@ -126,7 +124,7 @@ Public Class LanguageAndSelectionTests
     End Sub
 
     <Fact>
-    Public Sub Job39_EnglishSkipsParentFolderIsFoundAndVersionsOnlyRise()
+    Public Sub EnglishSkipsParentFolderIsFoundAndVersionsOnlyRise()
         Dim caller As Reflection.Assembly = CallerWithSatellite(KitFolder(), "de", "Motor Name", "Motorname")
         ' A satellite in the neutral "de" folder serves de-AT.
         InCulture("de-AT", Sub() Assert.Equal("Motorname", MultiLang.TranslateFromAssembly("Motor Name", caller)))

@@ -1,4 +1,4 @@
-' Jobs 24 (password policy and expiry) and 26 (licence key-info view). Both keep refusing what they refuse.
+' Password policy and expiry, and the licence key-info view. Both keep refusing what they refuse.
 Public Class PolicyAndLicenceTests
 
     ' length 8, 1 special, 1 upper, 1 number, 2 letters, specials on, 30 days, alert 5 days before, 3 old passwords barred
@@ -10,9 +10,8 @@ Public Class PolicyAndLicenceTests
         Return KitDataSet(KitTable("db_info", "acm_data_value", {acm}))
     End Function
 
-    ' job 24
     <Fact>
-    Public Sub Job24_StoredPolicyChecksPasswordsAndExpiry()
+    Public Sub StoredPolicyChecksPasswordsAndExpiry()
         Dim req As passwordRequirements = New passwordRequirements().getPasswordRequirements(Nothing, DbInfo(Policy().generateDataset().GetXml()))
         Dim msg As String = Nothing
         Assert.True(req.doesPasswordFitRequirements("Abc1!defg", msg))
@@ -30,7 +29,7 @@ Public Class PolicyAndLicenceTests
     End Sub
 
     <Fact>
-    Public Sub Job24_OldPasswordsBarredCharactersLengthCapAndNoExpiry()
+    Public Sub OldPasswordsBarredCharactersLengthCapAndNoExpiry()
         Dim req As passwordRequirements = Policy()
         Dim pdo As New FakePasswordPdo With {.History = {"Abc1!new3", "Abc1!new2", "Abc1!new1", "Abc1!old0"}}
         Dim msg As String = Nothing
@@ -51,7 +50,7 @@ Public Class PolicyAndLicenceTests
     End Sub
 
     <Fact>
-    Public Sub Job24_UnreadablePoliciesFallBackToDefaults()
+    Public Sub UnreadablePoliciesFallBackToDefaults()
         ' No policy columns: the built-in defaults, with twelve old passwords barred.
         Dim fallback As New passwordRequirements(New DataSet)
         Assert.Equal(New Integer() {5, 12, 5}, {fallback.minimum_length, fallback.number_of_old_passwords_that_cannot_be_used, fallback.number_days_alert_user_of_expiration})
@@ -61,7 +60,6 @@ Public Class PolicyAndLicenceTests
         Assert.Equal(8, New passwordRequirements().getPasswordRequirements(pdo, Nothing).minimum_length)
     End Sub
 
-    ' job 26
     Private Shared Function KeyInfo() As DataSet
         Return KitDataSet(KitTable("enterprise_info", "id", {"ENT-7"}), KitTable("app_use", "validation,internal", {"False", "0"}),
                        KitTable("appmode", "mode", {"5"}, {"4"}), KitTable("appmodename", "name", {"Server"}),
@@ -72,7 +70,7 @@ Public Class PolicyAndLicenceTests
     End Function
 
     <Fact>
-    Public Sub Job26_KeyInfoViewAndLockouts()
+    Public Sub KeyInfoViewAndLockouts()
         Dim lic As New Licensing(KeyInfo())
         Assert.Equal(New Object() {"ENT-7", AppMode.Server, "Server", 1234, "Plant A", 77},
                      New Object() {lic.EnterpriseID, lic.AppMode, lic.AppModeName, lic.SerialNumber, lic.LicensedToName, lic.Z8Number})
@@ -87,7 +85,7 @@ Public Class PolicyAndLicenceTests
     End Sub
 
     <Fact>
-    Public Sub Job26_SeriesRulesQuotedNamesAndMissingTables()
+    Public Sub SeriesRulesQuotedNamesAndMissingTables()
         Dim ds As DataSet = KeyInfo()
         Dim lic As New Licensing(ds)
         Assert.True(lic.checkLockoutComponent("O'Brien's tool"))

@@ -1,4 +1,4 @@
-' Jobs 36 and 10: the agent preferences dataset and the time-zone selection stored in it.
+' The agent preferences dataset and the time-zone selection stored in it.
 Public Class PreferencesTests
 
     Public Class CallerUI

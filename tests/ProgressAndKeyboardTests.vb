@@ -1,5 +1,5 @@
 ''' <summary>
-''' On-screen keyboard and progress dialog (jobs 43 and 44) under Xvfb. All forms are made and
+''' On-screen keyboard and progress dialog under Xvfb. All forms are made and
 ''' shown on the tests' shared UI thread (UiThread); every modal dialog is closed by a timer.
 ''' </summary>
 Public Class ProgressAndKeyboardTests

@@ -1,7 +1,7 @@
 Imports belmemex.util.authorization
 Imports belmemex.util.selection
 
-' Job 25: the rights set for a site, built through the caller's pdo, and the rights check.
+' The rights set for a site, built through the caller's pdo, and the rights check.
 Public Class RightsTests
 
     ' The caller's data-access object: serves its tables as DataSets, the way the library reads them.

@@ -1,5 +1,5 @@
-' Jobs 19 (AES text encryption), 20 (payload encode/compress), 22 (password hashing and time-based
-' login tokens) and 23 (TOTP time keys), called as a caller calls them.
+' AES text encryption, payload encode/compress, password hashing and time-based login tokens,
+' and TOTP time keys, called as a caller calls them.
 Public Class SecurityTests
 
     <Fact>

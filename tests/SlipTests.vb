@@ -30,7 +30,7 @@ Public Class SlipTests
         Return dt
     End Function
 
-    ' Job 4: the merge takes rows newer than the target's newest stamp.
+    ' The merge takes rows newer than the target's newest stamp.
     <Fact>
     Public Sub MergeCopiesSourceRowsNewerThanTarget()
         Dim cols = {"id", "name", General.LAST_UPDATED_COLUMN}
@@ -48,7 +48,7 @@ Public Class SlipTests
         Assert.Equal("new", rows(0)("name"))
     End Sub
 
-    ' Job 11: the postal and telephone patterns build and match.
+    ' The postal and telephone patterns build and match.
     <Fact>
     Public Sub PostalAndPhonePatternsMatch()
         Assert.True(StringUtil.testexpression_noOptions("12345-6789", StringUtil.RegEx_ZipCode))
@@ -59,14 +59,14 @@ Public Class SlipTests
         Assert.False(StringUtil.testexpression_noOptions("call me", StringUtil.RegEx_TelephoneNumber))
     End Sub
 
-    ' Job 11: a negative minimum length means no minimum.
+    ' A negative minimum length means no minimum.
     <Fact>
     Public Sub NoSpecialCharsTakesNegativeMinimum()
         Dim reason As String() = Nothing
         Assert.True(StringUtil.text_NoSpecialChars("abc", -1, 0, reason))
     End Sub
 
-    ' Job 13: the segment path is built from the pdo's segment rows, virtual ones left out.
+    ' The segment path is built from the pdo's segment rows, virtual ones left out.
     <Fact>
     Public Sub DisplayPathForSegmentWalksSegmentRows()
         Dim pdo As New SlipFakePdo
@@ -85,7 +85,7 @@ Public Class SlipTests
         Assert.Equal("Line", parent)
     End Sub
 
-    ' Job 14: a model without user alarms gets the template's alarm value.
+    ' A model without user alarms gets the template's alarm value.
     <Fact>
     Public Sub NewModelAlarmSetsTemplateValue()
         Dim template As New DataSet("AlarmTemplate")
@@ -114,7 +114,7 @@ Public Class SlipTests
         End Try
     End Sub
 
-    ' Job 15: the path runs from the site down to the asset's segment, whole; a failed lookup
+    ' The path runs from the site down to the asset's segment, whole; a failed lookup
     ' answers the text "Nothing", not a Boolean.
     <Fact>
     Public Sub AssetPathFinderAnswersThePathOrTextOnFailure()
@@ -129,7 +129,7 @@ Public Class SlipTests
         Assert.Equal(Of Object)("Nothing", result)
     End Sub
 
-    ' Job 22: hash settings derived from a GUID are reported as found and hash a password.
+    ' Hash settings derived from a GUID are reported as found and hash a password.
     <Fact>
     Public Sub HashVariablesFromGuidHashPassword()
         Dim salt_index, iterations, key_bytes As Integer
@@ -139,7 +139,7 @@ Public Class SlipTests
         Assert.True(intetgratedHash.verifypassword("s3cret", hash, salt, iterations, key_bytes))
     End Sub
 
-    ' Job 33: DisplayArray writes the joined items to the debug output.
+    ' DisplayArray writes the joined items to the debug output.
     <Fact>
     Public Sub DisplayArrayWritesItems()
         Dim sw As New StringWriter
@@ -154,7 +154,7 @@ Public Class SlipTests
         Assert.Contains("slip-a, 42", sw.ToString)
     End Sub
 
-    ' Job 40: the invariant percent sign is stripped when the thread culture writes it otherwise.
+    ' The invariant percent sign is stripped when the thread culture writes it otherwise.
     <Fact>
     Public Sub ParseNumberStripsInvariantPercent()
         Dim saved = Threading.Thread.CurrentThread.CurrentCulture

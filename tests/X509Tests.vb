@@ -1,4 +1,4 @@
-' Job 21 (X.509: encrypt, decrypt, sign and validate XML, secure a SOAP message) with self-made
+' X.509: encrypt, decrypt, sign and validate XML, and secure a SOAP message, with self-made
 ' certificates that the fixture puts into the current user's "My" store and takes out again.
 
 ''' <summary>Two self-signed certificates in the current user's store: a client one with its private
