@@ -139,7 +139,7 @@ Partial Public Class General
     Private Shared Function GetSubFolderStart(ByVal folder_name As String) As Double
         Dim marker As Integer = folder_name.LastIndexOf("Sub Folder ")
         If marker < 0 Then Return 0
-        Return Val(folder_name.Substring(marker + 11).Split(" "c)(0))
+        Return Val(folder_name.Substring(marker + "Sub Folder ".Length).Split(" "c)(0))
     End Function
 
     Public Shared Function GetAssetParentDisplayPath(ByRef Pdo As Object, ByVal asset_UUID As String, ByVal asset_org_site As String, Optional ByRef parent_name As String = "") As String
