@@ -254,9 +254,9 @@ Public Class AES_Encryption
 
                 AES.Padding = PaddingMode.PKCS7
                 AES.Mode = Security.Cryptography.CipherMode.CBC
-                Using DESEncrypter As ICryptoTransform = AES.CreateEncryptor(AES.Key, AES.IV)
-                    Dim password_bytes() As Byte = Encoding.UTF8.GetBytes(text_to_encrypt)
-                    Dim encrypted_byte() As Byte = DESEncrypter.TransformFinalBlock(password_bytes, 0, password_bytes.Length)
+                Using encryptor As ICryptoTransform = AES.CreateEncryptor(AES.Key, AES.IV)
+                    Dim text_bytes() As Byte = Encoding.UTF8.GetBytes(text_to_encrypt)
+                    Dim encrypted_byte() As Byte = encryptor.TransformFinalBlock(text_bytes, 0, text_bytes.Length)
                     Dim encrypted_output_string As String = Convert.ToBase64String(encrypted_byte)
                     encrypted = encrypted_output_string
                 End Using
@@ -371,10 +371,10 @@ Public Class AES_Encryption
 
                 AES.Padding = PaddingMode.PKCS7
                 AES.Mode = Security.Cryptography.CipherMode.CBC
-                Using DESDecrypter As ICryptoTransform = AES.CreateDecryptor(AES.Key, AES.IV)
-                    Dim staff_encrypted_bytes_array() As Byte = Convert.FromBase64String(encrypted_text)
+                Using decryptor As ICryptoTransform = AES.CreateDecryptor(AES.Key, AES.IV)
+                    Dim encrypted_bytes_array() As Byte = Convert.FromBase64String(encrypted_text)
 
-                    Dim decrypted_bytes_array() As Byte = DESDecrypter.TransformFinalBlock(staff_encrypted_bytes_array, 0, staff_encrypted_bytes_array.Length)
+                    Dim decrypted_bytes_array() As Byte = decryptor.TransformFinalBlock(encrypted_bytes_array, 0, encrypted_bytes_array.Length)
 
                     Dim the_converted_string As String = Encoding.UTF8.GetString(decrypted_bytes_array)
                     decrypted_data = the_converted_string

@@ -428,7 +428,7 @@ Public Class clsISOAP
     ''' </summary>
     Private Function getResponseXML(ByVal x_parameter_xml_base_64 As String, Optional ByVal is_compressed As Boolean = False) As XmlDocument
         Dim resp_string() As Byte
-        Dim myaa As New System.Text.ASCIIEncoding()
+        Dim ascii As New System.Text.ASCIIEncoding()
         Dim response_xml_doc As New XmlDocument
         Dim resp_string_str As String = ""
         Dim decrypted_resp_string As String = ""
@@ -440,7 +440,7 @@ Public Class clsISOAP
         End If
 
         ' ASCII decoding requires a 7-bit payload; any byte above 127 becomes "?".
-        resp_string_str = myaa.GetString(resp_string)
+        resp_string_str = ascii.GetString(resp_string)
         decrypted_resp_string = decodeWithAES(resp_string_str, _AESKey)
         ' Setting InnerXml throws XmlException if the decoded text is not well-formed.
         response_xml_doc.InnerXml = decrypted_resp_string
@@ -454,12 +454,12 @@ Public Class clsISOAP
     ''' ASCII encoding, so both branches start from the same text.
     ''' </summary>
     Private Function getxParameterXMLB64(ByVal xml_document As XmlDocument, Optional ByVal is_compressed As Boolean = False) As String
-        Dim myaa As New System.Text.ASCIIEncoding()
+        Dim ascii As New System.Text.ASCIIEncoding()
         Dim bytes_xParameterXML() As Byte
         Dim xParameterXMLB64 As String
 
         If is_compressed = False Then
-            bytes_xParameterXML = myaa.GetBytes(xml_document.InnerXml)
+            bytes_xParameterXML = ascii.GetBytes(xml_document.InnerXml)
         Else
             bytes_xParameterXML = Compress(xml_document.InnerXml)
         End If
@@ -470,12 +470,12 @@ Public Class clsISOAP
     End Function
 
     Private Function getxParameterXMLB64(ByVal x_parameter_xml_string As String, Optional ByVal is_compressed As Boolean = False) As String
-        Dim myaa As New System.Text.ASCIIEncoding()
+        Dim ascii As New System.Text.ASCIIEncoding()
         Dim bytes_xParameterXML() As Byte
         Dim xParameterXMLB64 As String
 
         If is_compressed = False Then
-            bytes_xParameterXML = myaa.GetBytes(x_parameter_xml_string)
+            bytes_xParameterXML = ascii.GetBytes(x_parameter_xml_string)
         Else
             bytes_xParameterXML = Compress(x_parameter_xml_string)
         End If
@@ -493,8 +493,8 @@ Public Class clsISOAP
     ''' </summary>
     Public Function Compress(ByVal input_string As String) As Byte()
         ' Transform string into byte[]  
-        Dim myaa As New System.Text.ASCIIEncoding()
-        Dim inputByteArray() As Byte = myaa.GetBytes(input_string)
+        Dim ascii As New System.Text.ASCIIEncoding()
+        Dim inputByteArray() As Byte = ascii.GetBytes(input_string)
 
         ' Prepare for compression  
         Dim ms As New IO.MemoryStream()
