@@ -108,6 +108,8 @@ Public Class LanguageAndSelectionTests
                 Assert.True(cs.AddAvailableLanguages(New Globalization.CultureInfo("de-DE"), 2.5F))
                 cs.SetSelectedCulture(New Globalization.CultureInfo("de-DE"))
                 Assert.True(cs.SaveLanguageFile(root))
+                ' Saving again replaces the file written first.
+                Assert.True(cs.SaveLanguageFile(root))
                 MultiLang.LoadLanguageFile(root)
                 Assert.Equal("de-DE", MultiLang.SelectedCulture.Name)
                 Assert.Equal(2.5F, MultiLang.AvailableCultures(New Globalization.CultureInfo("de-DE")))
