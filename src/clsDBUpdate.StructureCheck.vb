@@ -222,7 +222,6 @@ Partial Public Class clsDBUpdate
 		Dim active_db_struct_version As Integer 'Dealing with Structure
 
 		Dim localSRV As New SQLSMO_Interface
-		Dim srv_open As Boolean = False
 		Try
 			changes_made_to_db_info = False
 
@@ -283,7 +282,6 @@ Partial Public Class clsDBUpdate
 				Dim checkmaine_required_edit As Boolean
 
 				localSRV.initialize(Me._connectToken, False, "-1")
-				srv_open = True
 
 				Dim database_name As String = Me._connectToken.Database
 
@@ -318,7 +316,6 @@ Partial Public Class clsDBUpdate
 				'''For every update missed, there is an update
 				result = updateDBStructure(localSRV, application_mode, db_info_dataset,
 									changes_made_to_db_info, update_to_1004, active_db_version, status_label, current_structure_label)
-				srv_open = False
 				localSRV.closeConnection()
 			End If
 
@@ -329,9 +326,8 @@ Partial Public Class clsDBUpdate
 
 			result = -1
 
-			If srv_open Then
-				localSRV.closeConnection()
-			End If
+			' closeConnection does nothing when the connection was never opened or is closed.
+			localSRV.closeConnection()
 
 		End Try
 

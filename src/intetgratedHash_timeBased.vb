@@ -68,7 +68,6 @@ Public Class intetgratedHash_timeBased
                 Exit Try
             End Using
         Catch ex As Exception
-            returnString = ""
             Throw
         End Try
         Return returnString
