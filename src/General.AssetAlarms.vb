@@ -41,6 +41,8 @@ Partial Public Class General
                     ' handled before the loop test runs.
                     Do Until place_holder_updown = 1
                         parentArray = site_segment_children_dataset.Tables("segment_children").Select("child_segment_uuid = '" & uuid_grabber & "'")
+                        ' With no parent row left, the walk has reached the top of the site.
+                        If parentArray.Length = 0 Then Exit Do
 
                         For Each parent In parentArray
                             Select Case object_type_to_return.ToLower
@@ -64,6 +66,8 @@ Partial Public Class General
                                     rowSegInfo("segment_uuid") = parent("segment_uuid")
                                     rowSegInfo("user_tag_ident") = parent("user_tag_ident")
                                     dsReturn.Tables("segment_info").Rows.Add(rowSegInfo)
+                                Case Else
+                                    Exit Do
                             End Select
                         Next
                     Loop

@@ -124,6 +124,10 @@ Public Class SlipTests
         Dim assets As New DataSet
         assets.Tables.Add(NewTable("as_and_sg_child", {"child_id", "parent_uuid"}, New Object() {"asset-1", "L"}))
         Assert.Equal(Of Object)(Path.Combine("North Works", "Plant", "Area", "Line"), General.findassetpathfrom("asset-1", "North Works", segments, assets, "string"))
+        ' With no virtual ancestor the walk ends at the top segment; an unknown type gives Nothing.
+        segments.Tables(0).Rows(2)("is_virtual") = 0
+        Assert.Equal(Of Object)(Path.Combine("North Works", "Plant", "Area", "Line"), General.findassetpathfrom("asset-1", "North Works", segments, assets, "string"))
+        Assert.Null(General.findassetpathfrom("asset-1", "North Works", segments, assets, "list"))
 
         Dim result = General.findassetpathfrom("asset-1", "Plant", New DataSet, New DataSet, "string")
         Assert.Equal(Of Object)("Nothing", result)
