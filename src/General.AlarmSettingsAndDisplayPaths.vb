@@ -63,7 +63,7 @@ Partial Public Class General
                     Dim as_settings_dataset As DataSet = GetInnerDataSet(dr, "data_value")
 
                     'fill in the inner dataset with the current AA if this asset doesn't know
-                    If as_settings_dataset.Tables(0) Is Nothing Then
+                    If as_settings_dataset.Tables.Count = 0 Then
                         as_settings_dataset = BelmemexDataset.GetAssetInnerAADataset()
                     End If
 

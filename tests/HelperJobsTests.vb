@@ -3,7 +3,7 @@
 ''' it answers from tables the test fills in.
 ''' </summary>
 Public Class LookupCallerPdo
-    Public Assets, Models, Connections, AssetTypes, Sites, Parents As DataTable
+    Public Assets, Models, Connections, AssetTypes, Sites, Parents, AssetAA As DataTable
     Public Drives As New DataTable("drive")
 
     Private Shared Function Wrap(t As DataTable, Optional filter As String = "") As DataSet
@@ -42,6 +42,9 @@ Public Class LookupCallerPdo
     End Function
     Public Function getBelmeMexAssetTypesInfo(type_id As String) As DataSet
         Return Wrap(AssetTypes, "id='" & type_id & "'")
+    End Function
+    Public Function getAssetAA(assets As DataSet) As DataSet
+        Return Wrap(AssetAA)
     End Function
 End Class
 
@@ -205,6 +208,18 @@ Public Class HelperJobsTests
 
         Assert.True(General.doesSegmentAllowAssetType(pdo, "g2", "7"))
         Assert.False(General.doesSegmentAllowAssetType(pdo, "g2", "8"))
+
+        ' Locally set assets give their stored settings; one whose settings hold no table gets the
+        ' empty default and the others still come back.
+        pdo.AssetAA = New DataTable("asset")
+        pdo.AssetAA.Columns.Add("asset_org_site") : pdo.AssetAA.Columns.Add("asset_UUID")
+        pdo.AssetAA.Columns.Add("data_value", GetType(Byte()))
+        pdo.AssetAA.Rows.Add("S1", "a1", Text.Encoding.ASCII.GetBytes("<data_info />"))
+        pdo.AssetAA.Rows.Add("S1", "a2", Text.Encoding.ASCII.GetBytes("<data_info><Asset_AA_Mlocs><belmemex_mloc_id>m1</belmemex_mloc_id></Asset_AA_Mlocs></data_info>"))
+        Dim assets As New DataSet
+        assets.Tables.Add(TextTables.Make("item", "lc_aa_local_as,asset_org_site,asset_UUID,lc_aa_tmp_id", "1|S1|a1|t1", "1|S1|a2|t1"))
+        Dim row As DataRow = Assert.Single(General.GetAASettingsDataSet(pdo, assets).Tables("asset_aa_mlocs").Rows.Cast(Of DataRow))
+        Assert.Equal({"m1", "a2"}, {row("belmemex_mloc_id"), row("asset_UUID")})
     End Sub
 
     ' An asset's optional fields, an unassigned health level and a model matched twice; a health
