@@ -555,14 +555,13 @@ Public Class MultiLang
           Threading.Thread.CurrentThread.CurrentCulture =
             specific_culture
 
-          ' Other threads get the stored selection, not specific_culture, so they keep that
-          ' culture's own number and date formats. The stored selection is only updated after this
-          ' block.
+          ' Other threads get the new culture, not specific_culture, so they keep that
+          ' culture's own number and date formats.
           System.Globalization.CultureInfo.DefaultThreadCurrentCulture =
-            MultiLang.SelectedCulture
+            culture
 
           System.Globalization.CultureInfo.DefaultThreadCurrentUICulture =
-            MultiLang.SelectedCulture
+            culture
 
         Else
           Debug.WriteLine("Skipped setting the culture because it is equal to neutral culture")
@@ -702,9 +701,9 @@ Public Class MultiLang
     Dim number_two_string As String = number_two_double.ToString(decMask)
 
     '************************************************************
-    ' Compare the string results.
+    ' Compare the string results as numbers.
     '************************************************************
-    Return String.Compare(number_one_string, number_two_string)
+    Return Double.Parse(number_one_string).CompareTo(Double.Parse(number_two_string))
 
   End Function
 #End Region

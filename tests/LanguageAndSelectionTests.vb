@@ -125,6 +125,39 @@ Public Class LanguageAndSelectionTests
             End Sub)
     End Sub
 
+    ' The chosen culture becomes the one new threads start with. The choice is saved in the
+    ' application's Req folder, made here for the test host and removed after.
+    <Fact>
+    Public Sub ChosenCultureIsTheDefaultForNewThreads()
+        Dim req As String = Path.Combine(Windows.Forms.Application.StartupPath, "Req")
+        Dim madeReq As Boolean = Not Directory.Exists(req)
+        Directory.CreateDirectory(req)
+        Dim savedUI As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+        Dim savedDefault As Globalization.CultureInfo = Globalization.CultureInfo.DefaultThreadCurrentCulture
+        Dim savedDefaultUI As Globalization.CultureInfo = Globalization.CultureInfo.DefaultThreadCurrentUICulture
+        InCulture("en-US",
+            Sub()
+                Try
+                    MultiLang.initApplicationLanguage(New Globalization.CultureInfo("en-GB"))
+                    Assert.Equal("en-GB", Globalization.CultureInfo.DefaultThreadCurrentUICulture.Name)
+                    Assert.Equal("en-GB", Globalization.CultureInfo.DefaultThreadCurrentCulture.Name)
+                Finally
+                    Globalization.CultureInfo.DefaultThreadCurrentCulture = savedDefault
+                    Globalization.CultureInfo.DefaultThreadCurrentUICulture = savedDefaultUI
+                    Threading.Thread.CurrentThread.CurrentUICulture = savedUI
+                    If madeReq Then Directory.Delete(req, True)
+                End Try
+            End Sub)
+    End Sub
+
+    ' Number strings compare by their value, cut to the given decimals.
+    <Fact>
+    Public Sub NumberStringsCompareByValue()
+        Assert.Equal(1, MultiLang.CompareNumberString("10", "9", 0))
+        Assert.Equal(-1, MultiLang.CompareNumberString("-2", "1", 0))
+        Assert.Equal(0, MultiLang.CompareNumberString("1.239", "1.231", 2))
+    End Sub
+
     <Fact>
     Public Sub EnglishSkipsParentFolderIsFoundAndVersionsOnlyRise()
         Dim caller As Reflection.Assembly = CallerWithSatellite(KitFolder(), "de", "Motor Name", "Motorname")
