@@ -1301,13 +1301,13 @@ Public Class Spreads
                 spread_width = 5 + MeasureDisplayStringWidth(parent_graphics, np_spread_sheet.Cells(CType(hd_row_index, Integer), 0).Text, hdr_font).Width
             End If
 
-            ' The test compares the heading with the first two columns only. The difference is
-            ' then taken from all three, and half of it is added to each.
-            If np_default_widths(0) + np_default_widths(1) < spread_width Then
+            ' When the heading is wider than the three columns together, a third of the shortfall
+            ' is added to each.
+            If np_default_widths(0) + np_default_widths(1) + np_default_widths(2) < spread_width Then
                 Dim scaling_factor As Integer = spread_width - (np_default_widths(0) + np_default_widths(1) + np_default_widths(2))
-                np_default_widths(0) += scaling_factor / 2
-                np_default_widths(1) += scaling_factor / 2
-                np_default_widths(2) += scaling_factor / 2
+                np_default_widths(0) += scaling_factor / 3
+                np_default_widths(1) += scaling_factor / 3
+                np_default_widths(2) += scaling_factor / 3
             End If
 
             np_spread_sheet.Columns(0).Width = CType(np_default_widths(0), Single)

@@ -71,6 +71,38 @@ Public Class SpreadsTests
         End Sub)
     End Sub
 
+    ' A heading between the width of the first two columns and of all three leaves the columns
+    ' as they are; a heading wider than all three shares the difference among them.
+    <Fact>
+    Public Sub NamePlatePanelColumnsFitTheHeading()
+        UiThread.Run(Sub()
+            Dim ui As New GridUI
+            ui.ProcessLayer.Assets = New DataSet
+            ui.ProcessLayer.Assets.Tables.Add(TextTables.Make("asset", "belmemex_as_type_id", "1"))
+            Dim data As New DataSet
+            data.Tables.Add(TextTables.Make("q_belmemex_as_sum", "asset_org_site,asset_UUID,ordering_seq,belmemex_point_name,data_value,decimal_point,belmemex_eu_name_abbr",
+                                            "S1|U1|1|Rated speed|1780|~|rpm"))
+            Dim widthsUnder = Function(heading As String) As Single()
+                                  Dim sheet = CType(Spreads.CreateNamePlatePanelChangeTextColor(ui, data, True, True, True, heading).Controls(0), FarPoint.Win.Spread.FpSpread).ActiveSheet
+                                  Return {sheet.Columns(0).Width, sheet.Columns(1).Width, sheet.Columns(2).Width}
+                              End Function
+            Dim plain = widthsUnder("x")
+            Dim grid As New FarPoint.Win.Spread.FpSpread
+            Dim headingWidth = Function(heading As String) 5 + General.MeasureDisplayStringWidth(grid.CreateGraphics, heading, New Drawing.Font(grid.Font, Drawing.FontStyle.Bold)).Width
+            Dim between As String = "W"
+            Do Until headingWidth(between) > plain(0) + plain(1)
+                between &= "W"
+            Loop
+            Assert.True(headingWidth(between) < plain.Sum)
+            Assert.Equal(plain, widthsUnder(between))
+
+            Dim wide As New String("W"c, between.Length * 3)
+            Dim widened = widthsUnder(wide)
+            Assert.InRange(widened.Sum, headingWidth(wide) - 2, headingWidth(wide) + 2)
+            Assert.All(Enumerable.Range(0, 3), Sub(i) Assert.True(widened(i) > plain(i)))
+        End Sub)
+    End Sub
+
     <Fact>
     Public Sub TestSetupPanelShowsTheCallersSetupOrSaysThereIsNone()
         UiThread.Run(Sub()
@@ -212,6 +244,7 @@ End Class
 
 Public Class GridProcessLayer
     Public Summary As Object
+    Public Assets As DataSet
     Public Asked As String
     Public AssetNameplateSummary, AssetTestSetupSummary As Object
     Public ReadOnly Property AssetNP As Object
@@ -227,6 +260,9 @@ Public Class GridProcessLayer
     Public Function getAssetNPSummary(oid As String, uuid As String) As Object
         Asked = oid & "/" & uuid
         Return Summary
+    End Function
+    Public Function getAssetsList(site As String, uuid As String) As Object
+        Return Assets
     End Function
     Public Function getAssetTSSSummary(oid As String, uuid As String) As Object
         Asked = oid & "/" & uuid
