@@ -139,12 +139,12 @@ Public Class BelmemexTimeZoneInformation
     End Function
 
     ''' <summary>
-    ''' When UseLocal is True, tzName is ignored and _selectedTimeZone is used instead.
-    ''' ConvertTimeFromUtc throws if that zone has not been set or loaded yet.
+    ''' When UseLocal is True, tzName is ignored and CurrentTimeZone is used instead, which loads
+    ''' the saved zone from the preferences if none has been set or loaded yet.
     ''' </summary>
     Public Shared Function convertDateTime(ByVal UseLocal As Boolean, tzName As Object, ByVal GMT_DT As DateTime) As DateTime
         If UseLocal = True Then
-            Return TimeZoneInfo.ConvertTimeFromUtc(DateTime.Parse(General.convertTestDateTime(GMT_DT, 0)), _selectedTimeZone)
+            Return TimeZoneInfo.ConvertTimeFromUtc(DateTime.Parse(General.convertTestDateTime(GMT_DT, 0)), CurrentTimeZone)
         End If
         Return TimeZoneInfo.ConvertTimeFromUtc(DateTime.Parse(General.convertTestDateTime(GMT_DT, 0)), TimeZoneInfo.FindSystemTimeZoneById(tzName))
     End Function
@@ -204,12 +204,12 @@ Public Class BelmemexTimeZoneInformation
 
     Public Function ToUtc(ByVal dateTime As Date) As Date
         ' Throws ArgumentException if dateTime.Kind is Utc or Local and does not match
-        ' _selectedTimeZone.
-        Return TimeZoneInfo.ConvertTimeToUtc(dateTime, _selectedTimeZone)
+        ' CurrentTimeZone.
+        Return TimeZoneInfo.ConvertTimeToUtc(dateTime, CurrentTimeZone)
     End Function
 
     Public Function FromUtc(ByVal dateTime As Date) As Date
-        Return TimeZoneInfo.ConvertTimeFromUtc(dateTime, _selectedTimeZone)
+        Return TimeZoneInfo.ConvertTimeFromUtc(dateTime, CurrentTimeZone)
     End Function
 
     Public Shared Function GetSystemTimeZones() As ReadOnlyCollection(Of TimeZoneInfo)

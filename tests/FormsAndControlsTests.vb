@@ -1,6 +1,8 @@
 ' Base form and controller, health level control and its dialog, the last-test controls and the
 ' resolution formatter, joined to a caller's UI object and pdo. Runs under Xvfb on the tests'
 ' shared UI thread; every modal window is closed from a timer.
+' Shares the time-zone settings' shared state, so runs apart from the other class that does.
+<Collection("Shared time zone")>
 Public Class FormsAndControlsTests
 
     Private Shared Function NewCaller(ByRef ui As FormsCallerUI, ByRef pdo As FormsCallerPdo, Optional ByVal asset_uuid As String = Nothing) As ReferenceObjects

@@ -1,4 +1,6 @@
 ' The agent preferences dataset and the time-zone selection stored in it.
+' Shares the time-zone settings' shared state, so runs apart from the other class that does.
+<Collection("Shared time zone")>
 Public Class PreferencesTests
 
     Public Class CallerUI
@@ -45,6 +47,11 @@ Public Class PreferencesTests
         Assert.Equal(1, ui.AgentPreferences.TimezoneSelection.Count)
         Assert.Equal("America/New_York", ui.AgentPreferences.TimezoneSelection(0).Id)
         Assert.Equal("America/New_York", TimeZoneHelper.GetSelectedTimeZone(ui).Id)
+
+        ' With no zone chosen yet, a conversion to the local setting uses the saved zone.
+        BelmemexTimeZoneInformation.Init(ui)
+        BelmemexTimeZoneInformation.SelectedTimeZone = Nothing
+        Assert.Equal(#1/15/2024 7:00:00 AM#, BelmemexTimeZoneInformation.convertDateTime(True, Nothing, #1/15/2024 12:00:00 PM#))
     End Sub
 
 End Class
