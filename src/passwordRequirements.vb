@@ -272,7 +272,7 @@ Public Class passwordRequirements
             End If
 
         End If
-        If Me._minimumSpecialCharacters > 0 Then
+        If Me._minimumSpecialCharacters > 0 OrElse Not Me._enableSpecialCharacters Then
             count = 0
             For Each ch As Char In password_to_validate
                 Select Case AscW(ch)
@@ -280,7 +280,12 @@ Public Class passwordRequirements
                         count = count + 1
                 End Select
             Next
-            If count < Me._minimumSpecialCharacters Then
+            If Not Me._enableSpecialCharacters Then
+                If count > 0 Then
+                    return_value = False
+                    return_string = return_string & MultiLang.Translate(" - CANNOT contain special characters") & Environment.NewLine
+                End If
+            ElseIf count < Me._minimumSpecialCharacters Then
                 return_value = False
                 return_string = return_string & MultiLang.TranslateFormat(" - Minimum special character(s) of {0} not met", Me._minimumSpecialCharacters) & Environment.NewLine
             End If

@@ -42,6 +42,12 @@ Public Class PolicyAndLicenceTests
         Assert.Contains("Password cannot contain: (Spaces) , ", msg)
         Assert.False(req.doesPasswordFitRequirements("Abc1!" & New String("x"c, 16), msg))
         Assert.Contains("Password cannot be more than 20 characters", msg)
+        ' Special characters off: a password holding one is refused, as the list says.
+        Dim noSpecials As New passwordRequirements(5, 0, 0, 0, 0, False, 0, False, 0, 0)
+        Assert.False(noSpecials.doesPasswordFitRequirements("Abc1!fg", msg))
+        Assert.Contains("CANNOT contain special characters", noSpecials.getPasswordReqList())
+        Assert.Contains("CANNOT contain special characters", msg)
+        Assert.True(noSpecials.doesPasswordFitRequirements("Abc1fg", msg))
         ' Expiry off: never expired, days answer -100.
         Dim noExpiry As New passwordRequirements(5, 0, 0, 0, 0, True, 0, False, 0, 0)
         Assert.False(noExpiry.isPasswordExpirationSet())
