@@ -364,14 +364,12 @@ Partial Public Class clsDBUpdate
 
             command.ExecuteNonQuery()
 
-            ' Any error is swallowed, so the caller gets no signal when the version is not
-            ' written.
             lc_transaction.Commit()
 
             sqlConnection1.Close()
 
         Catch ex As Exception
-
+            Throw
         Finally
             ' Closing the connection also rolls back any transaction left uncommitted.
             If sqlConnection1 IsNot Nothing Then sqlConnection1.Close()

@@ -449,8 +449,8 @@ EndOfFunction:
     ''' <summary>
     ''' This runs every script in the first special-case table whose name part after the first dot
     ''' equals intended_update_version. A missing file does nothing. A failing script stops the rest
-    ''' of that table. The error is logged with its zero-based row index and not rethrown, so the
-    ''' caller still records the version as applied.
+    ''' of that table. The error is logged with its zero-based row index and rethrown, so the caller
+    ''' does not record the version as applied.
     ''' </summary>
     Public Sub runSpecialCaseUpdates(ByRef server_smo As SQLSMO_Interface, intended_update_version As String, ByRef log_string As String)
         If File.Exists(_specialCaseFilePath) Then
@@ -488,6 +488,7 @@ EndOfFunction:
                 End If
             Catch e As Exception
                 log_string &= "ERROR - special_case #" + CStr(s_index) + " -  " + e.Message + Environment.NewLine
+                Throw
             End Try
 
         End If

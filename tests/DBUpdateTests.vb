@@ -143,7 +143,7 @@ Public Class DBUpdateTests
     End Sub
 
     ' A script that fails (here: no server) is logged and stops the update: the structure update
-    ' answers -1 and keeps the old version; a special-case table stops at its row.
+    ' answers -1 and keeps the old version; a special-case table stops at its row and rethrows.
     <Fact>
     Public Sub FailingScriptStopsTheStructureUpdate()
         writeScript("mcegold.dbu", "<NewDataSet><update_1005><order>1</order><table>asset</table><command_type>create_table</command_type>" &
@@ -160,9 +160,17 @@ Public Class DBUpdateTests
         Assert.Equal("1004.000.000", db_info.Tables(0).Rows(0)("db_version"))
 
         Dim log As String = ""
-        newUpdater().runSpecialCaseUpdates(New SQLSMO_Interface, "1005", log)
+        Assert.ThrowsAny(Of Exception)(Sub() newUpdater().runSpecialCaseUpdates(New SQLSMO_Interface, "1005", log))
         Assert.Contains("ERROR - special_case #0", log)
         Assert.DoesNotContain("Running special_case #1", log)
+
+        ' A failing special case stops the update too, when the version's own scripts are skipped.
+        writeScript("mcegold.dbu", "<NewDataSet><update_1004.5><order>1</order><table>asset</table><command_type>create_table</command_type>" &
+                    "<sql_command>create table asset (id int)</sql_command></update_1004.5></NewDataSet>")
+        writeScript("s_case.dbu", "<NewDataSet><case.1004><action>first</action><sql_command>select 1</sql_command></case.1004></NewDataSet>")
+        db_info.Tables(0).Rows(0).ItemArray = {"1003.000.000", "1004"}
+        Assert.Equal(-1, newUpdater().checkDBStructure(db_info, AppMode.NetworkDesktop, "1005.000.000", changed, False))
+        Assert.Equal("1003.000.000", db_info.Tables(0).Rows(0)("db_version"))
     End Sub
 
     <Fact>
@@ -174,6 +182,7 @@ Public Class DBUpdateTests
         log = ""
         Assert.Throws(Of ArgumentException)(Function() updater.ExecuteSelectQuery("select * from asset", "asset", log))
         Assert.NotEqual("", log)
+        Assert.ThrowsAny(Of Exception)(Sub() updater.setDBInfoDBVersion("1005.000.000"))
     End Sub
 
     <Fact>
