@@ -98,8 +98,6 @@ Partial Public Class clsDBUpdate
                 End Try
 
                 If is_easy Then
-                    ' Only the plain-date path sets this flag. If every row already held XML, the
-                    ' data_value changes made in memory are never saved.
                     bUpdateNeeded = True
                     ds_old = New DataSet("data_info")
                     Dim pw_info As New DataTable("password_info")
@@ -121,6 +119,7 @@ Partial Public Class clsDBUpdate
                 ' value it was selected with.
                 If General.WriteEncodedXMLFile(data_value_old, data_value) Then
                     dr("data_value") = data_value
+                    bUpdateNeeded = True
                 End If
 
                 If Me.IsNetworkMode Or Me.IsUtilityMode Then

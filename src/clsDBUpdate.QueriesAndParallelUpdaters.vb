@@ -126,16 +126,17 @@ Partial Public Class clsDBUpdate
             modified_dataset = New DataSet
             Dim old_data_is_time As Boolean = False
             Dim old_time As New DateTime
+            Dim row_updated_gmt As String = lastUpdatedGmt
             Try
-                ' The "hh" field is the 12-hour clock, so only hours 01 to 12 match this
-                ' pattern. Any other text is treated as XML.
+                ' Text that is not a timestamp in this pattern is treated as XML.
                 If (DateTime.TryParseExact(old_data,
-                                    "yyyy-MM-ddThh:mm:ss",
+                                    "yyyy-MM-ddTHH:mm:ss",
                                     CultureInfo.InvariantCulture,
                                     DateTimeStyles.None,
                                     old_time)) Then
 
                     old_data_is_time = True
+                    row_updated_gmt = old_data
                     lastUpdatedGmt = old_data
                 Else
                     modified_dataset.ReadXml(New System.IO.StringReader(old_data))
@@ -147,7 +148,7 @@ Partial Public Class clsDBUpdate
 
             If (old_data_is_time) Then
                 ' Time-only data is rebuilt as a data_info dataset holding a single
-                ' password_info row that carries lastUpdatedGmt.
+                ' password_info row that carries the row's own timestamp, or the last one seen.
                 hasPasswordInfo = True
                 modified_dataset = New DataSet("data_info")
 
@@ -157,11 +158,11 @@ Partial Public Class clsDBUpdate
                 modified_dataset.AcceptChanges()
 
                 If modified_dataset.Tables("password_info").Rows.Count > 0 Then
-                    modified_dataset.Tables("password_info").Rows(0)("last_updated_gmt") = Me.lastUpdatedGmt
+                    modified_dataset.Tables("password_info").Rows(0)("last_updated_gmt") = row_updated_gmt
                 Else
                     Dim imin_row As DataRow
                     imin_row = modified_dataset.Tables("password_info").NewRow
-                    imin_row("last_updated_gmt") = Me.lastUpdatedGmt
+                    imin_row("last_updated_gmt") = row_updated_gmt
                     modified_dataset.Tables("password_info").Rows.Add(imin_row)
                 End If
             End If
