@@ -57,7 +57,7 @@ Public Class LastEmaxTestControl
     ''' The preview pane follows whichever asset the event names, with no filter.
     ''' </summary>
     Private Sub UpdateLastEmaxTestPreviewPane(last_emax_test_args As UpdateLastEmaxTestDate.lastEmaxTestDateArgs)
-        Me.lastEmaxBT.Text = GetLastEmaxTestTakenText(last_emax_test_args.AssetUUID)
+        Me.lastEmaxBT.Text = GetLastEmaxTestTakenText(last_emax_test_args.AssetUUID, Nothing)
     End Sub
     Private Sub UpdateLastEmaxTestPreviewPane(date_string As String)
         Me.lastEmaxBT.Text = GetLastEmaxTestTakenText(date_string)

@@ -59,7 +59,7 @@ Public Class LastMceTestControl
         End If
     End Sub
     Private Sub UpdateLastMceTestPreviewPane(args As lastMceTestDateArgs)
-        lastMceTestBT.Text = GetLastMceTestTakenText(args.AssetUUID)
+        lastMceTestBT.Text = GetLastMceTestTakenText(args.AssetUUID, Nothing)
     End Sub
 
     Private Sub UpdateLastMceTestPreviewPane(tInfo As String)
