@@ -141,17 +141,13 @@ Public Class LastEmaxTestControl
     End Function
     Public Sub OpenTestHistoryForTechType(tech_type_id As Integer, Optional history_controller As Object = Nothing)
         Try
-            ' Works from the active selection, not SelectedAsset, so a click can open a different
-            ' asset than the one shown.
-            Dim selection = References.UI.activeselection
-
-            'get the information for this section
-            Dim assetOrgSite As String = selection.asset.asset_org_site
-            Dim assetName As String = selection.asset.name
-            Dim as_db_site As String = selection.asset.as_db_site
-            Dim as_db_id As String = selection.asset.as_db_id
-            Dim as_Type_Code As String = selection.asset.as_type_code
-            Dim assetUUID As String = selection.asset.asset_UUID
+            'get the information for this section, from the asset this control shows
+            Dim assetOrgSite As String = SelectedAsset.asset_org_site
+            Dim assetName As String = SelectedAsset.name
+            Dim as_db_site As String = SelectedAsset.as_db_site
+            Dim as_db_id As String = SelectedAsset.as_db_id
+            Dim as_Type_Code As String = SelectedAsset.as_type_code
+            Dim assetUUID As String = SelectedAsset.asset_UUID
 
             'get the dataset of information I need to make the report
             Dim db As DataSet = Nothing
@@ -198,7 +194,6 @@ Public Class LastEmaxTestControl
                 End If
             End If
 
-            selection = Nothing
         Catch ex As Exception
             Debug.DisplayError(ex)
             InformUser.Exception(MultiLang.Translate("An error occurred while attempting to open the test history."), , "Error")

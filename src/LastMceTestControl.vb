@@ -145,15 +145,13 @@ Public Class LastMceTestControl
     Public Sub OpenTestHistoryForTechType(techTypeId As Integer, Optional ByVal historyController As Object = Nothing)
         Try
 
-            ' Late-bound access. Member names are resolved at run time, and a missing member
-            ' throws into the Catch below.
-            Dim activeselection As Object = References.UI.activeselection
-            Dim assetUUID As String = activeselection.asset.asset_UUID
-            Dim assetOrgSite As String = activeselection.asset.asset_org_site
-            Dim assetName As String = activeselection.asset.name
-            Dim as_db_site As String = activeselection.asset.as_db_site
-            Dim as_db_id As String = activeselection.asset.as_db_id
-            Dim as_type_code As String = activeselection.asset.as_type_code
+            ' The asset this control shows.
+            Dim assetUUID As String = SelectedAsset.asset_UUID
+            Dim assetOrgSite As String = SelectedAsset.asset_org_site
+            Dim assetName As String = SelectedAsset.name
+            Dim as_db_site As String = SelectedAsset.as_db_site
+            Dim as_db_id As String = SelectedAsset.as_db_id
+            Dim as_type_code As String = SelectedAsset.as_type_code
 
             Dim nde_rpt_ds As DataSet = Nothing
             nde_rpt_ds = CType(References.Pdo.getTableDataList("asset", , "where uuid='" & Replace(assetUUID, "'", "''") & "'"), DataSet)
@@ -197,7 +195,6 @@ Public Class LastMceTestControl
                 End If
 
             End If
-            activeselection = Nothing
         Catch ex As Exception
             Debug.DisplayError(ex, "")
             InformUser.Exception(MultiLang.Translate("An error occurred while attempting to open the test history."), Nothing, "Error")

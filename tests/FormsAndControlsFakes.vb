@@ -49,6 +49,7 @@ Public Class FormsCallerPdo
     Public HealthLevels As New DataTable("q_belmemex_health_level_type")
     Public LastTests As New DataTable("q_belmemex_last_test_date_by_asset_health")
     Public Resolutions As New DataTable("q_belmemex_mloc_resolution")
+    Public TestEvents As New DataTable("test_event")
     Public Tables As New Dictionary(Of String, DataTable)
 
     Public Sub New()
@@ -63,6 +64,9 @@ Public Class FormsCallerPdo
         HealthLevels.Rows.Add("2", "Severe", "255,0,0")
         For Each col As String In {"asset_UUID", "belmemex_tech_class_id", "Latest_Test_Date"}
             LastTests.Columns.Add(col)
+        Next
+        For Each col As String In {"asset_UUID", "belmemex_tech_class_id", "gmt_event", "test_type_id", "belmemex_as_sect_id", "measurement_source"}
+            TestEvents.Columns.Add(col)
         Next
         Resolutions.Columns.Add("belmemex_mloc_type_id", GetType(Integer))
         Resolutions.Columns.Add("ref_value", GetType(Integer))
@@ -102,6 +106,12 @@ Public Class FormsCallerPdo
         Return Copy(Tables(table_name), "")
     End Function
 
+    Public Function getTestEventsByAssetList(ByVal site As String, ByVal asset_uuid As String, ByVal tech_class_id As Integer, Optional ByVal flag As Object = Nothing,
+                                             Optional ByVal section_id As Object = Nothing, Optional ByVal test_type_id As Object = Nothing, Optional ByVal min_gmt_event As String = Nothing,
+                                             Optional ByVal max_gmt_event As String = Nothing, Optional ByVal descending As Object = Nothing, Optional ByVal row_count As Object = Nothing) As DataSet
+        Return Copy(TestEvents, "asset_UUID='" & asset_uuid & "' and belmemex_tech_class_id='" & tech_class_id & "' and gmt_event>='" & min_gmt_event & "' and gmt_event<='" & max_gmt_event & "'")
+    End Function
+
     Public Function getMeasLocResolutionList() As DataSet
         Return Copy(Resolutions, "")
     End Function
@@ -124,5 +134,16 @@ Public Class FormsCallerAssetManager
                 asset_row("lc_color_code") = level("lc_color_code")
             Next
         End If
+    End Sub
+End Class
+
+''' <summary>
+''' The caller's test history screen: records each history it is asked to show.
+''' </summary>
+Public Class FormsCallerTestHistory
+    Public Shown As New List(Of Object)
+
+    Public Sub DisplayTestHistoryByTestTypeAndSection(ByVal args As Object)
+        Shown.Add(args)
     End Sub
 End Class

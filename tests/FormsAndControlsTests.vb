@@ -243,6 +243,40 @@ Public Class FormsAndControlsTests
     End Sub
 
     <Fact>
+    Public Sub LastTestButtonsOpenTheHistoryOfTheAssetTheyShow()
+        UiThread.Run(Sub()
+            Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
+            Dim active As String = Guid.NewGuid.ToString, shown As String = Guid.NewGuid.ToString
+            Dim refs = NewCaller(ui, pdo, active)
+            BelmemexTimeZoneInformation.Init(ui)
+            pdo.Assets.Rows.Add(shown, "SITE1", "Fan 2", "5", "Good", "0,255,0")
+            pdo.Tables("asset") = New DataTable("asset")
+            pdo.Tables("asset").Columns.Add("UUID")
+            For Each uuid In {active, shown}
+                pdo.Tables("asset").Rows.Add(uuid)
+                For Each tech In {"1", "2"}
+                    pdo.LastTests.Rows.Add(uuid, tech, "2024-03-05 10:20:30.000")
+                    pdo.TestEvents.Rows.Add(uuid, tech, "2024-03-05 10:20:30.000", "7", "sect-1", "field")
+                Next
+            Next
+            Dim history As New FormsCallerTestHistory
+
+            Using host As New Windows.Forms.Form, emax As New LastEmaxTestControl, mce As New LastMceTestControl
+                host.Controls.AddRange({emax, mce})
+                host.Show()
+                Dim asset As New selection.Asset With {.asset_UUID = shown, .asset_org_site = "SITE1", .name = "Fan 2"}
+                emax.Initialize(refs, asset, False, history)
+                mce.Initialize(refs, asset, False, history)
+                CType(emax.Controls(0), Windows.Forms.Button).PerformClick()
+                CType(mce.Controls(0), Windows.Forms.Button).PerformClick()
+            End Using
+            Assert.Equal({shown, shown}, history.Shown.Select(Function(m) CStr(m.AssetUUID)))
+            Assert.Equal({"Fan 2", "Fan 2"}, history.Shown.Select(Function(m) CStr(m.AssetName)))
+            Assert.Equal({"2", "1"}, history.Shown.Select(Function(m) CStr(m.techTypeId)))
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ResolutionFormatterRoundsToTheResolutionOfTheValuesRange()
         Dim ui As FormsCallerUI = Nothing, pdo As FormsCallerPdo = Nothing
         Dim refs = NewCaller(ui, pdo)
