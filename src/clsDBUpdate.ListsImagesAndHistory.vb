@@ -143,9 +143,8 @@ Partial Public Class clsDBUpdate
             source_datatable.Columns.Add(col_name & "_tmp", bytes.GetType())
 
             For Each tmp_row As DataRow In source_datatable.Rows
-                ' A null value throws here. Because of Finally, the original column is still
-                ' replaced, which leaves this row and later rows empty.
-                tmp_row(col_name & "_tmp") = ASCII_encoding.GetBytes(tmp_row(col_name))
+                ' A null value stays null in the byte column.
+                If tmp_row(col_name) IsNot DBNull.Value Then tmp_row(col_name & "_tmp") = ASCII_encoding.GetBytes(tmp_row(col_name))
             Next
         Catch ex As Exception
 
