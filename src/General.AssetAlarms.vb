@@ -175,8 +175,8 @@ Partial Public Class General
     End Sub
 
     ''' <summary>
-    ''' Sets value on the first inner row matching each global mloc. Select(...)(0) throws when no
-    ''' such row exists, so callers must check for the row before calling.
+    ''' Sets value on the first inner row matching each global mloc. A global mloc with no inner
+    ''' row is skipped.
     ''' </summary>
     Private Shared Sub UpdateInnerAAAssetRows(ByVal belmemex_mloc_base_type_id As String,
                                       ByVal belmemex_as_sect_id As String,
@@ -193,8 +193,11 @@ Partial Public Class General
         rowTagAsset = Nothing
         For Each rowTagGlobal As DataRow In rowTagArray
 
-            rowTagAsset = dsInnerAA.Tables(0).Select("belmemex_mloc_id = '" & rowTagGlobal("belmemex_mloc_id") & "' and belmemex_as_sect_id = '" & belmemex_as_sect_id & "' and calc_type_id = '" & calc_type & "'")(0)
-            rowTagAsset("value") = NewVal
+            Dim inner_rows() As DataRow = dsInnerAA.Tables(0).Select("belmemex_mloc_id = '" & rowTagGlobal("belmemex_mloc_id") & "' and belmemex_as_sect_id = '" & belmemex_as_sect_id & "' and calc_type_id = '" & calc_type & "'")
+            If inner_rows.Length > 0 Then
+                rowTagAsset = inner_rows(0)
+                rowTagAsset("value") = NewVal
+            End If
 
         Next
 

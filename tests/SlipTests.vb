@@ -109,6 +109,12 @@ Public Class SlipTests
             Dim row = result.Tables("user_aa_mlocs").Rows(0)
             Assert.Equal("m1", row("belmemex_mloc_id"))
             Assert.Equal("7", row("value"))
+
+            ' A second global mloc with no user row yet: the existing row takes the new value.
+            global_aa.Tables(0).Rows.Add("m2", "b1", "s1", "ct", "2", "r")
+            template.Tables("AA_Values").Rows(0)("aa_value") = "9"
+            template.WriteXml(file)
+            Assert.Equal("9", General.setNewModelAlarm(model, result, global_aa, file).Tables("user_aa_mlocs").Rows(0)("value"))
         Finally
             IO.File.Delete(file)
         End Try
