@@ -214,9 +214,8 @@ Public Class Spreads
     'used for populating the spreadsheet object with the appropriate nameplate information
     Public Shared Sub InitializeNPGrid(ByVal name_plate_dataset As DataSet, ByRef name_plate_grid_fp_spread As FarPoint.Win.Spread.FpSpread)
 
-        ' row_index is incremented before each write, so data starts at row 2. Rows.Add inserts
-        ' num_rows rows at index 1, so the writes cover rows 2 through num_rows + 1, and row 1 is
-        ' one of the new rows, left without text.
+        ' Rows.Add inserts num_rows rows at index 1, and the writes fill rows 1 through num_rows,
+        ' so rows below them keep their text.
         Dim row_index As Integer = 1 'ignore the header row
         Dim np_row As DataRow
         Dim num_rows As Integer = name_plate_dataset.Tables(0).Rows.Count
@@ -224,7 +223,6 @@ Public Class Spreads
             .Rows.Add(row_index, num_rows)
 
             For Each np_row In name_plate_dataset.Tables(0).Rows
-                row_index += 1
                 ' Each row copies its fonts from row 1, which at this point is the first inserted
                 ' row.
                 .Cells(row_index, 0).Font = .Cells(1, 0).Font
@@ -234,6 +232,7 @@ Public Class Spreads
                 If Not np_row.Item("data_value") Is System.DBNull.Value Then
                     .Cells(row_index, 1).Text = np_row.Item("data_value")
                 End If
+                row_index += 1
             Next
         End With
     End Sub

@@ -225,6 +225,19 @@ Public Class SpreadsTests
         End Sub)
     End Sub
 
+    <Fact>
+    Public Sub NamePlateGridFillsTheRowsBelowTheHeader()
+        Dim grid = NewGrid(2, 2)
+        Dim plate As New DataTable
+        plate.Columns.Add("belmemex_point_name_abbr") : plate.Columns.Add("data_value")
+        plate.Rows.Add("kW", "7.5") : plate.Rows.Add("RPM", DBNull.Value)
+        Dim ds As New DataSet
+        ds.Tables.Add(plate)
+        Spreads.InitializeNPGrid(ds, grid)
+        Assert.Equal({"0,0", "kW", "RPM", "1,0"}, TextsOf(grid.ActiveSheet, 0))
+        Assert.Equal({"0,1", "7.5", "", "1,1"}, TextsOf(grid.ActiveSheet, 1))
+    End Sub
+
     Private Shared Function TextsOf(sheet As FarPoint.Win.Spread.SheetView, c As Integer) As String()
         Return Enumerable.Range(0, sheet.RowCount).Select(Function(r) sheet.Cells(r, c).Text).ToArray
     End Function
