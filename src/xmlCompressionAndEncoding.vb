@@ -6,7 +6,7 @@ Public Class xmlCompressionAndEncoding
     Public Shared Shadows Function decodeAndDecompressFromBase64(ByVal xParameterXMLB64 As String, ByVal AESKey() As Byte, ByVal securityMode As ConnectionToken.security_mode, Optional ByVal isCompressed As String = "0", Optional ByVal bypassDecode As Boolean = False, Optional ByRef trackingStr As String = "") As XmlDocument
         Dim byteArray As Byte()
 
-        Dim encoding As New System.Text.ASCIIEncoding()
+        Dim encoding As New System.Text.UTF8Encoding()
         Dim xmlDocRet As New XmlDocument
         Dim decryptSucceeded As Boolean = True
         trackingStr &= "xParameterXMLB64 = " & xParameterXMLB64 & System.Environment.NewLine
@@ -42,7 +42,7 @@ Public Class xmlCompressionAndEncoding
     Public Shared Shadows Function decodeAndDecompressFromBase64AsString(ByVal xParameterXMLB64 As String, ByVal AESKey() As Byte, ByVal securityMode As ConnectionToken.security_mode, Optional ByVal isCompressed As String = "0", Optional ByVal bypassDecode As Boolean = False, Optional ByRef trackingStr As String = "") As String
         Dim byteArray As Byte()
 
-        Dim encoding As New System.Text.ASCIIEncoding()
+        Dim encoding As New System.Text.UTF8Encoding()
         Dim xmlDocRet As New XmlDocument
         Dim decryptSucceeded As Boolean = True
         trackingStr &= "xParameterXMLB64 = " & xParameterXMLB64 & System.Environment.NewLine
@@ -126,7 +126,7 @@ Public Class xmlCompressionAndEncoding
         Dim str As String = ""
         Dim byteArray As Byte()
 
-        Dim encoding As New System.Text.ASCIIEncoding()
+        Dim encoding As New System.Text.UTF8Encoding()
         Dim encryptSucceeded As Boolean = False
         str = xParameterXML.InnerXml
         If securityMode = ConnectionToken.security_mode.x509_encryption Then
@@ -147,7 +147,7 @@ Public Class xmlCompressionAndEncoding
         Dim str As String = ""
         Dim byteArray As Byte()
 
-        Dim encoding As New System.Text.ASCIIEncoding()
+        Dim encoding As New System.Text.UTF8Encoding()
         Dim encryptSucceeded As Boolean = False
         str = content
         If securityMode = ConnectionToken.security_mode.x509_encryption Then
@@ -165,8 +165,8 @@ Public Class xmlCompressionAndEncoding
     End Function
 
     Public Shared Function Compress(ByVal inputStr As String) As Byte()
-        ' The output is simply an array of bytes, so ASCII encoding can be used
-        Dim encoding As New System.Text.ASCIIEncoding()
+        ' UTF-8, so text outside ASCII is kept
+        Dim encoding As New System.Text.UTF8Encoding()
 
         Dim byteInput() As Byte = encoding.GetBytes(inputStr)
         ' Holds the compressed data until it is returned

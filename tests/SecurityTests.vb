@@ -37,7 +37,7 @@ Public Class SecurityTests
     <Fact>
     Public Sub PayloadEncodeThenDecode()
         Dim doc As New System.Xml.XmlDocument()
-        doc.LoadXml("<request><asset id=""7"">Pump motor</asset></request>")
+        doc.LoadXml("<request><asset id=""7"">Pump motor " & ChrW(&HE9) & ChrW(&H2126) & "</asset></request>")
         Dim key = AES_Encryption.GenerateEncryptionKey()
         For Each compressed In {"0", "1"}
             For Each mode In {ConnectionToken.security_mode.none, ConnectionToken.security_mode.x509_encryption}
@@ -47,7 +47,7 @@ Public Class SecurityTests
             Next
         Next
         Dim plain = xmlCompressionAndEncoding.encodeAndCompressToBase64(doc.InnerXml, ConnectionToken.security_mode.none)
-        Assert.Equal(doc.InnerXml, System.Text.Encoding.ASCII.GetString(Convert.FromBase64String(plain)))
+        Assert.Equal(doc.InnerXml, System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(plain)))
         Dim packed = xmlCompressionAndEncoding.encodeAndCompressToBase64(New String("a"c, 2000), ConnectionToken.security_mode.none, "1")
         Assert.True(packed.Length < 200)
     End Sub
