@@ -167,6 +167,15 @@ Partial Public Class clsDBUpdate
                 End If
             End If
 
+            ' As in the sequential catch-up, the converted data replaces the row's data_value.
+            ' Rows of one table are written by several iterations, so the write is locked.
+            Dim data_value As Byte() = Nothing
+            If General.WriteEncodedXMLFile(modified_dataset.GetXml(), data_value) Then
+                SyncLock agentRow.Table
+                    agentRow("data_value") = data_value
+                End SyncLock
+            End If
+
             ' A stop request is only honoured in network or utility mode. In other modes the
             ' loop always runs to the end.
             If (owner.IsNetworkMode Or owner.IsUtilityMode) Then
@@ -543,11 +552,14 @@ Partial Public Class clsDBUpdate
             Console.WriteLine("Updating " & Me.sourceName & " Segment (" & Me.currentIndex & " of " & Me.totalCount & ") Progress : " & Me.progressPercent & " % Complete")
 
             ' The segment_on_site row is inserted before any segment table is touched. If the
-            ' insert fails, the loop stops without throwing, no tables are updated and
-            ' currentIndex is not advanced.
+            ' insert fails, the loop stops and throws, no tables are updated and currentIndex is
+            ' not advanced.
             query = "insert into segment_on_site (site_code, segment_uuid, gmt_last_updated,last_upd_db_site,last_upd_db_id,rstat_type_code,lc_IsPending) values ('" & segmetnTableRow("segment_site").ToString.Replace("'", "''") & "','" & uuid.ToString & "','" & Me.gmtLastUpdated.Replace("'", "''") & "','" & segmetnTableRow("last_upd_db_site").ToString.Replace("'", "''") & "','" & segmetnTableRow("last_upd_db_id").ToString.Replace("'", "''") & "',1,0)"
             If (Not (Me.owner.ExecuteNonQuery(query, errString))) Then
+                Me.owner._runningProcess = False
                 state.Stop()
+
+                Throw New Exception("Exception Occurred inserting segment site - " + errString + System.Environment.NewLine)
             Else
 
                 For i As Integer = 0 To Me.tableNames.Length - 1
