@@ -736,7 +736,7 @@ Public Class WaterfallChart
     End Function
 
     ''' <summary>
-    ''' Errors from the dialog or the save are ignored.
+    ''' Errors from the dialog or the save are shown to the user.
     ''' </summary>
     Private Sub SaveChartImageAs()
         Try
@@ -746,6 +746,7 @@ Public Class WaterfallChart
                 Chart1.SaveImage(SaveImageFileDialog.FileName, ImageFormat.Png)
             End If
         Catch ex As Exception
+            InformUser.Exception(MultiLang.Translate("An error occurred while attempting to save the image."), ex, "Error")
         End Try
     End Sub
 
