@@ -123,24 +123,7 @@ Public Class xmlCompressionAndEncoding
         Return ims.ToArray()
     End Function
     Public Shared Function encodeAndCompressToBase64(ByVal xParameterXML As XmlDocument, ByVal securityMode As ConnectionToken.security_mode, Optional ByVal isCompressed As String = "0", Optional ByVal clientAESKey() As Byte = Nothing, Optional ByRef encryptedLength As Integer = -1) As String
-        Dim str As String = ""
-        Dim byteArray As Byte()
-
-        Dim encoding As New System.Text.UTF8Encoding()
-        Dim encryptSucceeded As Boolean = False
-        str = xParameterXML.InnerXml
-        If securityMode = ConnectionToken.security_mode.x509_encryption Then
-            encryptSucceeded = encryptWithAES(str, clientAESKey, securityMode)
-            If Not encryptSucceeded Then Throw New System.Security.Cryptography.CryptographicException("encodeAndCompressToBase64 ERROR = encryption failed")
-        End If
-        encryptedLength = str.Length
-        If isCompressed = "0" Then
-            byteArray = encoding.GetBytes(str)
-        Else
-            byteArray = Compress(str)
-        End If
-        Dim retStr As String = Convert.ToBase64String(byteArray)
-        Return retStr
+        Return encodeAndCompressToBase64(xParameterXML.InnerXml, securityMode, isCompressed, clientAESKey, encryptedLength)
     End Function
 
     Public Shared Function encodeAndCompressToBase64(ByVal content As String, ByVal securityMode As ConnectionToken.security_mode, Optional ByVal isCompressed As String = "0", Optional ByVal clientAESKey() As Byte = Nothing, Optional ByRef encryptedLength As Integer = -1) As String
